@@ -273,8 +273,4 @@ Partial Public Class AjaxRequest
 
     End Sub
 
-    Private Shared Function JsArg(ByVal value As Object) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(value)))
-    End Function
-
 End Class

@@ -23,10 +23,6 @@ Partial Public Class AjaxRequest
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
 
-    Private Shared Function ScriptArgument(value As String) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(value).Replace("%", "\u0025"))
-    End Function
-
 
 #Region "UOM List"
     Private Sub EMR_UOMList(sWord As String)

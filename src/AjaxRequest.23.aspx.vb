@@ -23,7 +23,7 @@ Partial Public Class AjaxRequest
         Dim objgen As New GenFunction
         Dim CheckImage As DataTable
         Dim sb As New StringBuilder
-        Dim objHospitalSettings As New Cylaza.Sysatro.CAS.Core.HospitalSettingsDto
+        Dim objHospitalSettings As New Cylaza.Mediware.CAS.Core.HospitalSettingsDto
         Dim objPhysicianBll As New PhyFileBLL
 
         Dim PatFolName As String

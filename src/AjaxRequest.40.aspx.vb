@@ -14,10 +14,6 @@ Partial Public Class AjaxRequest
         Return Uri.EscapeDataString(HttpUtility.JavaScriptStringEncode(If(value, "")))
     End Function
 
-    Private Shared Function JsAttrArg(ByVal value As String) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(If(value, "")))
-    End Function
-
 
     Private Sub Laundry_Vendors(ByVal sFilter As String, ByVal senderName As String)
         Dim dt As New DataTable

@@ -740,14 +740,6 @@ Partial Public Class AjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Returns an empty string for Nothing or DBNull. Any other value is converted to a string and
-    ''' HTML-encoded, so characters in the data do not become markup in text or quoted attributes.
-    ''' </summary>
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        If value Is Nothing OrElse IsDBNull(value) Then Return ""
-        Return HttpUtility.HtmlEncode(CStr(value))
-    End Function
 #End Region
 
 End Class

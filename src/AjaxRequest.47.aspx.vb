@@ -34,17 +34,6 @@ Partial Class AjaxRequest
     End Function
 
     ''' <summary>
-    ''' Use this for values that go inside a quoted JavaScript string within a double-quoted HTML
-    ''' attribute. The value is JavaScript-escaped first and then attribute-encoded, because the
-    ''' browser undoes the attribute encoding before the script is parsed. Swapping the order would
-    ''' let quotes break out. Nothing or DBNull gives an empty argument ('').
-    ''' </summary>
-    Private Shared Function JsArg(ByVal value As Object) As String
-        If value Is Nothing OrElse IsDBNull(value) Then Return String.Empty
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(CStr(value)))
-    End Function
-
-    ''' <summary>
     ''' Builds the ER medication grid for one outpatient key. A key of zero or less, or no rows,
     ''' returns an empty string and leaves the ByRef arguments as passed.
     ''' </summary>

@@ -304,15 +304,4 @@ Partial Class AjaxRequest
         End Try
     End Sub
 
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        ' Concatenating with an empty string turns Nothing into "" before encoding.
-        Dim text As String = value & ""
-        Return HttpUtility.HtmlEncode(text)
-    End Function
-
-    Private Shared Function JsArg(ByVal value As Object) As String
-        ' Concatenating with an empty string turns Nothing into "" before encoding.
-        Dim text As String = value & ""
-        Return HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(text).Replace("%", "\u0025"))
-    End Function
 End Class

@@ -40,7 +40,7 @@ Partial Class AjaxRequest
 
             If sMode = "GENERIC" Then
                 dt = oMedicineBLL.GetGenericWithSortOrder(DoCode, bFavourite, sFilter, AllergyDisp, Request("Pt_No"))
-                Dim arrGenericCodes() As String = (From DataRow As DataRow In dt Select GenericCode = DataRow.Item("GenericCode").ToString Distinct).ToArray
+                Dim arrGenericCodes() As String = (From DataRow As DataRow In dt Select Code = DataRow.Item("GenericCode").ToString Distinct).ToArray
 
                 If arrGenericCodes.Length > 0 Then
                     sbMedicineList.AppendLine("<Ul>")

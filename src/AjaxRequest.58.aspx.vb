@@ -9,13 +9,9 @@ Imports Cylaza.Sysatro.CAS.Domain
 Partial Class AjaxRequest
     Inherits System.Web.UI.Page
 
-    Private Shared Function JsArg(ByVal value As String) As String
-        Return System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(value).Replace("%", "\u0025"))
-    End Function
-
 
     Private Sub EMR_ExternalDoctorList(ByVal sWord As String)
-        Dim _BLL As New Cylaza.Sysatro.CAS.Domain.DischargeSummaryBLL
+        Dim _BLL As New Cylaza.Mediware.CAS.Domain.DischargeSummaryBLL
         Dim _DT As New DataTable
         Dim _Output As New StringBuilder
         Dim STR_FILTER As String = ""
@@ -48,7 +44,7 @@ Partial Class AjaxRequest
         End Try
     End Sub
     Private Sub EMR_Physession(ByVal sWord As String)
-        Dim _BLL As New Cylaza.Sysatro.CAS.Domain.PhysiotherapyScheduleBLL
+        Dim _BLL As New Cylaza.Mediware.CAS.Domain.PhysiotherapyScheduleBLL
         Dim _DT As New DataTable
         Dim _Output As New StringBuilder
         Dim STR_FILTER As String = ""
@@ -82,7 +78,7 @@ Partial Class AjaxRequest
         End Try
     End Sub
     Private Sub NS_GetCallStatus(ByVal sWord As String)
-        Dim _BLL As New Cylaza.Sysatro.CAS.Domain.NSDoctorCallSheduleBLL
+        Dim _BLL As New Cylaza.Mediware.CAS.Domain.NSDoctorCallSheduleBLL
         Dim _DT As New DataTable
         Dim _Output As New StringBuilder
         Try
@@ -110,7 +106,7 @@ Partial Class AjaxRequest
 
 
     Private Sub EMR_GetDoctorAndDepartmentList(ByVal sWord As String)
-        Dim _BLL As New Cylaza.Sysatro.CAS.Domain.DoctorBLL
+        Dim _BLL As New Cylaza.Mediware.CAS.Domain.DoctorBLL
         Dim _DT As New DataTable
         Dim _Output As New StringBuilder
         Dim STR_FILTER As String = ""
@@ -153,7 +149,7 @@ Partial Class AjaxRequest
         Dim _Output As New StringBuilder
         Dim STR_FILTER As String = ""
 
-        Dim _BLL As New Cylaza.Sysatro.CAS.Domain.DoctorBLL
+        Dim _BLL As New Cylaza.Mediware.CAS.Domain.DoctorBLL
 
         Try
             _DT = _BLL.EMR_GetDepartment(sFilter, Favourite)
@@ -204,7 +200,7 @@ Partial Class AjaxRequest
         Dim _Output As New StringBuilder
         Dim STR_FILTER As String = ""
 
-        Dim _BLL As New Cylaza.Sysatro.CAS.Domain.DoctorBLL
+        Dim _BLL As New Cylaza.Mediware.CAS.Domain.DoctorBLL
 
         Try
             Dim MPBll As New MandatoryPageParameterSettingBLL
@@ -253,7 +249,7 @@ Partial Class AjaxRequest
         Dim _Output As New StringBuilder
         Dim STR_FILTER As String = ""
 
-        Dim _BLL As New Cylaza.Sysatro.CAS.Domain.DoctorBLL
+        Dim _BLL As New Cylaza.Mediware.CAS.Domain.DoctorBLL
 
         Try
             Dim MPBll As New MandatoryPageParameterSettingBLL

@@ -19,16 +19,6 @@ Partial Public Class AjaxRequest
 #Region "Ancillary"
 
     ''' <summary>
-    ''' Encoding order matters. JavaScriptStringEncode escapes quotes and backslashes for a
-    ''' single-quoted JS literal. "%" becomes "%25" because the value sits in a javascript: URL,
-    ''' which the browser percent-decodes before running it. HtmlEncode comes last because the whole
-    ''' href is a double-quoted attribute, and the browser undoes that encoding first.
-    ''' </summary>
-    Private Shared Function JsStringArg(ByVal value As String) As String
-        Return HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(value).Replace("%", "%25"))
-    End Function
-
-    ''' <summary>
     ''' HighlightWord marks matches as &lt;&lt;word&gt;&gt;. Encoding first turns every "&lt;" and
     ''' "&gt;" from the data into entities, and only the doubled markers are then swapped for span
     ''' tags. A literal "&lt;&lt;" or "&gt;&gt;" already in the data also becomes a span tag.

@@ -59,15 +59,6 @@ Partial Public Class AjaxRequest
         Return System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(value).Replace("%", "\x25"))
     End Function
 
-    ''' <summary>
-    ''' Expects text already marked with &lt;&lt; and &gt;&gt; by HighlightWord. HtmlEncode escapes
-    ''' everything, and only then are the escaped markers swapped for the red span tags, so
-    ''' highlighting must happen before this call.
-    ''' </summary>
-    Private Shared Function HighlightMarkup(ByVal text As String) As String
-        Return System.Web.HttpUtility.HtmlEncode(text).Replace("&lt;&lt;", "<span style='color:red'>").Replace("&gt;&gt;", "</span>")
-    End Function
-
     Private Sub EMR_AgeGroupMedCheck(ByVal _ptno As String, ByVal _medCode As String)
         Dim gen As New GenFunction
         Try
@@ -127,7 +118,7 @@ Partial Public Class AjaxRequest
 
     Private Sub Laundry_GetDeptOuNames(ByVal type As String, ByVal sFilter As String, ByVal senderName As String)
         Using _dtListItemTemp As New DataTable
-            Dim _Laundry_BLL As New Cylaza.Sysatro.CAS.Domain.LaundryBLL
+            Dim _Laundry_BLL As New Cylaza.Mediware.CAS.Domain.LaundryBLL
             Dim sb As New StringBuilder
             Dim sDepName As String = ""
 

@@ -332,14 +332,14 @@ Partial Public Class AjaxRequest
                         jsonStockDetails.AppendLine("<td>" & slno & "</td>")
                         ' Indexing the DataTable directly returns a DataRow through its default
                         ' Rows property.
-                        jsonStockDetails.AppendLine("<td>" & HttpUtility.HtmlEncode(Convert.ToString(dtChargeMaster(itstatus).Item("ITEMNAME"))) & "</td>")
-                        If dtChargeMaster(itstatus).Item("ITEM_TYPE") = "1" Then
+                        jsonStockDetails.AppendLine("<td>" & HttpUtility.HtmlEncode(Convert.ToString(dtChargeMaster.Rows(itstatus).Item("ITEMNAME"))) & "</td>")
+                        If dtChargeMaster.Rows(itstatus).Item("ITEM_TYPE") = "1" Then
                             jsonStockDetails.AppendLine("<td>" & "Uniform" & "</td>")
                         Else
                             jsonStockDetails.AppendLine("<td>" & "Others" & "</td>")
                         End If
 
-                        jsonStockDetails.AppendLine("<td align='right'>" & Convert.ToInt32(dtChargeMaster(itstatus).Item("LLN_STOCK")) & "</td>")
+                        jsonStockDetails.AppendLine("<td align='right'>" & Convert.ToInt32(dtChargeMaster.Rows(itstatus).Item("LLN_STOCK")) & "</td>")
                         jsonStockDetails.AppendLine("</tr>")
                     Next
                 End If

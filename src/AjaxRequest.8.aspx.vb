@@ -46,7 +46,7 @@ Partial Class AjaxRequest
                         Dim Dt As New DataTable
                         Dt = oAppointmentBll.GetAppointmentInfo(nAppBlockSlno, AppBKLhcode, "", "T")
                         If Dt.Rows.Count > 0 Then
-                            If Not IsDBNull(Dt(0)("TIMESLOT")) Then OldValueAppointmentDto.ApBk_ApproxTime = New GenFunction().GetDateString(CDate(Dt(0)("TIMESLOT")), "hh:mm tt")
+                            If Not IsDBNull(Dt.Rows(0)("TIMESLOT")) Then OldValueAppointmentDto.ApBk_ApproxTime = New GenFunction().GetDateString(CDate(Dt.Rows(0)("TIMESLOT")), "hh:mm tt")
                         End If
                     End If
                 End If
@@ -209,7 +209,7 @@ Partial Class AjaxRequest
                 Response.Write("0")
             End If
         Catch ex As Exception
-            If sMode() = "X" Then
+            If Request("CopyMode") = "X" Then
                 Response.Write("Cannot Move Appoinment. " & ex.Message)
             Else
                 Response.Write("Cannot Copy Appoinment. " & ex.Message)

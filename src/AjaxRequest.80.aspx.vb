@@ -29,20 +29,20 @@ Partial Public Class AjaxRequest : Inherits System.Web.UI.Page
     Private Sub EMR_LoadLaserHairRemoval(sPatientNo As String, sDoctor As String, visitno As String, Optional OpnKey As String = "")
         Dim objFun As New ClassDbFunctions
         Dim objGen As New GenFunction
-        Dim ObjEMRItemBLL As New Cylaza.Sysatro.CAS.Domain.EMRItemBLL()
+        Dim ObjEMRItemBLL As New Cylaza.Mediware.CAS.Domain.EMRItemBLL()
         Dim dtLaser As New DataTable()
         Dim strHtml As New StringBuilder()
         Dim strstring As New StringBuilder()
-        Dim objHospitalSettingsDto As New Cylaza.Sysatro.CAS.Core.HospitalSettingsDto()
-        Dim objSettingsBLL As New Cylaza.Sysatro.CAS.Domain.SettingsBLL()
-        Dim objVitalsBLL As New Cylaza.Sysatro.CAS.Domain.VitalsBLL()
+        Dim objHospitalSettingsDto As New Cylaza.Mediware.CAS.Core.HospitalSettingsDto()
+        Dim objSettingsBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL()
+        Dim objVitalsBLL As New Cylaza.Mediware.CAS.Domain.VitalsBLL()
 
         Dim dt As New DataTable()
         Dim oBLL As New DynBLL
         Dim dt33 As New DataTable()
         Dim count As Integer = 0
 
-        Dim objDoctorBLL As New Cylaza.Sysatro.CAS.Domain.DoctorBLL()
+        Dim objDoctorBLL As New Cylaza.Mediware.CAS.Domain.DoctorBLL()
         Dim objGeneric As New GenFunction()
         Dim dtHistory As New DataTable
         Dim dtTreatment As New DataTable

@@ -71,10 +71,10 @@ Partial Public Class AjaxRequest : Inherits System.Web.UI.Page
                         icdData = patientBll.GetPatientById(patientProfile.patientId, "", "", "", "")
                         If Not IsNothing(icdData) AndAlso icdData.Rows.Count > 0 Then
 
-                            patientProfile.gender = icdData(0)("PTC_SEX") & ""
-                            patientProfile.monthAge = CInt(icdData(0)("PTN_MONTHAGE"))
-                            patientProfile.yearAge = CInt(icdData(0)("PTN_YEARAGE"))
-                            patientProfile.dayAge = CInt(icdData(0)("PTN_DAYAGE"))
+                            patientProfile.gender = icdData.Rows(0)("PTC_SEX") & ""
+                            patientProfile.monthAge = CInt(icdData.Rows(0)("PTN_MONTHAGE"))
+                            patientProfile.yearAge = CInt(icdData.Rows(0)("PTN_YEARAGE"))
+                            patientProfile.dayAge = CInt(icdData.Rows(0)("PTN_DAYAGE"))
                             patientProfile.lactating = True
                         End If
 

@@ -281,12 +281,6 @@ Partial Class AjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Formats a value as a quoted argument of a javascript: link inside a double-quoted attribute
-    ''' </summary>
-    Private Shared Function JsArg(ByVal value As Object) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(value)).Replace("%", "\u0025"))
-    End Function
 #End Region
 
 End Class

@@ -12,7 +12,7 @@ Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.XPath
 
-Imports Cylaza.Sysatro.CAS
+Imports Cylaza.Mediware.CAS
 Imports Cylaza.Sysatro.CAS.Domain
 Imports Cylaza.Sysatro.CAS.Core
 
@@ -25,7 +25,7 @@ Partial Public Class AjaxRequest
 
     Private Sub CA_LoadObservationNotes(ByVal ONNSLNO As String)
         Dim objFun As New GenFunction
-        Dim objBll As New Cylaza.Sysatro.CAS.Domain.ObservationNotesBLL
+        Dim objBll As New Cylaza.Mediware.CAS.Domain.ObservationNotesBLL
         Dim mySb As New Text.StringBuilder
         Dim dt As New DataTable
         Try

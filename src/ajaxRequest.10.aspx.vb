@@ -18,18 +18,6 @@ Partial Class AjaxRequest
     Implements System.Web.SessionState.IRequiresSessionState
 
     ''' <summary>
-    ''' Encoding order matters. The value becomes a JavaScript string literal inside a double-quoted
-    ''' onclick attribute, and the browser HTML-decodes the attribute before it runs the script. So
-    ''' the value is JavaScript-encoded first and attribute-encoded second. For O'Brien, the
-    ''' JavaScript step gives O\'Brien, and the attribute step turns the quote into &amp;#39;, which
-    ''' the browser decodes back to O\'Brien. Convert.ToString turns Nothing and DBNull into an
-    ''' empty string.
-    ''' </summary>
-    Private Shared Function JsArg(ByVal value As Object) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(value)))
-    End Function
-
-    ''' <summary>
     ''' The search word is HTML-encoded the same way as the text. A word containing &amp; or &lt;
     ''' therefore reaches HighlightWord in the same encoded form as the text it is looked for in.
     ''' </summary>

@@ -435,11 +435,4 @@ Partial Class AjaxRequest
         Session.Add("HoCode", HoCode)
     End Function
 
-    ''' <summary>
-    ''' Makes a database value usable as a quoted argument inside href="javascript:...('...')".
-    ''' </summary>
-    Private Shared Function JsArg(ByVal value As String) As String
-        Return HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(value).Replace("%", "\u0025"))
-    End Function
-
 End Class

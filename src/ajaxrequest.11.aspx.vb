@@ -12,14 +12,6 @@ Partial Class AjaxRequest
 
     Inherits System.Web.UI.Page
     ''' <summary>
-    ''' Converts a possibly missing database value to HTML-encoded text, giving an empty string for
-    ''' Nothing or DBNull so a blank column never throws.
-    ''' </summary>
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        If value Is Nothing OrElse IsDBNull(value) Then Return ""
-        Return HttpUtility.HtmlEncode(CStr(value))
-    End Function
-    ''' <summary>
     ''' Writes one tooltip fragment for the booking. Every field reads row 0, so an empty result
     ''' throws and goes to the catch below.
     ''' </summary>
@@ -56,13 +48,13 @@ Partial Class AjaxRequest
             If objHospitalDTO.AppointmentMode = Cylaza.Mediware.CAS.Core.HospitalSettingsDto.AppointmentModes.SlotBased Then
                 ' tApEndDatetime is set only in slot-based mode, and only read under the same
                 ' check below.
-                tApEndDatetime = CDate(objAppDT(0).Item("ApBk_AppTo"))
+                tApEndDatetime = CDate(objAppDT.Rows(0).Item("ApBk_AppTo"))
                 tApEndDatetime = tApEndDatetime.AddMinutes(SlotDuration)
             End If
 
             ' A missing DOB falls back to today, which makes the day difference zero, so no age
             ' line is shown. The same happens for a birth today.
-            Dim DOB As Date = If(IsDBNull(objAppDT(0).Item("DOB")), DateTime.Today, objAppDT(0).Item("DOB"))
+            Dim DOB As Date = If(IsDBNull(objAppDT.Rows(0).Item("DOB")), DateTime.Today, objAppDT.Rows(0).Item("DOB"))
 
             If DateDiff(DateInterval.Day, DOB, DateTime.Today) = 0 Then
             Else
@@ -78,7 +70,7 @@ Partial Class AjaxRequest
                 End If
                 Days = DateDiff(DateInterval.Day, DOB.AddYears(Years).AddMonths(Months), DateTime.Today)
                 tAppDob = ""
-                If IsDBNull(objAppDT(0).Item("DOB")) = False Then tAppDob = CType(DOB, Date).ToString("dd MMM yyyy") + " - "
+                If IsDBNull(objAppDT.Rows(0).Item("DOB")) = False Then tAppDob = CType(DOB, Date).ToString("dd MMM yyyy") + " - "
 
                 tAge = ""
                 ' Zero parts are left out, so the text may start with months or days.
@@ -90,61 +82,61 @@ Partial Class AjaxRequest
             Result = "        <div style='padding:5px; background-color:white;'>         "
             Result = Result + "        <div id='" + CType(Bkslno, String) + "' class='ToolTipDiv' style='background-color:white'> "
             Result += "        <div style='line-height:22px;'> "
-            Result = Result & "        <h1 class='tClinicName'>" & HtmlText(objAppDT(0).Item("AppHospital")) & "</h1><br/> "
-            Result = Result & "        <h1 class='tDoctor'>Dr." & HtmlText(objAppDT(0).Item("DOC_NAme")) & "</h1><br/> "
+            Result = Result & "        <h1 class='tClinicName'>" & HtmlText(objAppDT.Rows(0).Item("AppHospital")) & "</h1><br/> "
+            Result = Result & "        <h1 class='tDoctor'>Dr." & HtmlText(objAppDT.Rows(0).Item("DOC_NAme")) & "</h1><br/> "
 
-            Result = Result & "        <h2 class='tSpeciality'>" & HtmlText(objAppDT(0).Item("SPC_DESC")) & "</h2>  "
-            If objAppDT(0).Item("ApBk_AppConfirm").ToString().Trim() = "Y" Then
+            Result = Result & "        <h2 class='tSpeciality'>" & HtmlText(objAppDT.Rows(0).Item("SPC_DESC")) & "</h2>  "
+            If objAppDT.Rows(0).Item("ApBk_AppConfirm").ToString().Trim() = "Y" Then
                 Result += " <img src='img/confirm.png' border='0' class='Confirmed' title='Appointment Confirmed' style='float:right;margin-top: -29px;'>"
             End If
 
-            If objAppDT(0).Item("ApBk_AppArrivalMark").ToString().Trim() = "Y" Then
+            If objAppDT.Rows(0).Item("ApBk_AppArrivalMark").ToString().Trim() = "Y" Then
                 Result += "<img src='img/Arrived.png' border='0' class='Arrived' title='Patient Arrived' style='float:right;margin-top: -29px;'>"
             End If
             Result += "</div>       <div id='tSlotDiv'> "
 
-            Result = Result & "                <h1 class='tPatientName'>" & HtmlText(Trim(objAppDT(0).Item("ApBk_PtName")))
-            If objAppDT(0).Item("ApBk_PtNo").ToString().Trim().Length > 0 Then
-                Result = Result & "<br/>" & HtmlText(objAppDT(0).Item("ApBk_PtNo"))
+            Result = Result & "                <h1 class='tPatientName'>" & HtmlText(Trim(objAppDT.Rows(0).Item("ApBk_PtName")))
+            If objAppDT.Rows(0).Item("ApBk_PtNo").ToString().Trim().Length > 0 Then
+                Result = Result & "<br/>" & HtmlText(objAppDT.Rows(0).Item("ApBk_PtNo"))
             End If
             Result = Result & "</h1> "
             If tAge.Length > 0 Then
-                Result = Result & "                <h1 class='tAge'>" & tAppDob & tAge & ", " & HtmlText(objAppDT(0).Item("Sex")) & "</h1> "
+                Result = Result & "                <h1 class='tAge'>" & tAppDob & tAge & ", " & HtmlText(objAppDT.Rows(0).Item("Sex")) & "</h1> "
             End If
             If objHospitalDTO.AppointmentMode = Cylaza.Mediware.CAS.Core.HospitalSettingsDto.AppointmentModes.SlotBased Then
-                Result = Result & "                <h1 class='tTime'>" & CType(objAppDT(0).Item("ApBk_AppFrom"), Date).ToString("HH:mm", CultureInfo.InvariantCulture) & " To " & CType(tApEndDatetime, Date).ToString("HH:mm", CultureInfo.InvariantCulture) & "</h1> "
+                Result = Result & "                <h1 class='tTime'>" & CType(objAppDT.Rows(0).Item("ApBk_AppFrom"), Date).ToString("HH:mm", CultureInfo.InvariantCulture) & " To " & CType(tApEndDatetime, Date).ToString("HH:mm", CultureInfo.InvariantCulture) & "</h1> "
             End If
-            Result = Result & "                <h2 class='tDate'>" & HtmlText(objAppDT(0).Item("ApBk_CAppDate")) & "</h2> "
+            Result = Result & "                <h2 class='tDate'>" & HtmlText(objAppDT.Rows(0).Item("ApBk_CAppDate")) & "</h2> "
 
 
             ' Len is used as a condition, so an address that is empty after trimming is skipped.
             ' The same applies to email and mobile.
-            If (Not IsDBNull(objAppDT(0).Item("ApBk_PtAddress"))) AndAlso
-                Len(Trim(objAppDT(0).Item("ApBk_PtAddress"))) Then
+            If (Not IsDBNull(objAppDT.Rows(0).Item("ApBk_PtAddress"))) AndAlso
+                Len(Trim(objAppDT.Rows(0).Item("ApBk_PtAddress"))) Then
 
-                tRefNo = Trim(objAppDT(0).Item("ApBk_PtAddress") & "")
-
-                Result = Result & "                <h3 class='tAddress'>" & HtmlText(Trim(tRefNo)) & "</h3><br/> "
-            End If
-
-            If Not IsDBNull(objAppDT(0).Item("ApBk_PtEmail")) AndAlso
-                Len(Trim(objAppDT(0).Item("ApBk_PtEmail"))) Then
-
-                tRefNo = Trim(objAppDT(0).Item("ApBk_PtEmail") & "")
+                tRefNo = Trim(objAppDT.Rows(0).Item("ApBk_PtAddress") & "")
 
                 Result = Result & "                <h3 class='tAddress'>" & HtmlText(Trim(tRefNo)) & "</h3><br/> "
             End If
-            If Not IsDBNull(objAppDT(0).Item("ApBk_PtMobile")) AndAlso
-                Len(Trim(objAppDT(0).Item("ApBk_PtMobile"))) Then
 
-                tRefNo = Trim(objAppDT(0).Item("ApBk_PtMobile") & "")
+            If Not IsDBNull(objAppDT.Rows(0).Item("ApBk_PtEmail")) AndAlso
+                Len(Trim(objAppDT.Rows(0).Item("ApBk_PtEmail"))) Then
+
+                tRefNo = Trim(objAppDT.Rows(0).Item("ApBk_PtEmail") & "")
+
+                Result = Result & "                <h3 class='tAddress'>" & HtmlText(Trim(tRefNo)) & "</h3><br/> "
+            End If
+            If Not IsDBNull(objAppDT.Rows(0).Item("ApBk_PtMobile")) AndAlso
+                Len(Trim(objAppDT.Rows(0).Item("ApBk_PtMobile"))) Then
+
+                tRefNo = Trim(objAppDT.Rows(0).Item("ApBk_PtMobile") & "")
 
                 Result = Result & "                <h3 class='tAddress'>" & HtmlText(Trim(tRefNo)) & "</h3><br/> "
             End If
 
             Result += "                <hr/><br/> "
-            If Not IsDBNull(objAppDT(0).Item("ApBk_AppCreatedOn")) Then Result = Result & "                <h3 class='tAddress'>Created On:" & CType(objAppDT(0).Item("ApBk_AppCreatedOn"), Date).ToString("dd/MM/yyyy hh:mm", CultureInfo.InvariantCulture) & " " & (If(IsDBNull(objAppDT(0).Item("CreatedBy")) = False, "By " & HtmlText(CType(objAppDT(0).Item("CreatedBy"), String)), "")) & "</h3><br/> "
-            If Not IsDBNull(objAppDT(0).Item("EditDate")) Then Result = Result & "                <h3 class='tAddress'>Last Edited On:" & CType(objAppDT(0).Item("EditDate"), Date).ToString("dd/MM/yyyy hh:mm", CultureInfo.InvariantCulture) & "  By " & HtmlText(objAppDT(0).Item("EditedBy")) & "</h3><br/> "
+            If Not IsDBNull(objAppDT.Rows(0).Item("ApBk_AppCreatedOn")) Then Result = Result & "                <h3 class='tAddress'>Created On:" & CType(objAppDT.Rows(0).Item("ApBk_AppCreatedOn"), Date).ToString("dd/MM/yyyy hh:mm", CultureInfo.InvariantCulture) & " " & (If(IsDBNull(objAppDT.Rows(0).Item("CreatedBy")) = False, "By " & HtmlText(CType(objAppDT.Rows(0).Item("CreatedBy"), String)), "")) & "</h3><br/> "
+            If Not IsDBNull(objAppDT.Rows(0).Item("EditDate")) Then Result = Result & "                <h3 class='tAddress'>Last Edited On:" & CType(objAppDT.Rows(0).Item("EditDate"), Date).ToString("dd/MM/yyyy hh:mm", CultureInfo.InvariantCulture) & "  By " & HtmlText(objAppDT.Rows(0).Item("EditedBy")) & "</h3><br/> "
 
             Result += "            </div> "
 

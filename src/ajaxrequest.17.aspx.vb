@@ -145,12 +145,4 @@ Partial Class AjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Convert.ToString turns Nothing and DBNull into an empty string, so null columns render as
-    ''' empty cells. HtmlEncode escapes &amp;, &lt;, &gt; and quotes, so a value such as A&amp;B
-    ''' becomes A&amp;amp;B and cannot end the cell or the single-quoted value attribute early.
-    ''' </summary>
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(System.Convert.ToString(value))
-    End Function
 End Class

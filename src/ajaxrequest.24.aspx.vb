@@ -15,10 +15,6 @@ Imports Cylaza.Sysatro.CAS.Core
 Partial Public Class AjaxRequest
     Inherits System.Web.UI.Page
 
-    Private Shared Function JsArg(ByVal value As String) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(If(value, "")))
-    End Function
-
 #Region " EMR PhysiotherapyDoctorList "
     Private Sub EMR_PhysiotheraptDoctorList(ByVal sWord As String, Optional ByVal sUsercode As String = "")
         Dim phybll As PhysiotherapyBLL = New PhysiotherapyBLL

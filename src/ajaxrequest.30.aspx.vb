@@ -282,15 +282,15 @@ Partial Public Class AjaxRequest
                     Dim Assessment As New StringBuilder()
                     bCheck = True
                     If j = 0 Then
-                        Assessment.AppendLine("<h3 class='SubText' style='display: block !important;'> " & CDate(dtGetNursesAssessment.Rows(j)("ent_date")).ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture) & "<label style='float:right;'> By :" & dtGetNursesAssessment(j)("USC_NAME").ToString() & "</label></h3>")
+                        Assessment.AppendLine("<h3 class='SubText' style='display: block !important;'> " & CDate(dtGetNursesAssessment.Rows(j)("ent_date")).ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture) & "<label style='float:right;'> By :" & dtGetNursesAssessment.Rows(j)("USC_NAME").ToString() & "</label></h3>")
                     Else
-                        Assessment.AppendLine("<div style='clear:both;'><h3 class='SubText'  style='display: block !important;' > " & CDate(dtGetNursesAssessment.Rows(j)("ent_date")).ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture) & "<label style='float:right;'> by :" & dtGetNursesAssessment(j)("USC_NAME").ToString() & "</label></h3></div>")
+                        Assessment.AppendLine("<div style='clear:both;'><h3 class='SubText'  style='display: block !important;' > " & CDate(dtGetNursesAssessment.Rows(j)("ent_date")).ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture) & "<label style='float:right;'> by :" & dtGetNursesAssessment.Rows(j)("USC_NAME").ToString() & "</label></h3></div>")
                     End If
 
                     EntryAssessment.AppendLine("<div class='clear'/>")
                     'Nursing assessment
                     Dim EMRNursingNotes As Boolean
-                    EMRNursingNotes = IIf(IsDBNull(dtGetNursesAssessment(j)("NURSE_NOTES")), True, False)
+                    EMRNursingNotes = IIf(IsDBNull(dtGetNursesAssessment.Rows(j)("NURSE_NOTES")), True, False)
                     If EMRNursingNotes = False Then
 
 
@@ -300,7 +300,7 @@ Partial Public Class AjaxRequest
 
                         iDatapresent = 1
                         Dim EMRChiefNotes As String
-                        EMRChiefNotes = IIf(IsDBNull(dtGetNursesAssessment(j)("NAC_COMPLAINT")), "", "<tr><td style='white-space: pre-wrap;word-wrap: break-word;' >" & HttpUtility.HtmlEncode(dtGetNursesAssessment(j)("NAC_COMPLAINT").ToString()) & "</td></tr>")
+                        EMRChiefNotes = IIf(IsDBNull(dtGetNursesAssessment.Rows(j)("NAC_COMPLAINT")), "", "<tr><td style='white-space: pre-wrap;word-wrap: break-word;' >" & HttpUtility.HtmlEncode(dtGetNursesAssessment.Rows(j)("NAC_COMPLAINT").ToString()) & "</td></tr>")
 
                         If EMRChiefNotes <> String.Empty Then
                             EntryAssessment.AppendLine("<tr><td  class='PrintSubTitle'>Chief Complaints</td></tr>")
@@ -309,7 +309,7 @@ Partial Public Class AjaxRequest
 
                         Dim EMRNursingNotestext As String = String.Empty
 
-                        EMRNursingNotestext = IIf(IsDBNull(dtGetNursesAssessment(j)("NURSE_NOTES")), "", "<tr><td style='white-space: pre-wrap;word-wrap: break-word;' >" & HttpUtility.HtmlEncode(dtGetNursesAssessment(j)("NURSE_NOTES").ToString()) & "</td></tr>")
+                        EMRNursingNotestext = IIf(IsDBNull(dtGetNursesAssessment.Rows(j)("NURSE_NOTES")), "", "<tr><td style='white-space: pre-wrap;word-wrap: break-word;' >" & HttpUtility.HtmlEncode(dtGetNursesAssessment.Rows(j)("NURSE_NOTES").ToString()) & "</td></tr>")
                         If EMRNursingNotestext <> String.Empty Then
                             EntryAssessment.AppendLine("<tr><td  class='PrintSubTitle'>Nursing Notes</td></tr>")
                             EntryAssessment.AppendLine(EMRNursingNotestext)
@@ -317,7 +317,7 @@ Partial Public Class AjaxRequest
 
                         Dim EMRPastHistory As String = String.Empty
 
-                        EMRPastHistory = IIf(IsDBNull(dtGetNursesAssessment(j)("PASTHISTORY")), "", "<tr><td style='white-space: pre-wrap;word-wrap: break-word;' >" & HttpUtility.HtmlEncode(dtGetNursesAssessment(j)("PASTHISTORY").ToString()) & "</td></tr>")
+                        EMRPastHistory = IIf(IsDBNull(dtGetNursesAssessment.Rows(j)("PASTHISTORY")), "", "<tr><td style='white-space: pre-wrap;word-wrap: break-word;' >" & HttpUtility.HtmlEncode(dtGetNursesAssessment.Rows(j)("PASTHISTORY").ToString()) & "</td></tr>")
 
                         If EMRPastHistory <> String.Empty Then
                             EntryAssessment.AppendLine("<tr><td  class='PrintSubTitle'>Past History</td></tr>")
@@ -325,7 +325,7 @@ Partial Public Class AjaxRequest
                         End If
 
                         Dim EMRFamilyHistory As String = String.Empty
-                        EMRFamilyHistory = IIf(IsDBNull(dtGetNursesAssessment(j)("nac_famhistory")), "", "<tr><td style='white-space: pre-wrap;word-wrap: break-word;' >" & HttpUtility.HtmlEncode(dtGetNursesAssessment(j)("nac_famhistory").ToString()) & "</td></tr>")
+                        EMRFamilyHistory = IIf(IsDBNull(dtGetNursesAssessment.Rows(j)("nac_famhistory")), "", "<tr><td style='white-space: pre-wrap;word-wrap: break-word;' >" & HttpUtility.HtmlEncode(dtGetNursesAssessment.Rows(j)("nac_famhistory").ToString()) & "</td></tr>")
                         If EMRFamilyHistory <> String.Empty Then
                             EntryAssessment.AppendLine("<tr><td  class='PrintSubTitle'>Family History</td></tr>")
                             EntryAssessment.AppendLine(EMRFamilyHistory)
@@ -333,16 +333,16 @@ Partial Public Class AjaxRequest
 
                         Dim EMRGeneralInfo As String = String.Empty
                         Dim EMRModeofArrival As String = String.Empty
-                        If dtGetNursesAssessment(j)("MODE_ARRIVAL").ToString() = "A" Then
+                        If dtGetNursesAssessment.Rows(j)("MODE_ARRIVAL").ToString() = "A" Then
                             EMRModeofArrival = "Ambulatory"
-                        ElseIf dtGetNursesAssessment(j)("MODE_ARRIVAL").ToString() = "S" Then
+                        ElseIf dtGetNursesAssessment.Rows(j)("MODE_ARRIVAL").ToString() = "S" Then
                             EMRModeofArrival = "Stretcher"
-                        ElseIf dtGetNursesAssessment(j)("MODE_ARRIVAL").ToString() = "W" Then
+                        ElseIf dtGetNursesAssessment.Rows(j)("MODE_ARRIVAL").ToString() = "W" Then
                             EMRModeofArrival = "Wheel Chair"
-                        ElseIf dtGetNursesAssessment(j)("MODE_ARRIVAL").ToString() = "C" Then
+                        ElseIf dtGetNursesAssessment.Rows(j)("MODE_ARRIVAL").ToString() = "C" Then
                             EMRModeofArrival = "Carried"
-                        ElseIf dtGetNursesAssessment(j)("MODE_ARRIVAL").ToString() = "O" Then
-                            EMRModeofArrival = dtGetNursesAssessment(j)("OPC_MODE_ARRIVAL").ToString()
+                        ElseIf dtGetNursesAssessment.Rows(j)("MODE_ARRIVAL").ToString() = "O" Then
+                            EMRModeofArrival = dtGetNursesAssessment.Rows(j)("OPC_MODE_ARRIVAL").ToString()
                         Else
                             EMRModeofArrival = String.Empty
                         End If
@@ -351,14 +351,14 @@ Partial Public Class AjaxRequest
                         End If
 
                         Dim EMRAccompaniedBy As String = String.Empty
-                        If dtGetNursesAssessment(j)("ACCOMPANIED").ToString() = "S" Then
+                        If dtGetNursesAssessment.Rows(j)("ACCOMPANIED").ToString() = "S" Then
                             EMRAccompaniedBy = "Spouse"
-                        ElseIf dtGetNursesAssessment(j)("ACCOMPANIED").ToString() = "P" Then
+                        ElseIf dtGetNursesAssessment.Rows(j)("ACCOMPANIED").ToString() = "P" Then
                             EMRAccompaniedBy = "Parent"
-                        ElseIf dtGetNursesAssessment(j)("ACCOMPANIED").ToString() = "R" Then
+                        ElseIf dtGetNursesAssessment.Rows(j)("ACCOMPANIED").ToString() = "R" Then
                             EMRAccompaniedBy = "Relative"
-                        ElseIf dtGetNursesAssessment(j)("ACCOMPANIED").ToString() = "O" Then
-                            EMRAccompaniedBy = dtGetNursesAssessment(j)("OPC_ACCOMPANIED").ToString()
+                        ElseIf dtGetNursesAssessment.Rows(j)("ACCOMPANIED").ToString() = "O" Then
+                            EMRAccompaniedBy = dtGetNursesAssessment.Rows(j)("OPC_ACCOMPANIED").ToString()
                         Else
                             EMRAccompaniedBy = String.Empty
                         End If
@@ -367,9 +367,9 @@ Partial Public Class AjaxRequest
                         End If
 
                         Dim EMRWaitingInformed As String = String.Empty
-                        If dtGetNursesAssessment(j)("NAN_WAITINGINFORMED").ToString() = "Y" Then
+                        If dtGetNursesAssessment.Rows(j)("NAN_WAITINGINFORMED").ToString() = "Y" Then
                             EMRWaitingInformed = "Yes"
-                        ElseIf dtGetNursesAssessment(j)("NAN_WAITINGINFORMED").ToString() = "N" Then
+                        ElseIf dtGetNursesAssessment.Rows(j)("NAN_WAITINGINFORMED").ToString() = "N" Then
                             EMRWaitingInformed = "No"
                         Else
                             EMRWaitingInformed = String.Empty
@@ -380,8 +380,8 @@ Partial Public Class AjaxRequest
                         End If
 
                         Dim EMRWaitingTime As String = String.Empty
-                        If dtGetNursesAssessment(j)("NAN_WAITINGTIME").ToString() <> "" Then
-                            EMRWaitingTime = dtGetNursesAssessment(j)("NAN_WAITINGTIME").ToString()
+                        If dtGetNursesAssessment.Rows(j)("NAN_WAITINGTIME").ToString() <> "" Then
+                            EMRWaitingTime = dtGetNursesAssessment.Rows(j)("NAN_WAITINGTIME").ToString()
                         Else
                             EMRWaitingTime = String.Empty
                         End If
@@ -403,27 +403,27 @@ Partial Public Class AjaxRequest
 
                     '-----------------------------------------------------------------------------------------------------------------------------
                     EMRStr = String.Empty
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("Temperature").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Temperature</td><td style=''>    <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("Temperature").ToString() & "</b><sup>o</sup>" & IIf(HospSettings.DefaultUnitOfTemp = "F", "F", "C") & "</td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("OPN_PULSE").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Pulse</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("OPN_PULSE").ToString() & "/min </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("Temperature").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Temperature</td><td style=''>    <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("Temperature").ToString() & "</b><sup>o</sup>" & IIf(HospSettings.DefaultUnitOfTemp = "F", "F", "C") & "</td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("OPN_PULSE").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Pulse</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("OPN_PULSE").ToString() & "/min </b></td></tr>", "")
 
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("OPN_RESPIRATION").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Respiration</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("OPN_RESPIRATION").ToString() & "/min </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("OPN_SBP").ToString()) = 0, "", "<tr><td style='background-color: #E7E4E4;'>Blood Pressure</td><td style=''>  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("OPN_SBP").ToString() & " / " & dtGetNursesAssessment(j)("OPN_DBP").ToString() & " mm Hg </b></td></tr>")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("OPN_WEIGHT").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Weight</td><td style=''>  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("OPN_WEIGHT").ToString() & " kg </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("OPN_HEIGHT").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Height</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("OPN_HEIGHT").ToString() & " cm </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("BMI").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>BMI</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("BMI").ToString() & " kg/m<sup>2</sup> </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("NAN_BSA").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>BSA</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("NAN_BSA").ToString() & " m<sup>2</sup> </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("HR").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>HR</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("HR").ToString() & "/min </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("HC").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Head Circum</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("HC").ToString() & " cm </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("OPN_BIRTHWEIGHT").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Birth Weight</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("OPN_BIRTHWEIGHT").ToString() & " kg </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("WC").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Waist Circum</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("WC").ToString() & " cm </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("HIP_CIRC").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Hip Circum</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("HIP_CIRC").ToString() & " cm </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("MIDARM_CIRC").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Mid-Arm Circum</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("MIDARM_CIRC").ToString() & " cm </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("HEADNECK_CIRC").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Head Neck Circum</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("HEADNECK_CIRC").ToString() & " cm </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("SPO2").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>SpO<sub>2</sub></td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment(j)("SPO2").ToString() & " % </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("CRT").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>CRT</td><td style='' >  <b style='padding-left:0.5cm;'>" & dtGetNursesAssessment(j)("CRT").ToString() & " sec </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("BLOOD_GLUCOSE").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>BG Level</td><td style='' >  <b style='padding-left:0.5cm;'>" & dtGetNursesAssessment(j)("BLOOD_GLUCOSE").ToString() & " mg/dl </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("PAINSCORE_VITAL").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Pain Score</td><td style='' >  <b style='padding-left:0.5cm;'>" & Format(Val(dtGetNursesAssessment(j)("PAINSCORE_VITAL").ToString()), "0") & " </b></td></tr>", "")
-                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment(j)("NAC_EWS").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>EWS</td><td style='' >  <b style='padding-left:0.5cm;'>" & Format(Val(dtGetNursesAssessment(j)("NAC_EWS").ToString()), "0") & " </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("OPN_RESPIRATION").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Respiration</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("OPN_RESPIRATION").ToString() & "/min </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("OPN_SBP").ToString()) = 0, "", "<tr><td style='background-color: #E7E4E4;'>Blood Pressure</td><td style=''>  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("OPN_SBP").ToString() & " / " & dtGetNursesAssessment.Rows(j)("OPN_DBP").ToString() & " mm Hg </b></td></tr>")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("OPN_WEIGHT").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Weight</td><td style=''>  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("OPN_WEIGHT").ToString() & " kg </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("OPN_HEIGHT").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Height</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("OPN_HEIGHT").ToString() & " cm </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("BMI").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>BMI</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("BMI").ToString() & " kg/m<sup>2</sup> </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("NAN_BSA").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>BSA</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("NAN_BSA").ToString() & " m<sup>2</sup> </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("HR").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>HR</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("HR").ToString() & "/min </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("HC").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Head Circum</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("HC").ToString() & " cm </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("OPN_BIRTHWEIGHT").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Birth Weight</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("OPN_BIRTHWEIGHT").ToString() & " kg </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("WC").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Waist Circum</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("WC").ToString() & " cm </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("HIP_CIRC").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Hip Circum</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("HIP_CIRC").ToString() & " cm </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("MIDARM_CIRC").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Mid-Arm Circum</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("MIDARM_CIRC").ToString() & " cm </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("HEADNECK_CIRC").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Head Neck Circum</td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("HEADNECK_CIRC").ToString() & " cm </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("SPO2").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>SpO<sub>2</sub></td><td style='' >  <b style='padding-left:0.5cm;'> " & dtGetNursesAssessment.Rows(j)("SPO2").ToString() & " % </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("CRT").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>CRT</td><td style='' >  <b style='padding-left:0.5cm;'>" & dtGetNursesAssessment.Rows(j)("CRT").ToString() & " sec </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("BLOOD_GLUCOSE").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>BG Level</td><td style='' >  <b style='padding-left:0.5cm;'>" & dtGetNursesAssessment.Rows(j)("BLOOD_GLUCOSE").ToString() & " mg/dl </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("PAINSCORE_VITAL").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>Pain Score</td><td style='' >  <b style='padding-left:0.5cm;'>" & Format(Val(dtGetNursesAssessment.Rows(j)("PAINSCORE_VITAL").ToString()), "0") & " </b></td></tr>", "")
+                    EMRStr = EMRStr & If(Val(dtGetNursesAssessment.Rows(j)("NAC_EWS").ToString()) <> 0, "<tr><td style='background-color: #E7E4E4;'>EWS</td><td style='' >  <b style='padding-left:0.5cm;'>" & Format(Val(dtGetNursesAssessment.Rows(j)("NAC_EWS").ToString()), "0") & " </b></td></tr>", "")
                     'VITAL INFORMAtion------------------------------------
                     If EMRStr <> String.Empty Then
                         EntryAssessment.AppendLine("<div class='W40 FLM10   '>")
@@ -437,23 +437,23 @@ Partial Public Class AjaxRequest
                     EMRStr = String.Empty
 
                     Dim EMRPSYCHOLOGICAL As String = String.Empty
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("CHANGE_BEHAVIOUR").ToString() = "Y", "Change in behaviour,", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("HYPERACTIVE").ToString() = "Y", " Hyperactive,", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("PSYCHO_NONE").ToString() = "Y", "No problem found,", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("WITHDRAWN").ToString() = "Y", " Withdrawn,", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("DEPRESSION").ToString() = "Y", " Depression,", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("SCHOOL_ANX").ToString() = "Y", " School Anxiety, ", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("NERVOUS").ToString() = "Y", " Nervousness,", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("ANX").ToString() = "Y", " Anxiety, ", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("UNCOOP").ToString() = "Y", " Uncooperative,", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("ANGRY").ToString() = "Y", " Angry, ", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("AGITATED").ToString() = "Y", " Agitated,", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("COMBATIVE").ToString() = "Y", " Combative,", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("AGGRESSIVE").ToString() = "Y", " Aggressive,", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("COMMUNICATE").ToString() = "Y", " Communicating Well,", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("CRYING").ToString() = "Y", " Crying, ", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("IRRITABLE").ToString() = "Y", " Irritable,", "")
-                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment(j)("OTHER").ToString() = "Y", (dtGetNursesAssessment(j)("OPC_PHY_OTHER").ToString() & ","), "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("CHANGE_BEHAVIOUR").ToString() = "Y", "Change in behaviour,", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("HYPERACTIVE").ToString() = "Y", " Hyperactive,", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("PSYCHO_NONE").ToString() = "Y", "No problem found,", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("WITHDRAWN").ToString() = "Y", " Withdrawn,", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("DEPRESSION").ToString() = "Y", " Depression,", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("SCHOOL_ANX").ToString() = "Y", " School Anxiety, ", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("NERVOUS").ToString() = "Y", " Nervousness,", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("ANX").ToString() = "Y", " Anxiety, ", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("UNCOOP").ToString() = "Y", " Uncooperative,", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("ANGRY").ToString() = "Y", " Angry, ", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("AGITATED").ToString() = "Y", " Agitated,", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("COMBATIVE").ToString() = "Y", " Combative,", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("AGGRESSIVE").ToString() = "Y", " Aggressive,", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("COMMUNICATE").ToString() = "Y", " Communicating Well,", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("CRYING").ToString() = "Y", " Crying, ", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("IRRITABLE").ToString() = "Y", " Irritable,", "")
+                    EMRPSYCHOLOGICAL = EMRPSYCHOLOGICAL & IIf(dtGetNursesAssessment.Rows(j)("OTHER").ToString() = "Y", (dtGetNursesAssessment.Rows(j)("OPC_PHY_OTHER").ToString() & ","), "")
                     'Psychological
                     If EMRPSYCHOLOGICAL <> String.Empty Then
                         EntryAssessment.AppendLine("<div class='W40 FLM10   '>")
@@ -468,28 +468,28 @@ Partial Public Class AjaxRequest
                     'Social
                     '-----------------------------------------------------------------------------------------------------------
                     Dim EMRSOCIAL As String = String.Empty
-                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment(j)("OPC_LIVING").ToString() <> "", "<tr><td>Living with</td><td>:<b>" & dtGetNursesAssessment(j)("OPC_LIVING") & "</b></td></tr>", "")
-                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment(j)("OPC_RELATION").ToString() <> "", "<tr><td>Relationship</td><td>:<b>" & dtGetNursesAssessment(j)("OPC_RELATION") & "</b></td></tr>", "")
-                    EMRSOCIAL = EMRSOCIAL & If(Val(dtGetNursesAssessment(j)("OPN_NO_PEOPLE").ToString()) <> 0, "<tr><td>No. of people living with</td><td>:<b>" & dtGetNursesAssessment(j)("OPN_NO_PEOPLE") & "</b></td></tr>", "")
-                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment(j)("OPC_FATHER").ToString() <> "", "<tr><td>Father's job</td><td>:<b>" & dtGetNursesAssessment(j)("OPC_FATHER") & "</b></td></tr>", "")
-                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment(j)("SMOKING").ToString() = "Y", "<tr><td>Smoking</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRSOCIAL = EMRSOCIAL & If(Val(dtGetNursesAssessment(j)("NO_SIG").ToString()) <> 0, "<tr><td>Number of Cigarette/Day</td><td>:<b>" & dtGetNursesAssessment(j)("NO_SIG") & "</b></td></tr>", "")
-                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment(j)("QUIT").ToString() = "Y", "<tr><td>Quit</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment(j)("QUIT").ToString() = "Y", "<tr><td>When</td><td>:<b>" & dtGetNursesAssessment(j)("QUIT_WHEN") & "</b></td></tr>", "")
-                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment(j)("ALCOHOL").ToString() = "Y", "<tr><td>Alcoholic</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRSOCIAL = EMRSOCIAL & If(Val(dtGetNursesAssessment(j)("NO_ALCOHOL").ToString()) <> 0, "<tr><td>Number of ml/Day</td><td>:<b>" & dtGetNursesAssessment(j)("NO_ALCOHOL") & "</b></td></tr>", "")
-                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment(j)("ALCOHOLQUIT").ToString() = "Y", "<tr><td>Stopped</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment(j)("ALCOHOLQUIT").ToString() = "Y", "<tr><td>When</td><td>:<b>" & dtGetNursesAssessment(j)("ALCOHOLQUIT_WHEN") & "</b></td></tr>", "")
-                    If Not IsDBNull((dtGetNursesAssessment(j)("JOB"))) Then
-                        If dtGetNursesAssessment(j)("JOB") = "Y" Then
+                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment.Rows(j)("OPC_LIVING").ToString() <> "", "<tr><td>Living with</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("OPC_LIVING") & "</b></td></tr>", "")
+                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment.Rows(j)("OPC_RELATION").ToString() <> "", "<tr><td>Relationship</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("OPC_RELATION") & "</b></td></tr>", "")
+                    EMRSOCIAL = EMRSOCIAL & If(Val(dtGetNursesAssessment.Rows(j)("OPN_NO_PEOPLE").ToString()) <> 0, "<tr><td>No. of people living with</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("OPN_NO_PEOPLE") & "</b></td></tr>", "")
+                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment.Rows(j)("OPC_FATHER").ToString() <> "", "<tr><td>Father's job</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("OPC_FATHER") & "</b></td></tr>", "")
+                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment.Rows(j)("SMOKING").ToString() = "Y", "<tr><td>Smoking</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRSOCIAL = EMRSOCIAL & If(Val(dtGetNursesAssessment.Rows(j)("NO_SIG").ToString()) <> 0, "<tr><td>Number of Cigarette/Day</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("NO_SIG") & "</b></td></tr>", "")
+                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment.Rows(j)("QUIT").ToString() = "Y", "<tr><td>Quit</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment.Rows(j)("QUIT").ToString() = "Y", "<tr><td>When</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("QUIT_WHEN") & "</b></td></tr>", "")
+                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment.Rows(j)("ALCOHOL").ToString() = "Y", "<tr><td>Alcoholic</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRSOCIAL = EMRSOCIAL & If(Val(dtGetNursesAssessment.Rows(j)("NO_ALCOHOL").ToString()) <> 0, "<tr><td>Number of ml/Day</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("NO_ALCOHOL") & "</b></td></tr>", "")
+                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment.Rows(j)("ALCOHOLQUIT").ToString() = "Y", "<tr><td>Stopped</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment.Rows(j)("ALCOHOLQUIT").ToString() = "Y", "<tr><td>When</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("ALCOHOLQUIT_WHEN") & "</b></td></tr>", "")
+                    If Not IsDBNull((dtGetNursesAssessment.Rows(j)("JOB"))) Then
+                        If dtGetNursesAssessment.Rows(j)("JOB") = "Y" Then
                             EMRSOCIAL = EMRSOCIAL + "<tr><td>Job</td><td>:<b>Employed</b></td></tr>"
                         Else
                             EMRSOCIAL = EMRSOCIAL + "<tr><td>Job</td><td>:<b>Unemployed</b></td></tr>"
                         End If
                     End If
 
-                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment(j)("EDUCATION").ToString() = "Y", "<tr><td>Education Needed</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment(j)("INSURANCE").ToString() = "Y", "<tr><td>Insurance</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment.Rows(j)("EDUCATION").ToString() = "Y", "<tr><td>Education Needed</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRSOCIAL = EMRSOCIAL & If(dtGetNursesAssessment.Rows(j)("INSURANCE").ToString() = "Y", "<tr><td>Insurance</td><td>:<b>Yes</b></td></tr>", "")
                     '------------------------------------End----------------------------------------------------------
 
                     If EMRSOCIAL <> String.Empty Then
@@ -506,62 +506,62 @@ Partial Public Class AjaxRequest
                     EMRSOCIAL = String.Empty
                     Dim EMRPainAssessment As String = String.Empty
                     'Patient expresses or exhibits presence of pain
-                    If dtGetNursesAssessment(j)("PAIN").ToString() = "Y" Then
+                    If dtGetNursesAssessment.Rows(j)("PAIN").ToString() = "Y" Then
                         EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'>Patient expresses or exhibits presence of pain &nbsp&nbsp:Yes</td></tr>"
-                    ElseIf dtGetNursesAssessment(j)("PAIN").ToString() = "N" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("PAIN").ToString() = "N" Then
                         EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'>Patient expresses or exhibits presence of pain &nbsp&nbsp:No</td></tr>"
                     Else
                         EMRPainAssessment = EMRPainAssessment & ""
                     End If
-                    If dtGetNursesAssessment(j)("PAIN_SCORE").ToString() <> "" Then
-                        EMRPainAssessment = EMRPainAssessment & "<tr><td>Pain Score:  " & dtGetNursesAssessment(j)("PAIN_SCORE").ToString() & "</td><td></td></tr>"
+                    If dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() <> "" Then
+                        EMRPainAssessment = EMRPainAssessment & "<tr><td>Pain Score:  " & dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() & "</td><td></td></tr>"
                         EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><div align='centre'><img id='imgpainlevels' src=" & IIf(ucapmade.PAINSCALE = "W", "../img/PainScore.jpg", "../img/UPainScore.jpg") & " style='max-width:98%;' /></div></td></tr>"
 
                         'Pain scale
                         If ucapmade.PAINSCALE = "W" Then
-                            If dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "0" Then
+                            If dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "0" Then
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:6%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "2" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "2" Then
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:21%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "4" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "4" Then
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:36%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "6" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "6" Then
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:51%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "8" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "8" Then
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:66%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "10" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "10" Then
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:80%' disabled /></td></tr>"
                             End If
                             'Face scale
                         Else
-                            If dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "0" Then '1 face
+                            If dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "0" Then '1 face
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:19%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "1" Then '2 face
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "1" Then '2 face
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:25%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "2" Then '3 face
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "2" Then '3 face
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:31%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "3" Then '4 face
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "3" Then '4 face
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:37%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "4" Then '5 face
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "4" Then '5 face
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:44%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "5" Then '6 face
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "5" Then '6 face
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:50%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "6" Then '7 face
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "6" Then '7 face
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:56%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "7" Then '8 face
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "7" Then '8 face
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:63%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "8" Then '9 face
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "8" Then '9 face
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:69%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "9" Then '10 face
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "9" Then '10 face
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:75%' disabled /></td></tr>"
-                            ElseIf dtGetNursesAssessment(j)("PAIN_SCORE").ToString() = "10" Then '11 face
+                            ElseIf dtGetNursesAssessment.Rows(j)("PAIN_SCORE").ToString() = "10" Then '11 face
                                 EMRPainAssessment = EMRPainAssessment & "<tr><td colspan='2'><input type='checkbox' checked='checked' style='margin-left:81%' disabled /></td></tr>"
                             End If
                         End If
                     End If
 
-                    If dtGetNursesAssessment(j)("RADIATION").ToString() = "Y" Then
-                        EMRPainAssessment = EMRPainAssessment & If(dtGetNursesAssessment(j)("RADIATION_REMARK").ToString() <> "", "<tr><td>Radiation</td><td>:" & dtGetNursesAssessment.Rows(j)("RADIATION_REMARK") & "</td></tr>", "<tr><td>Radiation</td><td>:Yes</td></tr>")
+                    If dtGetNursesAssessment.Rows(j)("RADIATION").ToString() = "Y" Then
+                        EMRPainAssessment = EMRPainAssessment & If(dtGetNursesAssessment.Rows(j)("RADIATION_REMARK").ToString() <> "", "<tr><td>Radiation</td><td>:" & dtGetNursesAssessment.Rows(j)("RADIATION_REMARK") & "</td></tr>", "<tr><td>Radiation</td><td>:Yes</td></tr>")
                     End If
                     Dim bPainCheck As Boolean = False
                     'Pain Assessment
@@ -597,7 +597,7 @@ Partial Public Class AjaxRequest
                         End If
 
                         EntryAssessment.AppendLine("<table style='width:100%;border:none;' cellspacing='0' cellpadding='5' class='TableData'>")
-                        If dtGetNursesAssessment(j)("RADIATION").ToString() <> "Y" Then
+                        If dtGetNursesAssessment.Rows(j)("RADIATION").ToString() <> "Y" Then
                             If Not bPainCheck Then
                                 EntryAssessment.AppendLine("<tr><td class='PrintSubTitle'>Pain Assessment</td></tr>")
                             End If
@@ -617,22 +617,22 @@ Partial Public Class AjaxRequest
                     EMRPainAssessment = String.Empty
                     Dim EMRNUTRITIONAL As String = String.Empty
 
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment(j)("NORMAL_DIET").ToString() = "Y", "<tr><td>Normal Diet</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment(j)("SPECIAL_DIET").ToString() = "Y", "<tr><td>Special diet/tube feeding, specify</td><td>:<b>" & IIf(dtGetNursesAssessment(j)("OPC_SPECIAL_DIET").ToString() <> "", dtGetNursesAssessment(j)("OPC_SPECIAL_DIET").ToString(), "Yes") & "</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment(j)("BMI_RANGE").ToString() = "Y", "<tr><td>BMI < 8 or > 30</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment(j)("BREAST_FEED").ToString() = "Y", "<tr><td>Breast Feeding</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment(j)("BREAST_FEED").ToString() = "Y", "<tr><td style='padding-left: 25px;' >Frequency</td><td>:<b>" & dtGetNursesAssessment(j)("BREAST_FREQ") & "</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment(j)("BREAST_DURATION")), "<tr><td style='padding-left: 25px;' >Duration</td><td>:<b>" & dtGetNursesAssessment(j)("BREAST_DURATION") & "</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment(j)("BREAST_SOLIDS").ToString() = "Y", "<tr><td>Solids</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment(j)("BOTTLE_FORMULA").ToString() = "Y", "<tr><td>Bottle Feeding</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment(j)("BOTTLE_TYPE")), "<tr><td  style='padding-left: 25px;'>Formula</td><td >:<b>" & dtGetNursesAssessment(j)("BOTTLE_TYPE") & "</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment(j)("BOTTLE_AMOUNT")), "<tr><td  style='padding-left: 25px;' >Amount</td><td>:<b>" & dtGetNursesAssessment(j)("BOTTLE_AMOUNT") & "</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment(j)("BOTTLE_FRQ")), "<tr><td  style='padding-left: 25px;'>Frequency</td><td>:<b>" & dtGetNursesAssessment(j)("BOTTLE_FRQ") & "</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment(j)("TUBE_FEED").ToString() = "Y", "<tr><td>Tube Feeding</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment(j)("TUBE_FORMULA")), "<tr><td  style='padding-left: 25px;'>Formula Type</td><td>:<b>" & dtGetNursesAssessment(j)("TUBE_FORMULA") & "</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment(j)("TUBE_AMOUNT")), "<tr><td  style='padding-left: 25px;'>Amount</td><td>:<b>" & dtGetNursesAssessment(j)("TUBE_AMOUNT") & "</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment(j)("TUVE_FREQ")), "<tr><td  style='padding-left: 25px;'>Frequency</td><td>:<b>" & dtGetNursesAssessment(j)("TUVE_FREQ") & "</b></td></tr>", "")
-                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment(j)("NAC_VEGNONVEG")), "<tr><td>Food Type</td><td>:<b>" & IIf(dtGetNursesAssessment(j)("NAC_VEGNONVEG") = "V", "Vegetarian", "Non-Vegetarian") & "</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment.Rows(j)("NORMAL_DIET").ToString() = "Y", "<tr><td>Normal Diet</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment.Rows(j)("SPECIAL_DIET").ToString() = "Y", "<tr><td>Special diet/tube feeding, specify</td><td>:<b>" & IIf(dtGetNursesAssessment.Rows(j)("OPC_SPECIAL_DIET").ToString() <> "", dtGetNursesAssessment.Rows(j)("OPC_SPECIAL_DIET").ToString(), "Yes") & "</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment.Rows(j)("BMI_RANGE").ToString() = "Y", "<tr><td>BMI < 8 or > 30</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment.Rows(j)("BREAST_FEED").ToString() = "Y", "<tr><td>Breast Feeding</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment.Rows(j)("BREAST_FEED").ToString() = "Y", "<tr><td style='padding-left: 25px;' >Frequency</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("BREAST_FREQ") & "</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("BREAST_DURATION")), "<tr><td style='padding-left: 25px;' >Duration</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("BREAST_DURATION") & "</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment.Rows(j)("BREAST_SOLIDS").ToString() = "Y", "<tr><td>Solids</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment.Rows(j)("BOTTLE_FORMULA").ToString() = "Y", "<tr><td>Bottle Feeding</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("BOTTLE_TYPE")), "<tr><td  style='padding-left: 25px;'>Formula</td><td >:<b>" & dtGetNursesAssessment.Rows(j)("BOTTLE_TYPE") & "</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("BOTTLE_AMOUNT")), "<tr><td  style='padding-left: 25px;' >Amount</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("BOTTLE_AMOUNT") & "</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("BOTTLE_FRQ")), "<tr><td  style='padding-left: 25px;'>Frequency</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("BOTTLE_FRQ") & "</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(dtGetNursesAssessment.Rows(j)("TUBE_FEED").ToString() = "Y", "<tr><td>Tube Feeding</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("TUBE_FORMULA")), "<tr><td  style='padding-left: 25px;'>Formula Type</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("TUBE_FORMULA") & "</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("TUBE_AMOUNT")), "<tr><td  style='padding-left: 25px;'>Amount</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("TUBE_AMOUNT") & "</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("TUVE_FREQ")), "<tr><td  style='padding-left: 25px;'>Frequency</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("TUVE_FREQ") & "</b></td></tr>", "")
+                    EMRNUTRITIONAL = EMRNUTRITIONAL & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("NAC_VEGNONVEG")), "<tr><td>Food Type</td><td>:<b>" & IIf(dtGetNursesAssessment.Rows(j)("NAC_VEGNONVEG") = "V", "Vegetarian", "Non-Vegetarian") & "</b></td></tr>", "")
 
                     If EMRNUTRITIONAL <> String.Empty Then
 
@@ -647,25 +647,25 @@ Partial Public Class AjaxRequest
                     EMRNUTRITIONAL = String.Empty
 
                     Dim EMRFUNCTIONAL As String = String.Empty
-                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment(j)("SELF_CARE").ToString() = "Y", "<tr><td>Self Caring</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment(j)("SUPERVISION").ToString() = "Y", "<tr><td>Needs Supervision/Totally Dependent in</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment(j)("FEEDING").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Feeding</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment(j)("TOILRTING").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Toileting</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment(j)("HYGIENE").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Hygiene</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment(j)("AMBUTATION").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Ambulation</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment(j)("MUSCULO").ToString() = "Y", "<tr><td>Musculoskeletal</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment(j)("DEFORMITIES").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Deformities</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment(j)("AMPUTEE").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Amputee</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment(j)("CONTRACTA").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Contractures</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment(j)("BEDRIDDEN").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Bedridden</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment.Rows(j)("SELF_CARE").ToString() = "Y", "<tr><td>Self Caring</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment.Rows(j)("SUPERVISION").ToString() = "Y", "<tr><td>Needs Supervision/Totally Dependent in</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment.Rows(j)("FEEDING").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Feeding</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment.Rows(j)("TOILRTING").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Toileting</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment.Rows(j)("HYGIENE").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Hygiene</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment.Rows(j)("AMBUTATION").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Ambulation</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment.Rows(j)("MUSCULO").ToString() = "Y", "<tr><td>Musculoskeletal</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment.Rows(j)("DEFORMITIES").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Deformities</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment.Rows(j)("AMPUTEE").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Amputee</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment.Rows(j)("CONTRACTA").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Contractures</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRFUNCTIONAL = EMRFUNCTIONAL & If(dtGetNursesAssessment.Rows(j)("BEDRIDDEN").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Bedridden</td><td>:<b>Yes</b></td></tr>", "")
                     Dim EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN As String = String.Empty
                     Dim EMRFUNCTIONALASSESMENTASSIST_EQUIP As String = ""
                     If EMRFUNCTIONAL <> String.Empty Then
-                        EMRFUNCTIONALASSESMENTASSIST_EQUIP = EMRFUNCTIONALASSESMENTASSIST_EQUIP & If(dtGetNursesAssessment(j)("ASSIST_NONE").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>None</td><td><b></b></td></tr>", "")
-                        EMRFUNCTIONALASSESMENTASSIST_EQUIP = EMRFUNCTIONALASSESMENTASSIST_EQUIP & If(dtGetNursesAssessment(j)("ASSIST_USE").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Uses any Assistive device</td><td>:<b>Yes</b></td></tr>", "")
+                        EMRFUNCTIONALASSESMENTASSIST_EQUIP = EMRFUNCTIONALASSESMENTASSIST_EQUIP & If(dtGetNursesAssessment.Rows(j)("ASSIST_NONE").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>None</td><td><b></b></td></tr>", "")
+                        EMRFUNCTIONALASSESMENTASSIST_EQUIP = EMRFUNCTIONALASSESMENTASSIST_EQUIP & If(dtGetNursesAssessment.Rows(j)("ASSIST_USE").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Uses any Assistive device</td><td>:<b>Yes</b></td></tr>", "")
 
-                        EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP & EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment(j)("NUTRI_SCREEN").ToString() = "Y", "<tr><td style='width:20%'>Changes in Nutritonal Status</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:<b>Yes</b>" & If(dtGetNursesAssessment(j)("NUTRI_SPECIFY").ToString() <> "", "," & dtGetNursesAssessment(j)("NUTRI_SPECIFY").ToString(), ""), "") & "</td></tr>"
-                        EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment(j)("FUNCT_SCREEN").ToString() = "Y", "<tr><td style='width:20%'>Changes in Functional Status</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:<b>Yes</b>" & If(dtGetNursesAssessment(j)("FUNCT_SPECIFY").ToString() <> "", "," & dtGetNursesAssessment(j)("FUNCT_SPECIFY").ToString(), ""), "") & "</td></tr>"
+                        EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP & EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment.Rows(j)("NUTRI_SCREEN").ToString() = "Y", "<tr><td style='width:20%'>Changes in Nutritonal Status</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:<b>Yes</b>" & If(dtGetNursesAssessment.Rows(j)("NUTRI_SPECIFY").ToString() <> "", "," & dtGetNursesAssessment.Rows(j)("NUTRI_SPECIFY").ToString(), ""), "") & "</td></tr>"
+                        EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment.Rows(j)("FUNCT_SCREEN").ToString() = "Y", "<tr><td style='width:20%'>Changes in Functional Status</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:<b>Yes</b>" & If(dtGetNursesAssessment.Rows(j)("FUNCT_SPECIFY").ToString() <> "", "," & dtGetNursesAssessment.Rows(j)("FUNCT_SPECIFY").ToString(), ""), "") & "</td></tr>"
 
                         If EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN <> String.Empty Then
                             EntryAssessment.AppendLine("<div class='W40 FLM10  '>")
@@ -691,8 +691,8 @@ Partial Public Class AjaxRequest
                         EntryAssessment.AppendLine("</div>")
                         iDatapresent = 1
                     Else
-                        EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment(j)("ASSIST_NONE").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>None</td><td><b></b></td></tr>", "")
-                        EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment(j)("ASSIST_USE").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Uses any Assistive Device</td><td>:<b>Yes</b></td></tr>", "")
+                        EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment.Rows(j)("ASSIST_NONE").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>None</td><td><b></b></td></tr>", "")
+                        EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment.Rows(j)("ASSIST_USE").ToString() = "Y", "<tr><td  style='padding-left: 25px;'>Uses any Assistive Device</td><td>:<b>Yes</b></td></tr>", "")
 
                         If EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN <> String.Empty Then
                             EntryAssessment.AppendLine("<div class='W40 FLM10  '>")
@@ -702,8 +702,8 @@ Partial Public Class AjaxRequest
                             EntryAssessment.AppendLine("<tr><td><table>" & EMRFUNCTIONAL & EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & "</table></td></tr>")
                             EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = String.Empty
 
-                            EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment(j)("NUTRI_SCREEN").ToString() = "Y", "<tr><td  >Changes in Nutritonal Status</td><td>:<b>Yes</b>" & If(dtGetNursesAssessment(j)("NUTRI_SPECIFY").ToString() <> "", "," & dtGetNursesAssessment(j)("NUTRI_SPECIFY").ToString(), "") & "</td></tr>", "")
-                            EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment(j)("FUNCT_SCREEN").ToString() = "Y", "<tr><td  >Changes in Functional Status</td><td>:<b>Yes</b>" & If(dtGetNursesAssessment(j)("FUNCT_SPECIFY").ToString() <> "", "," & dtGetNursesAssessment(j)("FUNCT_SPECIFY").ToString(), "") & "</td></tr>", "")
+                            EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment.Rows(j)("NUTRI_SCREEN").ToString() = "Y", "<tr><td  >Changes in Nutritonal Status</td><td>:<b>Yes</b>" & If(dtGetNursesAssessment.Rows(j)("NUTRI_SPECIFY").ToString() <> "", "," & dtGetNursesAssessment.Rows(j)("NUTRI_SPECIFY").ToString(), "") & "</td></tr>", "")
+                            EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment.Rows(j)("FUNCT_SCREEN").ToString() = "Y", "<tr><td  >Changes in Functional Status</td><td>:<b>Yes</b>" & If(dtGetNursesAssessment.Rows(j)("FUNCT_SPECIFY").ToString() <> "", "," & dtGetNursesAssessment.Rows(j)("FUNCT_SPECIFY").ToString(), "") & "</td></tr>", "")
                             If EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN <> String.Empty Then
 
                                 EntryAssessment.AppendLine("<tr><td><table>" & EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & "</table></td  ></tr>")
@@ -713,8 +713,8 @@ Partial Public Class AjaxRequest
                             EntryAssessment.AppendLine("</table>")
                             EntryAssessment.AppendLine("</div>")
                         Else
-                            EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment(j)("NUTRI_SCREEN").ToString() = "Y", "<tr><td  >Changes in Nutritonal Status</td><td>:<b>Yes</b>" & If(dtGetNursesAssessment(j)("NUTRI_SPECIFY").ToString() <> "", "," & dtGetNursesAssessment(j)("NUTRI_SPECIFY").ToString(), "") & "</td></tr>", "")
-                            EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment(j)("FUNCT_SCREEN").ToString() = "Y", "<tr><td  >Changes in Functional Status</td><td>:<b>Yes</b>" & If(dtGetNursesAssessment(j)("FUNCT_SPECIFY").ToString() <> "", "," & dtGetNursesAssessment(j)("FUNCT_SPECIFY").ToString(), "") & "</td></tr>", "")
+                            EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment.Rows(j)("NUTRI_SCREEN").ToString() = "Y", "<tr><td  >Changes in Nutritonal Status</td><td>:<b>Yes</b>" & If(dtGetNursesAssessment.Rows(j)("NUTRI_SPECIFY").ToString() <> "", "," & dtGetNursesAssessment.Rows(j)("NUTRI_SPECIFY").ToString(), "") & "</td></tr>", "")
+                            EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN = EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN & If(dtGetNursesAssessment.Rows(j)("FUNCT_SCREEN").ToString() = "Y", "<tr><td  >Changes in Functional Status</td><td>:<b>Yes</b>" & If(dtGetNursesAssessment.Rows(j)("FUNCT_SPECIFY").ToString() <> "", "," & dtGetNursesAssessment.Rows(j)("FUNCT_SPECIFY").ToString(), "") & "</td></tr>", "")
                             If EMRFUNCTIONALASSESMENTASSIST_EQUIP_SCREEN <> String.Empty Then
                                 EntryAssessment.AppendLine("<div class='W40 FLM10  '>")
                                 EntryAssessment.AppendLine("<table style='width:100%;border:none;' cellspacing='0' cellpadding='5' class='TableData'>")
@@ -750,24 +750,24 @@ Partial Public Class AjaxRequest
 
                     Dim Emrpastmedication As String = String.Empty
                     Dim EMRMedicationPrescriptionStr As String = String.Empty
-                    EMRMedicationPrescriptionStr = EMRMedicationPrescriptionStr & If(dtGetNursesAssessment(j)("MEDICATION").ToString() <> "", "<tr><td style='white-space: pre-wrap;word-wrap: break-word;' >" & dtGetNursesAssessment(j)("MEDICATION").ToString() & "</td></tr>", "")
-                    Emrpastmedication = Emrpastmedication & If(dtGetNursesAssessment(j)("NAC_PASTMEDICATION").ToString() <> "", "<tr><td style='white-space: pre-wrap;word-wrap: break-word;' >" & dtGetNursesAssessment(j)("NAC_PASTMEDICATION").ToString() & "</td></tr>", "")
+                    EMRMedicationPrescriptionStr = EMRMedicationPrescriptionStr & If(dtGetNursesAssessment.Rows(j)("MEDICATION").ToString() <> "", "<tr><td style='white-space: pre-wrap;word-wrap: break-word;' >" & dtGetNursesAssessment.Rows(j)("MEDICATION").ToString() & "</td></tr>", "")
+                    Emrpastmedication = Emrpastmedication & If(dtGetNursesAssessment.Rows(j)("NAC_PASTMEDICATION").ToString() <> "", "<tr><td style='white-space: pre-wrap;word-wrap: break-word;' >" & dtGetNursesAssessment.Rows(j)("NAC_PASTMEDICATION").ToString() & "</td></tr>", "")
 
-                    If dtGetNursesAssessment(j)("IMMUN_UPTODATE").ToString() = "Y" Then
+                    If dtGetNursesAssessment.Rows(j)("IMMUN_UPTODATE").ToString() = "Y" Then
                         EMRMedicationPrescriptionStr = EMRMedicationPrescriptionStr & "<tr><td  >Immunization Upto Date:<b> Yes</b> </td></tr>"
-                    ElseIf dtGetNursesAssessment(j)("IMMUN_UPTODATE").ToString() = "N" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("IMMUN_UPTODATE").ToString() = "N" Then
                         EMRMedicationPrescriptionStr = EMRMedicationPrescriptionStr & "<tr><td  >Immunization Upto Date: <b>No</b> </td></tr>"
-                    ElseIf dtGetNursesAssessment(j)("IMMUN_UPTODATE").ToString() = "U" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("IMMUN_UPTODATE").ToString() = "U" Then
                         EMRMedicationPrescriptionStr = EMRMedicationPrescriptionStr & "<tr><td  >Immunization Upto Date: <b>Unknown</b> </td></tr>"
                     End If
 
-                    If dtGetNursesAssessment(j)("TETANUS").ToString() = "Y" Then
-                        EMRMedicationPrescriptionStr = EMRMedicationPrescriptionStr & "<tr><td  >Last Tetanus: <b>Yes</b></td></tr><tr><td  >Tetanus Date :<b>" & CDate(dtGetNursesAssessment(j)("TETANUS_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "</b></td></tr>"
-                    ElseIf dtGetNursesAssessment(j)("TETANUS").ToString() = "N" Then
+                    If dtGetNursesAssessment.Rows(j)("TETANUS").ToString() = "Y" Then
+                        EMRMedicationPrescriptionStr = EMRMedicationPrescriptionStr & "<tr><td  >Last Tetanus: <b>Yes</b></td></tr><tr><td  >Tetanus Date :<b>" & CDate(dtGetNursesAssessment.Rows(j)("TETANUS_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "</b></td></tr>"
+                    ElseIf dtGetNursesAssessment.Rows(j)("TETANUS").ToString() = "N" Then
                         EMRMedicationPrescriptionStr = EMRMedicationPrescriptionStr & "<tr><td  >Last Tetanus:<b>Unknown</b> </td></tr>"
                     End If
 
-                    EMRMedicationPrescriptionStr = EMRMedicationPrescriptionStr & If(dtGetNursesAssessment(j)("VIAGRA").ToString() = "Y", "<tr><td>Viagra use:<b>Yes</b></td><td></td></tr>", "")
+                    EMRMedicationPrescriptionStr = EMRMedicationPrescriptionStr & If(dtGetNursesAssessment.Rows(j)("VIAGRA").ToString() = "Y", "<tr><td>Viagra use:<b>Yes</b></td><td></td></tr>", "")
                     If EMRMedicationPrescriptionStr <> String.Empty Or Emrpastmedication <> String.Empty Then
                         EntryAssessment.AppendLine("<div class='W40 FLM10  '>")
                         EntryAssessment.AppendLine("<table style='width:100%;border:none;' cellspacing='0' cellpadding='5' class='TableData'>")
@@ -828,39 +828,39 @@ Partial Public Class AjaxRequest
                     End If
                     Dim EMRGROWTH_DEVELOPMENT As String = String.Empty
 
-                    If dtGetNursesAssessment(j)("SOCIAL_SMILE").ToString() = "2" Then
+                    If dtGetNursesAssessment.Rows(j)("SOCIAL_SMILE").ToString() = "2" Then
                         EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & "<tr><td>Social smile (4-8 weeks)</td><td>:Met</td></tr>"
-                    ElseIf dtGetNursesAssessment(j)("SOCIAL_SMILE").ToString() = "3" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("SOCIAL_SMILE").ToString() = "3" Then
                         EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & "<tr><td>Social smile (4-8 weeks)</td><td>:Not Met</td></tr>"
                     End If
-                    If dtGetNursesAssessment(j)("TEETH").ToString() = "2" Then
+                    If dtGetNursesAssessment.Rows(j)("TEETH").ToString() = "2" Then
                         EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & "<tr><td>Teething start (4-7 months)</td><td>:Met</td></tr>"
-                    ElseIf dtGetNursesAssessment(j)("TEETH").ToString() = "3" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("TEETH").ToString() = "3" Then
                         EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & "<tr><td>Teething start (4-7 months)</td><td>:Not Met</td></tr>"
                     End If
-                    If dtGetNursesAssessment(j)("SAT").ToString() = "2" Then
+                    If dtGetNursesAssessment.Rows(j)("SAT").ToString() = "2" Then
                         EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & "<tr><td>Sat alone unsupported (7-10months)</td><td>:Met</td></tr>"
-                    ElseIf dtGetNursesAssessment(j)("SAT").ToString() = "3" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("SAT").ToString() = "3" Then
                         EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & "<tr><td>Sat alone unsupported (7-10months)</td><td>:Not Met</td></tr>"
                     End If
-                    If dtGetNursesAssessment(j)("WALK").ToString() = "2" Then
+                    If dtGetNursesAssessment.Rows(j)("WALK").ToString() = "2" Then
                         EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & "<tr><td>Walked alone (12-18 months)</td><td>:Met</td></tr>"
-                    ElseIf dtGetNursesAssessment(j)("WALK").ToString() = "3" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("WALK").ToString() = "3" Then
                         EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & "<tr><td>Walked alone (12-18 months)</td><td>:Not Met</td></tr>"
                     End If
-                    If dtGetNursesAssessment(j)("WORDS").ToString() = "2" Then
+                    If dtGetNursesAssessment.Rows(j)("WORDS").ToString() = "2" Then
                         EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & "<tr><td>Used words (12-18 months)</td><td>:Met</td></tr>"
-                    ElseIf dtGetNursesAssessment(j)("WORDS").ToString() = "3" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("WORDS").ToString() = "3" Then
                         EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & "<tr><td>Used words (12-18 months)</td><td>:Not Met</td></tr>"
                     End If
-                    If dtGetNursesAssessment(j)("SENTENCE").ToString() = "2" Then
+                    If dtGetNursesAssessment.Rows(j)("SENTENCE").ToString() = "2" Then
                         EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & "<tr><td>Used sentences (18-24 months)</td><td>:Met</td></tr>"
-                    ElseIf dtGetNursesAssessment(j)("SENTENCE").ToString() = "3" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("SENTENCE").ToString() = "3" Then
                         EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & "<tr><td>Used sentences (18-24 months)</td><td>:Not Met</td></tr>"
                     End If
-                    If dtGetNursesAssessment(j)("TOILET").ToString() = "2" Then
+                    If dtGetNursesAssessment.Rows(j)("TOILET").ToString() = "2" Then
                         EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & "<tr><td>Toilet training ( 18-24 months)</td><td>:Met</td></tr>"
-                    ElseIf dtGetNursesAssessment(j)("TOILET").ToString() = "3" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("TOILET").ToString() = "3" Then
                         EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & "<tr><td>Toilet training ( 18-24 months)</td><td>:Not Met</td></tr>"
                     End If
                     If EMRGROWTH_DEVELOPMENT <> String.Empty Then
@@ -874,7 +874,7 @@ Partial Public Class AjaxRequest
                     End If
                     EMRGROWTH_DEVELOPMENT = String.Empty
                     '--------------------Visit With in 42/75 Hours---------------
-                    EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & If(dtGetNursesAssessment(j)("NAC_VisitWithIn42TO75").ToString() = "Y", "<tr><td>Visit Within 42/75 Hours</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRGROWTH_DEVELOPMENT = EMRGROWTH_DEVELOPMENT & If(dtGetNursesAssessment.Rows(j)("NAC_VisitWithIn42TO75").ToString() = "Y", "<tr><td>Visit Within 42/75 Hours</td><td>:<b>Yes</b></td></tr>", "")
                     If EMRGROWTH_DEVELOPMENT <> String.Empty Then
                         EntryAssessment.AppendLine("<div class='W40 FLM10  '>")
                         EntryAssessment.AppendLine("<table style='width:100%;border:none;' cellspacing='0' cellpadding='5' class='TableData'>")
@@ -892,62 +892,62 @@ Partial Public Class AjaxRequest
                     Dim TriageDate As Object
                     Dim DateTriage As String
 
-                    TriageDate = dtGetNursesAssessment(j)("TRIAGE_DATE")
-                    DateTriage = dtGetNursesAssessment(j)("TRIAGE").ToString()
+                    TriageDate = dtGetNursesAssessment.Rows(j)("TRIAGE_DATE")
+                    DateTriage = dtGetNursesAssessment.Rows(j)("TRIAGE").ToString()
 
-                    EMRTriageStr = EMRTriageStr & If(Not IsDBNull(dtGetNursesAssessment(j)("TRIAGE_DATE")), "<tr><td>Triage Date</td><td>:<b>" & CDate(dtGetNursesAssessment(j)("TRIAGE_DATE")).ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture) & "</b></td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("TRIAGE_DATE")), "<tr><td>Triage Date</td><td>:<b>" & CDate(dtGetNursesAssessment.Rows(j)("TRIAGE_DATE")).ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture) & "</b></td></tr>", "")
 
                     Dim objSetBL As New CASettingsBLL
                     Dim dtTriage As New DataTable
                     dtTriage = objSetBL.LoadTriageMaster("")
                     If dtTriage.Rows.Count > 0 Then
                         For Each dRow As DataRow In dtTriage.Rows
-                            If dRow("TriageDefault") = dtGetNursesAssessment(j)("TRIAGE").ToString() Then
+                            If dRow("TriageDefault") = dtGetNursesAssessment.Rows(j)("TRIAGE").ToString() Then
                                 TriageCategory = dRow("TriageName")
                             End If
                         Next
                     Else
-                        If dtGetNursesAssessment(j)("TRIAGE").ToString() = "E" Then
+                        If dtGetNursesAssessment.Rows(j)("TRIAGE").ToString() = "E" Then
                             TriageCategory = "Expectant"
-                        ElseIf dtGetNursesAssessment(j)("TRIAGE").ToString() = "U" Then
+                        ElseIf dtGetNursesAssessment.Rows(j)("TRIAGE").ToString() = "U" Then
                             TriageCategory = "Urgent"
-                        ElseIf dtGetNursesAssessment(j)("TRIAGE").ToString() = "L" Then
+                        ElseIf dtGetNursesAssessment.Rows(j)("TRIAGE").ToString() = "L" Then
                             TriageCategory = "Less-urgent"
-                        ElseIf dtGetNursesAssessment(j)("TRIAGE").ToString() = "N" Then
+                        ElseIf dtGetNursesAssessment.Rows(j)("TRIAGE").ToString() = "N" Then
                             TriageCategory = "Non-urgent"
-                        ElseIf dtGetNursesAssessment(j)("TRIAGE").ToString() = "I" Then
+                        ElseIf dtGetNursesAssessment.Rows(j)("TRIAGE").ToString() = "I" Then
                             TriageCategory = "Immediate"
-                        ElseIf dtGetNursesAssessment(j)("TRIAGE").ToString() = "O" Then
+                        ElseIf dtGetNursesAssessment.Rows(j)("TRIAGE").ToString() = "O" Then
                             TriageCategory = "Observation"
-                        ElseIf dtGetNursesAssessment(j)("TRIAGE").ToString() = "W" Then
+                        ElseIf dtGetNursesAssessment.Rows(j)("TRIAGE").ToString() = "W" Then
                             TriageCategory = "Wait"
-                        ElseIf dtGetNursesAssessment(j)("TRIAGE").ToString() = "D" Then
+                        ElseIf dtGetNursesAssessment.Rows(j)("TRIAGE").ToString() = "D" Then
                             TriageCategory = "Dismiss"
-                        ElseIf dtGetNursesAssessment(j)("TRIAGE").ToString() = "R" Then
+                        ElseIf dtGetNursesAssessment.Rows(j)("TRIAGE").ToString() = "R" Then
                             TriageCategory = "Resistant"
                         End If
                     End If
 
                     If TriageCategory <> "" Then
-                        EMRTriageStr = EMRTriageStr & If(Not IsDBNull(dtGetNursesAssessment(j)("TRIAGE")), "<tr><td>Triage Category</td><td>:<b>" & TriageCategory & "</b></td></tr>", "")
+                        EMRTriageStr = EMRTriageStr & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("TRIAGE")), "<tr><td>Triage Category</td><td>:<b>" & TriageCategory & "</b></td></tr>", "")
                     End If
 
                     RESPIRATION = String.Empty
-                    If dtGetNursesAssessment(j)("RESP_TYPE").ToString() = "N" Then
+                    If dtGetNursesAssessment.Rows(j)("RESP_TYPE").ToString() = "N" Then
                         RESPIRATION = "Normal"
-                    ElseIf dtGetNursesAssessment(j)("RESP_TYPE").ToString() = "S" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("RESP_TYPE").ToString() = "S" Then
                         RESPIRATION = "Stridor"
-                    ElseIf dtGetNursesAssessment(j)("RESP_TYPE").ToString() = "L" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("RESP_TYPE").ToString() = "L" Then
                         RESPIRATION = "Laboured"
-                    ElseIf dtGetNursesAssessment(j)("RESP_TYPE").ToString() = "D" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("RESP_TYPE").ToString() = "D" Then
                         RESPIRATION = "Dyspnoea"
-                    ElseIf dtGetNursesAssessment(j)("RESP_TYPE").ToString() = "O" Then
-                        RESPIRATION = dtGetNursesAssessment(j)("RESP_REMARKS").ToString()
+                    ElseIf dtGetNursesAssessment.Rows(j)("RESP_TYPE").ToString() = "O" Then
+                        RESPIRATION = dtGetNursesAssessment.Rows(j)("RESP_REMARKS").ToString()
                     End If
                     If RESPIRATION <> String.Empty Then
                         EMRTriageStr = EMRTriageStr & "<tr><td>Respiration</td><td>:<b>" & RESPIRATION & "</b></td></tr>"
                     End If
-                    EMRTriageStr = EMRTriageStr & If(Val(dtGetNursesAssessment(j)("RESP_PEFR").ToString()) <> 0, "<tr><td>PEFR</td><td>:<b>" & dtGetNursesAssessment(j)("RESP_PEFR") & "</b> L/min</td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(Val(dtGetNursesAssessment.Rows(j)("RESP_PEFR").ToString()) <> 0, "<tr><td>PEFR</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("RESP_PEFR") & "</b> L/min</td></tr>", "")
 
                     If EMRTriageStr <> "" Then
                         EMRERStr = EMRERStr & "<div class='W40 FLM10  '>"
@@ -960,9 +960,9 @@ Partial Public Class AjaxRequest
                     End If
 
                     EMRTriageStr = ""
-                    EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("BREATH_NORMAL").ToString() = "Y", "<tr><td>Normal</td><td>:Yes</td></tr>", "")
-                    EMRTriageStr = EMRTriageStr & If(Not IsDBNull(dtGetNursesAssessment(j)("BREATH_RIGHT")), "<tr><td>Right</td><td>:<b>" & dtGetNursesAssessment(j)("BREATH_RIGHT") & "</b></td></tr>", "")
-                    EMRTriageStr = EMRTriageStr & If(Not IsDBNull(dtGetNursesAssessment(j)("BREATH_LEFT")), "<tr><td>Left</td><td>:<b>" & dtGetNursesAssessment(j)("BREATH_LEFT") & "</b></td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("BREATH_NORMAL").ToString() = "Y", "<tr><td>Normal</td><td>:Yes</td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("BREATH_RIGHT")), "<tr><td>Right</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("BREATH_RIGHT") & "</b></td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("BREATH_LEFT")), "<tr><td>Left</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("BREATH_LEFT") & "</b></td></tr>", "")
                     If EMRTriageStr <> "" Then
                         EMRERStr = EMRERStr & "<div class='W40 FLM10  '>"
                         EMRERStr = EMRERStr & "<table style='width:100%;border:none;' cellspacing='0' cellpadding='5' class='TableData'>"
@@ -974,9 +974,9 @@ Partial Public Class AjaxRequest
                     End If
 
                     EMRTriageStr = ""
-                    EMRTriageStr = EMRTriageStr & If(Not IsDBNull(dtGetNursesAssessment(j)("LMP_DATE")), "<tr><td>Date</td><td>:<b>" & CDate(dtGetNursesAssessment(j)("LMP_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "</b></td></tr>", "")
-                    EMRTriageStr = EMRTriageStr & If(Val(dtGetNursesAssessment(j)("LMP_WEEKS").ToString()) <> 0, "<tr><td>Pregnant (Wks)</td><td>:<b>" & dtGetNursesAssessment(j)("LMP_WEEKS") & "</b></td></tr>", "")
-                    EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("LMP_OTHER").ToString() = "Y", "<tr><td>Other</td><td>:<b>" & dtGetNursesAssessment(j)("LMP_REMARKS") & "</b></td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("LMP_DATE")), "<tr><td>Date</td><td>:<b>" & CDate(dtGetNursesAssessment.Rows(j)("LMP_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "</b></td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(Val(dtGetNursesAssessment.Rows(j)("LMP_WEEKS").ToString()) <> 0, "<tr><td>Pregnant (Wks)</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("LMP_WEEKS") & "</b></td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("LMP_OTHER").ToString() = "Y", "<tr><td>Other</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("LMP_REMARKS") & "</b></td></tr>", "")
                     If EMRTriageStr <> "" Then
                         EMRERStr = EMRERStr & "<div class='W40 FLM10  '>"
                         EMRERStr = EMRERStr & "<table style='width:100%;border:none;' cellspacing='0' cellpadding='5' class='TableData'>"
@@ -988,10 +988,10 @@ Partial Public Class AjaxRequest
                     End If
 
                     EMRTriageStr = ""
-                    EMRTriageStr = EMRTriageStr & If(Val(dtGetNursesAssessment(j)("BG_CODE").ToString()) <> 0, "<tr><td>BG Meter</td><td style='width:70%;word-wrap: break-word;'>:<b>" & dtGetNursesAssessment(j)("BG_DESC").ToString() & "</b></td></tr>", "")
-                    EMRTriageStr = EMRTriageStr & If(Val(dtGetNursesAssessment(j)("INJ_CODE").ToString()) <> 0, "<tr><td>Inj Device</td><td style='width:70%;word-wrap: break-word;'>:<b>" & dtGetNursesAssessment(j)("INJ_DESC").ToString() & "</b></td></tr>", "")
-                    EMRTriageStr = EMRTriageStr & If(Val(dtGetNursesAssessment(j)("NEE_CODE").ToString()) <> 0, "<tr><td>Needle</td><td style='width:70%;word-wrap: break-word;'>:<b>" & dtGetNursesAssessment(j)("NEE_DESC").ToString() & "</b></td></tr>", "")
-                    EMRTriageStr = EMRTriageStr & If(Val(dtGetNursesAssessment(j)("IN_CODE").ToString()) <> 0, "<tr><td>Infiltrate</td><td style='width:70%;word-wrap: break-word;'>:<b>" & dtGetNursesAssessment(j)("IN_DESC").ToString() & "</b></td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(Val(dtGetNursesAssessment.Rows(j)("BG_CODE").ToString()) <> 0, "<tr><td>BG Meter</td><td style='width:70%;word-wrap: break-word;'>:<b>" & dtGetNursesAssessment.Rows(j)("BG_DESC").ToString() & "</b></td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(Val(dtGetNursesAssessment.Rows(j)("INJ_CODE").ToString()) <> 0, "<tr><td>Inj Device</td><td style='width:70%;word-wrap: break-word;'>:<b>" & dtGetNursesAssessment.Rows(j)("INJ_DESC").ToString() & "</b></td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(Val(dtGetNursesAssessment.Rows(j)("NEE_CODE").ToString()) <> 0, "<tr><td>Needle</td><td style='width:70%;word-wrap: break-word;'>:<b>" & dtGetNursesAssessment.Rows(j)("NEE_DESC").ToString() & "</b></td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(Val(dtGetNursesAssessment.Rows(j)("IN_CODE").ToString()) <> 0, "<tr><td>Infiltrate</td><td style='width:70%;word-wrap: break-word;'>:<b>" & dtGetNursesAssessment.Rows(j)("IN_DESC").ToString() & "</b></td></tr>", "")
                     If EMRTriageStr <> "" Then
                         EMRERStr = EMRERStr & "<div class='W40 FLM10  '>"
                         EMRERStr = EMRERStr & "<table style='width:100%;border:none;' cellspacing='0' cellpadding='5' class='TableData'>"
@@ -1004,17 +1004,17 @@ Partial Public Class AjaxRequest
 
                     Dim Neuro As String
                     EMRTriageStr = ""
-                    EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("NEURO_ALERT").ToString() = "Y", "<tr><td>Alert</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("NEURO_PAIN").ToString() = "Y", "<tr><td>Responds to pain</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("NEURO_VOICE").ToString() = "Y", "<tr><td>Responds to voice</td><td>:<b>Yes</b></td></tr>", "")
-                    EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("NEURO_UNRESPONSE").ToString() = "Y", "<tr><td>Unresponsive</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("NEURO_ALERT").ToString() = "Y", "<tr><td>Alert</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("NEURO_PAIN").ToString() = "Y", "<tr><td>Responds to pain</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("NEURO_VOICE").ToString() = "Y", "<tr><td>Responds to voice</td><td>:<b>Yes</b></td></tr>", "")
+                    EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("NEURO_UNRESPONSE").ToString() = "Y", "<tr><td>Unresponsive</td><td>:<b>Yes</b></td></tr>", "")
 
                     Neuro = ""
-                    Neuro = Neuro & If(dtGetNursesAssessment(j)("CHANGE_VISION").ToString() = "Y", "<tr><td>Vision</td><td>:<b>Yes</b></td></tr>", "")
-                    Neuro = Neuro & If(dtGetNursesAssessment(j)("CHANGE_HEARING").ToString() = "Y", "<tr><td>Hearing</td><td>:<b>Yes</b></td></tr>", "")
-                    Neuro = Neuro & If(dtGetNursesAssessment(j)("CHANGE_SPEAKING").ToString() = "Y", "<tr><td>Speaking</td><td>:<b>Yes</b></td></tr>", "")
-                    Neuro = Neuro & If(dtGetNursesAssessment(j)("CHANGE_AMBULATION").ToString() = "Y", "<tr><td>Ambulation</td><td>:<b>Yes</b></td></tr>", "")
-                    Neuro = Neuro & If(dtGetNursesAssessment(j)("CHANGE_OTHER").ToString() = "Y", "<tr><td>Other</td><td>:<b>" & dtGetNursesAssessment(j)("CHANGE_REMARKS") & "</b></td></tr>", "")
+                    Neuro = Neuro & If(dtGetNursesAssessment.Rows(j)("CHANGE_VISION").ToString() = "Y", "<tr><td>Vision</td><td>:<b>Yes</b></td></tr>", "")
+                    Neuro = Neuro & If(dtGetNursesAssessment.Rows(j)("CHANGE_HEARING").ToString() = "Y", "<tr><td>Hearing</td><td>:<b>Yes</b></td></tr>", "")
+                    Neuro = Neuro & If(dtGetNursesAssessment.Rows(j)("CHANGE_SPEAKING").ToString() = "Y", "<tr><td>Speaking</td><td>:<b>Yes</b></td></tr>", "")
+                    Neuro = Neuro & If(dtGetNursesAssessment.Rows(j)("CHANGE_AMBULATION").ToString() = "Y", "<tr><td>Ambulation</td><td>:<b>Yes</b></td></tr>", "")
+                    Neuro = Neuro & If(dtGetNursesAssessment.Rows(j)("CHANGE_OTHER").ToString() = "Y", "<tr><td>Other</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("CHANGE_REMARKS") & "</b></td></tr>", "")
                     If (Neuro.Trim() <> "") Then
                         EMRTriageStr = EMRTriageStr & "<tr><td><b>Changes noted in:</b></td></tr>"
                         EMRTriageStr = EMRTriageStr & Neuro
@@ -1023,58 +1023,58 @@ Partial Public Class AjaxRequest
                     Dim GCS As String = ""
                     GCS = String.Empty
                     Neuro = String.Empty
-                    If dtGetNursesAssessment(j)("NAN_EyeOpening").ToString().Trim() = "1" Then
+                    If dtGetNursesAssessment.Rows(j)("NAN_EyeOpening").ToString().Trim() = "1" Then
                         Neuro = "None"
-                    ElseIf dtGetNursesAssessment(j)("NAN_EyeOpening").ToString().Trim() = "2" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("NAN_EyeOpening").ToString().Trim() = "2" Then
                         Neuro = "To Pain"
-                    ElseIf dtGetNursesAssessment(j)("NAN_EyeOpening").ToString().Trim() = "3" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("NAN_EyeOpening").ToString().Trim() = "3" Then
                         Neuro = "To Call"
-                    ElseIf dtGetNursesAssessment(j)("NAN_EyeOpening").ToString().Trim() = "4" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("NAN_EyeOpening").ToString().Trim() = "4" Then
                         Neuro = "Spontaneous"
                     End If
                     If Neuro <> "" Then
-                        GCS = GCS & If(IsDBNull(dtGetNursesAssessment(j)("NAN_EyeOpening")), "", "<tr><td>Eye Opening</td><td>:<b>" & Neuro & "</b></td><td><b>-</b></td><td><b>" & dtGetNursesAssessment(j)("NAN_EyeOpening").ToString().Trim() & "</b></td></tr>")
+                        GCS = GCS & If(IsDBNull(dtGetNursesAssessment.Rows(j)("NAN_EyeOpening")), "", "<tr><td>Eye Opening</td><td>:<b>" & Neuro & "</b></td><td><b>-</b></td><td><b>" & dtGetNursesAssessment.Rows(j)("NAN_EyeOpening").ToString().Trim() & "</b></td></tr>")
                     End If
 
                     Neuro = String.Empty
-                    If dtGetNursesAssessment(j)("NAN_MotorResponse").ToString().Trim() = "1" Then
+                    If dtGetNursesAssessment.Rows(j)("NAN_MotorResponse").ToString().Trim() = "1" Then
                         Neuro = "None"
-                    ElseIf dtGetNursesAssessment(j)("NAN_MotorResponse").ToString().Trim() = "2" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("NAN_MotorResponse").ToString().Trim() = "2" Then
                         Neuro = "Deceretrate"
-                    ElseIf dtGetNursesAssessment(j)("NAN_MotorResponse").ToString().Trim() = "3" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("NAN_MotorResponse").ToString().Trim() = "3" Then
                         Neuro = "Decorticate"
 
-                    ElseIf dtGetNursesAssessment(j)("NAN_MotorResponse").ToString().Trim() = "4" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("NAN_MotorResponse").ToString().Trim() = "4" Then
                         Neuro = "Withdrawal To Pain"
 
-                    ElseIf dtGetNursesAssessment(j)("NAN_MotorResponse").ToString().Trim() = "5" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("NAN_MotorResponse").ToString().Trim() = "5" Then
                         Neuro = "Localising Pain"
 
-                    ElseIf dtGetNursesAssessment(j)("NAN_MotorResponse").ToString().Trim() = "6" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("NAN_MotorResponse").ToString().Trim() = "6" Then
                         Neuro = "Obeying"
 
                     End If
                     If Neuro <> "" Then
-                        GCS = GCS & If(IsDBNull(dtGetNursesAssessment(j)("NAN_MotorResponse")), "", "<tr><td>Motor Response</td><td>:<b>" & Neuro & "</b></td><td><b>-</b></td><td><b>" & dtGetNursesAssessment(j)("NAN_MotorResponse").ToString().Trim() & "</b></td></tr>")
+                        GCS = GCS & If(IsDBNull(dtGetNursesAssessment.Rows(j)("NAN_MotorResponse")), "", "<tr><td>Motor Response</td><td>:<b>" & Neuro & "</b></td><td><b>-</b></td><td><b>" & dtGetNursesAssessment.Rows(j)("NAN_MotorResponse").ToString().Trim() & "</b></td></tr>")
                     End If
 
                     Neuro = String.Empty
-                    If dtGetNursesAssessment(j)("NAN_VerbalResponse").ToString().Trim() = "1" Then
+                    If dtGetNursesAssessment.Rows(j)("NAN_VerbalResponse").ToString().Trim() = "1" Then
                         Neuro = "None"
-                    ElseIf dtGetNursesAssessment(j)("NAN_VerbalResponse").ToString().Trim() = "2" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("NAN_VerbalResponse").ToString().Trim() = "2" Then
                         Neuro = "Incoprehensible Sounds"
-                    ElseIf dtGetNursesAssessment(j)("NAN_VerbalResponse").ToString().Trim() = "3" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("NAN_VerbalResponse").ToString().Trim() = "3" Then
                         Neuro = "Inappropriate Words"
-                    ElseIf dtGetNursesAssessment(j)("NAN_VerbalResponse").ToString().Trim() = "4" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("NAN_VerbalResponse").ToString().Trim() = "4" Then
                         Neuro = "Withdrawal To Pain"
-                    ElseIf dtGetNursesAssessment(j)("NAN_VerbalResponse").ToString().Trim() = "5" Then
+                    ElseIf dtGetNursesAssessment.Rows(j)("NAN_VerbalResponse").ToString().Trim() = "5" Then
                         Neuro = "Localising Pain"
                     End If
                     If Neuro <> "" Then
-                        GCS = GCS & If(IsDBNull(dtGetNursesAssessment(j)("NAN_VerbalResponse")), "", "<tr><td>Verbal Response</td><td>:<b>" & Neuro & "</b></td><td><b>-</b></td><td><b>" & dtGetNursesAssessment(j)("NAN_VerbalResponse").ToString().Trim() & "</b></td></tr>")
+                        GCS = GCS & If(IsDBNull(dtGetNursesAssessment.Rows(j)("NAN_VerbalResponse")), "", "<tr><td>Verbal Response</td><td>:<b>" & Neuro & "</b></td><td><b>-</b></td><td><b>" & dtGetNursesAssessment.Rows(j)("NAN_VerbalResponse").ToString().Trim() & "</b></td></tr>")
                     End If
 
-                    GCS = GCS & If(Val(dtGetNursesAssessment(j)("NEURO_GCS").ToString()) <> 0, "<tr><td>GCS</td><td>:<b>" & dtGetNursesAssessment(j)("NEURO_GCS") & "/15</b></td></tr>", "")
+                    GCS = GCS & If(Val(dtGetNursesAssessment.Rows(j)("NEURO_GCS").ToString()) <> 0, "<tr><td>GCS</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("NEURO_GCS") & "/15</b></td></tr>", "")
 
                     If GCS <> String.Empty Then
                         EMRTriageStr = EMRTriageStr & "<tr><td><b>GCS:</b></td></tr>"
@@ -1093,20 +1093,20 @@ Partial Public Class AjaxRequest
 
                     '------------changes done for CD management on ER registration block----------------
                     If Request("EntryFrom") = "CD" Then
-                        If Not IsDBNull(dtGetNursesAssessment(j)("NAD_AttendDateTime")) Then
-                            EMRERStr = EMRERStr & If(Not IsDBNull(dtGetNursesAssessment(j)("NAD_AttendDateTime")), "<tr><td>Examined Time</td><td>:<b>" & CDate(dtGetNursesAssessment(j)("NAD_AttendDateTime")).ToString("dd/MM/yyyy HH:mm", CultureInfo.InvariantCulture) & "</b></td></tr>", "")
+                        If Not IsDBNull(dtGetNursesAssessment.Rows(j)("NAD_AttendDateTime")) Then
+                            EMRERStr = EMRERStr & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("NAD_AttendDateTime")), "<tr><td>Examined Time</td><td>:<b>" & CDate(dtGetNursesAssessment.Rows(j)("NAD_AttendDateTime")).ToString("dd/MM/yyyy HH:mm", CultureInfo.InvariantCulture) & "</b></td></tr>", "")
                         End If
 
-                        If Not IsDBNull(dtGetNursesAssessment(j)("NAD_INFORMDATE")) Then
-                            EMRERStr = EMRERStr & If(Not IsDBNull(dtGetNursesAssessment(j)("NAD_INFORMDATE")), "<tr><td>Informed Time</td><td>:<b>" & CDate(dtGetNursesAssessment(j)("NAD_INFORMDATE")).ToString("dd/MM/yyyy HH:mm", CultureInfo.InvariantCulture) & "</b></td></tr>", "")
+                        If Not IsDBNull(dtGetNursesAssessment.Rows(j)("NAD_INFORMDATE")) Then
+                            EMRERStr = EMRERStr & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("NAD_INFORMDATE")), "<tr><td>Informed Time</td><td>:<b>" & CDate(dtGetNursesAssessment.Rows(j)("NAD_INFORMDATE")).ToString("dd/MM/yyyy HH:mm", CultureInfo.InvariantCulture) & "</b></td></tr>", "")
                         End If
 
                         Dim objCANewRegBL As New CANewRegistrationBLL
                         Dim dtDocData As New DataTable
 
-                        If Not IsDBNull(dtGetNursesAssessment(j)("NAC_AttendDocode")) Then
+                        If Not IsDBNull(dtGetNursesAssessment.Rows(j)("NAC_AttendDocode")) Then
                             dtDocData = objCANewRegBL.GetDoctors("", "CD")
-                            dtDocData = dtDocData.Select("DO_CODE='" & dtGetNursesAssessment(j)("NAC_AttendDocode") & "'").CopyToDataTable
+                            dtDocData = dtDocData.Select("DO_CODE='" & dtGetNursesAssessment.Rows(j)("NAC_AttendDocode") & "'").CopyToDataTable
                             If dtDocData.Rows(0)("DOC_NAME") <> "" Then
                             End If
 
@@ -1119,9 +1119,9 @@ Partial Public Class AjaxRequest
                         Dim dtTrgNurseDetails As New DataTable
                         Dim dtERRecNurseDetails As New DataTable
 
-                        If Not IsDBNull(dtGetNursesAssessment(j)("NAC_TRIAGENURSE")) Then
+                        If Not IsDBNull(dtGetNursesAssessment.Rows(j)("NAC_TRIAGENURSE")) Then
                             dtTrgNurseDetails = objNurseBLL.GetNurses("")
-                            dtTrgNurseDetails = dtTrgNurseDetails.Select("NR_SLNO='" & dtGetNursesAssessment(j)("NAC_TRIAGENURSE") & "'").CopyToDataTable
+                            dtTrgNurseDetails = dtTrgNurseDetails.Select("NR_SLNO='" & dtGetNursesAssessment.Rows(j)("NAC_TRIAGENURSE") & "'").CopyToDataTable
                             If dtTrgNurseDetails.Rows(0)("NR_NAME") <> "" Then
                             End If
 
@@ -1130,13 +1130,13 @@ Partial Public Class AjaxRequest
                             End If
                         End If
 
-                        If Not IsDBNull(dtGetNursesAssessment(j)("NAD_TRIAGENURSEDATE")) Then
-                            EMRERStr = EMRERStr & If(Not IsDBNull(dtGetNursesAssessment(j)("NAD_TRIAGENURSEDATE")), "<tr><td>Time</td><td>:<b>" & CDate(dtGetNursesAssessment(j)("NAD_TRIAGENURSEDATE")).ToString("dd/MM/yyyy HH:mm", CultureInfo.InvariantCulture) & "</b></td></tr>", "")
+                        If Not IsDBNull(dtGetNursesAssessment.Rows(j)("NAD_TRIAGENURSEDATE")) Then
+                            EMRERStr = EMRERStr & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("NAD_TRIAGENURSEDATE")), "<tr><td>Time</td><td>:<b>" & CDate(dtGetNursesAssessment.Rows(j)("NAD_TRIAGENURSEDATE")).ToString("dd/MM/yyyy HH:mm", CultureInfo.InvariantCulture) & "</b></td></tr>", "")
                         End If
 
-                        If Not IsDBNull(dtGetNursesAssessment(j)("NAC_ERNURSERECEIVED")) Then
+                        If Not IsDBNull(dtGetNursesAssessment.Rows(j)("NAC_ERNURSERECEIVED")) Then
                             dtERRecNurseDetails = objNurseBLL.GetNurses("")
-                            dtERRecNurseDetails = dtERRecNurseDetails.Select("NR_SLNO='" & dtGetNursesAssessment(j)("NAC_ERNURSERECEIVED") & "'").CopyToDataTable
+                            dtERRecNurseDetails = dtERRecNurseDetails.Select("NR_SLNO='" & dtGetNursesAssessment.Rows(j)("NAC_ERNURSERECEIVED") & "'").CopyToDataTable
                             If dtERRecNurseDetails.Rows(0)("NR_NAME") <> "" Then
                             End If
 
@@ -1145,15 +1145,15 @@ Partial Public Class AjaxRequest
                             End If
                         End If
 
-                        If Not IsDBNull(dtGetNursesAssessment(j)("NAD_ERNURSEDATE")) Then
-                            EMRERStr = EMRERStr & If(Not IsDBNull(dtGetNursesAssessment(j)("NAD_ERNURSEDATE")), "<tr><td>Time</td><td>:<b>" & CDate(dtGetNursesAssessment(j)("NAD_ERNURSEDATE")).ToString("dd/MM/yyyy HH:mm", CultureInfo.InvariantCulture) & "</b></td></tr>", "")
+                        If Not IsDBNull(dtGetNursesAssessment.Rows(j)("NAD_ERNURSEDATE")) Then
+                            EMRERStr = EMRERStr & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("NAD_ERNURSEDATE")), "<tr><td>Time</td><td>:<b>" & CDate(dtGetNursesAssessment.Rows(j)("NAD_ERNURSEDATE")).ToString("dd/MM/yyyy HH:mm", CultureInfo.InvariantCulture) & "</b></td></tr>", "")
                         End If
 
                         Dim strCDData As String = ""
-                        If Not IsDBNull(dtGetNursesAssessment(j)("FILE_REQUEST")) AndAlso dtGetNursesAssessment(j)("FILE_REQUEST") = "Y" Then
+                        If Not IsDBNull(dtGetNursesAssessment.Rows(j)("FILE_REQUEST")) AndAlso dtGetNursesAssessment.Rows(j)("FILE_REQUEST") = "Y" Then
                             strCDData = strCDData & "<tr><td>File Requested</td><td>:<b>Yes</b></td></tr>"
                         End If
-                        strCDData = strCDData & If(Not IsDBNull(dtGetNursesAssessment(j)("NAC_LOCATION")), "<tr><td>Location</td><td>:<b>" & dtGetNursesAssessment(j)("NAC_LOCATION").ToString() & "</b></td></tr>", "")
+                        strCDData = strCDData & If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("NAC_LOCATION")), "<tr><td>Location</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("NAC_LOCATION").ToString() & "</b></td></tr>", "")
 
                         If strCDData <> "" Then
                             EMRERStr = EMRERStr & "<table>" & strCDData & "</table>"
@@ -1172,14 +1172,14 @@ Partial Public Class AjaxRequest
                     EntryAssessment.AppendLine("<div class='clear'/>")
 
                     EMRTriageStr = String.Empty
-                    If EMRTriageStr = String.Empty AndAlso (Not dtGetNursesAssessment(j)("NAN_GRAVIDA").ToString() = "" And Not dtGetNursesAssessment(j)("NAN_GRAVIDA").ToString() = "0" Or Not dtGetNursesAssessment(j)("NAN_ABORTION").ToString() = "" And Not dtGetNursesAssessment(j)("NAN_ABORTION").ToString() = "0" Or Not dtGetNursesAssessment(j)("NAC_ALIVE").ToString() = "" And Not dtGetNursesAssessment(j)("NAC_ALIVE").ToString() = "0" Or Not dtGetNursesAssessment(j)("NAN_PARA").ToString() = "" And Not dtGetNursesAssessment(j)("NAN_PARA").ToString() = "0") Then
+                    If EMRTriageStr = String.Empty AndAlso (Not dtGetNursesAssessment.Rows(j)("NAN_GRAVIDA").ToString() = "" And Not dtGetNursesAssessment.Rows(j)("NAN_GRAVIDA").ToString() = "0" Or Not dtGetNursesAssessment.Rows(j)("NAN_ABORTION").ToString() = "" And Not dtGetNursesAssessment.Rows(j)("NAN_ABORTION").ToString() = "0" Or Not dtGetNursesAssessment.Rows(j)("NAC_ALIVE").ToString() = "" And Not dtGetNursesAssessment.Rows(j)("NAC_ALIVE").ToString() = "0" Or Not dtGetNursesAssessment.Rows(j)("NAN_PARA").ToString() = "" And Not dtGetNursesAssessment.Rows(j)("NAN_PARA").ToString() = "0") Then
 
-                        EMRTriageStr = If(Not IsDBNull(dtGetNursesAssessment(j)("LMP_DATE")), "<tr><td>Date</td><td>:<b>" & CDate(dtGetNursesAssessment(j)("LMP_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "</b></td></tr>", "")
+                        EMRTriageStr = If(Not IsDBNull(dtGetNursesAssessment.Rows(j)("LMP_DATE")), "<tr><td>Date</td><td>:<b>" & CDate(dtGetNursesAssessment.Rows(j)("LMP_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "</b></td></tr>", "")
 
-                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("NAN_PARA").ToString() <> "", "<tr><td>Para</td><td>:<b>" & dtGetNursesAssessment(j)("NAN_PARA") & "</b></td></tr>", "")
-                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("NAN_GRAVIDA").ToString() <> "", "<tr><td>Gravida</td><td>:<b>" & dtGetNursesAssessment(j)("NAN_GRAVIDA") & "</b></td></tr>", "")
-                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("NAN_ABORTION").ToString() <> "", "<tr><td>Abortion</td><td>:<b>" & dtGetNursesAssessment(j)("NAN_ABORTION") & "</b></td></tr>", "")
-                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("NAC_ALIVE").ToString() <> "", "<tr><td>N/A</td><td>:<b>" & dtGetNursesAssessment(j)("NAC_ALIVE") & "</b></td></tr>", "")
+                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("NAN_PARA").ToString() <> "", "<tr><td>Para</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("NAN_PARA") & "</b></td></tr>", "")
+                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("NAN_GRAVIDA").ToString() <> "", "<tr><td>Gravida</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("NAN_GRAVIDA") & "</b></td></tr>", "")
+                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("NAN_ABORTION").ToString() <> "", "<tr><td>Abortion</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("NAN_ABORTION") & "</b></td></tr>", "")
+                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("NAC_ALIVE").ToString() <> "", "<tr><td>N/A</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("NAC_ALIVE") & "</b></td></tr>", "")
                         If EMRTriageStr <> String.Empty Then
                             EntryAssessment.AppendLine("<div class='W40 FLM10 '>")
                             EntryAssessment.AppendLine("<table style='width:100%;border:none;' cellspacing='0' cellpadding='0'>")
@@ -1197,11 +1197,11 @@ Partial Public Class AjaxRequest
                     EMRTriageStr = String.Empty
 
                     If EMRTriageStr = String.Empty Then
-                        EMRTriageStr = If(dtGetNursesAssessment(j)("NAC_LAB").ToString() <> "", "<tr><td style='vertical-align: text-top;font-weight: bold;'>Laboratory</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:" & dtGetNursesAssessment(j)("NAC_LAB") & "</td></tr>", "")
-                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("NAC_XRAY").ToString() <> "", "<tr><td style='vertical-align: text-top;font-weight: bold;'>Radiology</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:" & dtGetNursesAssessment(j)("NAC_XRAY") & "</td></tr>", "")
-                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("NAC_ECG").ToString() <> "", "<tr><td style='vertical-align: text-top;font-weight: bold;'>ECG</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:" & dtGetNursesAssessment(j)("NAC_ECG") & "</td></tr>", "")
-                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("NAC_REFERAL").ToString() <> "", "<tr><td style='vertical-align: text-top;font-weight: bold;'>Refferal</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:" & dtGetNursesAssessment(j)("NAC_REFERAL") & "</td></tr>", "")
-                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("NAC_OTHERS").ToString() <> "", "<tr><td style='vertical-align: text-top;font-weight: bold;'>Others</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:" & dtGetNursesAssessment(j)("NAC_OTHERS") & "</td></tr>", "")
+                        EMRTriageStr = If(dtGetNursesAssessment.Rows(j)("NAC_LAB").ToString() <> "", "<tr><td style='vertical-align: text-top;font-weight: bold;'>Laboratory</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:" & dtGetNursesAssessment.Rows(j)("NAC_LAB") & "</td></tr>", "")
+                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("NAC_XRAY").ToString() <> "", "<tr><td style='vertical-align: text-top;font-weight: bold;'>Radiology</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:" & dtGetNursesAssessment.Rows(j)("NAC_XRAY") & "</td></tr>", "")
+                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("NAC_ECG").ToString() <> "", "<tr><td style='vertical-align: text-top;font-weight: bold;'>ECG</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:" & dtGetNursesAssessment.Rows(j)("NAC_ECG") & "</td></tr>", "")
+                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("NAC_REFERAL").ToString() <> "", "<tr><td style='vertical-align: text-top;font-weight: bold;'>Refferal</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:" & dtGetNursesAssessment.Rows(j)("NAC_REFERAL") & "</td></tr>", "")
+                        EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("NAC_OTHERS").ToString() <> "", "<tr><td style='vertical-align: text-top;font-weight: bold;'>Others</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:" & dtGetNursesAssessment.Rows(j)("NAC_OTHERS") & "</td></tr>", "")
                         If EMRTriageStr <> String.Empty Then
                             EntryAssessment.AppendLine("<div class='W90 FLM10 '>")
                             EntryAssessment.AppendLine("<table style='width:100%;border:none;' cellspacing='0' cellpadding='0'>")
@@ -1240,42 +1240,42 @@ Partial Public Class AjaxRequest
                     EMRTriageStr = String.Empty
                     If EMRTriageStr = String.Empty Then
                         '-----------extra field follow up information---
-                        If (dtGetNursesAssessment(j)("NAC_LWBS").ToString() = "Y") Then
+                        If (dtGetNursesAssessment.Rows(j)("NAC_LWBS").ToString() = "Y") Then
                             EMRTriageStr = EMRTriageStr + "<tr><td ><div class='SubText'>Left Without Being Seen</div></td></tr>"
                         End If
 
-                        If (dtGetNursesAssessment(j)("NAC_ADMISSIONTO").ToString() <> "") Then
+                        If (dtGetNursesAssessment.Rows(j)("NAC_ADMISSIONTO").ToString() <> "") Then
                             EMRTriageStr = "<tr><td ><div class='SubText'>Admission</div></td></tr>"
-                            EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("NAC_ADMISSIONTO").ToString() <> "", "<tr><td>Admission To</td><td>:<b>" & dtGetNursesAssessment(j)("NAC_ADMISSIONTO") & "</b></td></tr>", "")
-                            EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment(j)("NAD_ADMDISTIME").ToString() <> "", "<tr><td>Admission Time</td><td>:<b>" & dtGetNursesAssessment(j)("NAD_ADMDISTIME") & "</b></td></tr>", "")
+                            EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("NAC_ADMISSIONTO").ToString() <> "", "<tr><td>Admission To</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("NAC_ADMISSIONTO") & "</b></td></tr>", "")
+                            EMRTriageStr = EMRTriageStr & If(dtGetNursesAssessment.Rows(j)("NAD_ADMDISTIME").ToString() <> "", "<tr><td>Admission Time</td><td>:<b>" & dtGetNursesAssessment.Rows(j)("NAD_ADMDISTIME") & "</b></td></tr>", "")
                         End If
 
-                        If dtGetNursesAssessment(j)("NAC_DISCHARGETO").ToString() <> "" Then
+                        If dtGetNursesAssessment.Rows(j)("NAC_DISCHARGETO").ToString() <> "" Then
                             EMRTriageStr = EMRTriageStr + "<tr><td ><div class='SubText'>Discharge</div></td></tr>"
                             Dim DischargeTo As String = String.Empty
-                            If dtGetNursesAssessment(j)("NAC_DISCHARGETO").ToString() = "H" Then
+                            If dtGetNursesAssessment.Rows(j)("NAC_DISCHARGETO").ToString() = "H" Then
                                 DischargeTo = "Home"
-                            ElseIf dtGetNursesAssessment(j)("NAC_DISCHARGETO").ToString() = "S" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("NAC_DISCHARGETO").ToString() = "S" Then
                                 DischargeTo = "Self"
-                            ElseIf dtGetNursesAssessment(j)("NAC_DISCHARGETO").ToString() = "O" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("NAC_DISCHARGETO").ToString() = "O" Then
                                 DischargeTo = "Other Hospital"
-                            ElseIf dtGetNursesAssessment(j)("NAC_DISCHARGETO").ToString() = "R" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("NAC_DISCHARGETO").ToString() = "R" Then
                                 DischargeTo = "Relative"
-                            ElseIf dtGetNursesAssessment(j)("NAC_DISCHARGETO").ToString() = "A" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("NAC_DISCHARGETO").ToString() = "A" Then
                                 DischargeTo = "Ambulance"
-                            ElseIf dtGetNursesAssessment(j)("NAC_DISCHARGETO").ToString() = "L" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("NAC_DISCHARGETO").ToString() = "L" Then
                                 DischargeTo = "Left without being seen(LWBS)"
-                            ElseIf dtGetNursesAssessment(j)("NAC_DISCHARGETO").ToString() = "Others" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("NAC_DISCHARGETO").ToString() = "Others" Then
                                 DischargeTo = "Others"
                             Else
                                 DischargeTo = String.Empty
                             End If
                             Dim DischargeBy As String = String.Empty
-                            If dtGetNursesAssessment(j)("NAC_ERDISCHARGEBY").ToString() = "S" Then
+                            If dtGetNursesAssessment.Rows(j)("NAC_ERDISCHARGEBY").ToString() = "S" Then
                                 DischargeBy = "Self"
-                            ElseIf dtGetNursesAssessment(j)("NAC_ERDISCHARGEBY").ToString() = "R" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("NAC_ERDISCHARGEBY").ToString() = "R" Then
                                 DischargeBy = "Relative"
-                            ElseIf dtGetNursesAssessment(j)("NAC_ERDISCHARGEBY").ToString() = "A" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("NAC_ERDISCHARGEBY").ToString() = "A" Then
                                 DischargeBy = "Ambulance"
                             Else
                                 DischargeBy = String.Empty
@@ -1289,36 +1289,36 @@ Partial Public Class AjaxRequest
                             End If
                         End If
 
-                        If (dtGetNursesAssessment(j)("NAC_PRESCRIPTION").ToString() = "Y") Then
+                        If (dtGetNursesAssessment.Rows(j)("NAC_PRESCRIPTION").ToString() = "Y") Then
                             EMRTriageStr = EMRTriageStr + "<tr><td>Prescription:</td><td><b>Yes</b></td></tr>"
-                        ElseIf (dtGetNursesAssessment(j)("NAC_PRESCRIPTION").ToString() = "N") Then
+                        ElseIf (dtGetNursesAssessment.Rows(j)("NAC_PRESCRIPTION").ToString() = "N") Then
                             EMRTriageStr = EMRTriageStr + "<tr><td>Prescription:</td><td><b>No</b></td></tr>"
                         End If
 
-                        If (dtGetNursesAssessment(j)("NAC_SICKLEAVE").ToString() = "Y") Then
+                        If (dtGetNursesAssessment.Rows(j)("NAC_SICKLEAVE").ToString() = "Y") Then
                             EMRTriageStr = EMRTriageStr + "<tr><td>Sick Leave:</td><td><b>Yes</b></td></tr>"
-                        ElseIf (dtGetNursesAssessment(j)("NAC_SICKLEAVE").ToString() = "N") Then
+                        ElseIf (dtGetNursesAssessment.Rows(j)("NAC_SICKLEAVE").ToString() = "N") Then
                             EMRTriageStr = EMRTriageStr + "<tr><td>Sick Leave:</td><td><b>No</b></td></tr>"
                         End If
 
-                        If (dtGetNursesAssessment(j)("NAC_ATTESTED").ToString() = "Y") Then
+                        If (dtGetNursesAssessment.Rows(j)("NAC_ATTESTED").ToString() = "Y") Then
                             EMRTriageStr = EMRTriageStr + "<tr><td>Attested:</td><td><b>Yes</b></td></tr>"
-                        ElseIf (dtGetNursesAssessment(j)("NAC_ATTESTED").ToString() = "N") Then
+                        ElseIf (dtGetNursesAssessment.Rows(j)("NAC_ATTESTED").ToString() = "N") Then
                             EMRTriageStr = EMRTriageStr + "<tr><td>Attested:</td><td><b>No</b></td></tr>"
                         End If
-                        If (dtGetNursesAssessment(j)("NAC_INSTRUCTIONGIVEN").ToString() = "Y") Then
+                        If (dtGetNursesAssessment.Rows(j)("NAC_INSTRUCTIONGIVEN").ToString() = "Y") Then
                             EMRTriageStr = EMRTriageStr + "<tr><td>Instruction Given:</td><td><b>Yes</b></td></tr>"
                             Dim instruction As String
                             instruction = String.Empty
-                            If dtGetNursesAssessment(j)("NAC_INSTRUCTIONS").ToString() = "H" Then
+                            If dtGetNursesAssessment.Rows(j)("NAC_INSTRUCTIONS").ToString() = "H" Then
                                 instruction = "Head Injury"
-                            ElseIf dtGetNursesAssessment(j)("NAC_INSTRUCTIONS").ToString() = "C" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("NAC_INSTRUCTIONS").ToString() = "C" Then
                                 instruction = "Cast Care"
-                            ElseIf dtGetNursesAssessment(j)("NAC_INSTRUCTIONS").ToString() = "D" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("NAC_INSTRUCTIONS").ToString() = "D" Then
                                 instruction = "Diarrhoea & Vomiting"
-                            ElseIf dtGetNursesAssessment(j)("NAC_INSTRUCTIONS").ToString() = "W" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("NAC_INSTRUCTIONS").ToString() = "W" Then
                                 instruction = "Wound Care/ Sutures"
-                            ElseIf dtGetNursesAssessment(j)("NAC_INSTRUCTIONS").ToString() = "Others" Then
+                            ElseIf dtGetNursesAssessment.Rows(j)("NAC_INSTRUCTIONS").ToString() = "Others" Then
                                 instruction = "Others"
                             Else
                                 instruction = String.Empty
@@ -1329,7 +1329,7 @@ Partial Public Class AjaxRequest
                                 EMRTriageStr = EMRTriageStr & "</tr><td>Instructions:</td><td><b>" & instruction & "</b></td></tr>"
                             End If
 
-                        ElseIf (dtGetNursesAssessment(j)("NAC_INSTRUCTIONGIVEN").ToString() = "N") Then
+                        ElseIf (dtGetNursesAssessment.Rows(j)("NAC_INSTRUCTIONGIVEN").ToString() = "N") Then
                             EMRTriageStr = EMRTriageStr + "<tr><td>Instruction Given:</td><td><b>No</b></td></tr>"
                         End If
 

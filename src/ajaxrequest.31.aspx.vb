@@ -77,7 +77,7 @@ Partial Public Class AjaxRequest
                 banner = String.Empty
                 ' Treatment comes from the first record row only. When it is empty, its cell is
                 ' left out and Diagnosis is the only cell in the row.
-                banner = dtphyTherapy(0)("TREATMENT").ToString
+                banner = dtphyTherapy.Rows(0)("TREATMENT").ToString
 
                 If banner <> "" Then
                     strreturn.AppendLine("<td style='width:50%;vertical-align: top;'><div style='width:100%;float: left;'><h3 style='color:#0063C6 !important;padding-top:4px;padding-bottom:4px;background-color:rgba(224,224,224,0.85);'>Treatment</h3><div style='color:black;;padding-right:8px;word-break: break-word;'>" & HttpUtility.HtmlEncode(banner) & "</div></div></td>")
@@ -116,7 +116,7 @@ Partial Public Class AjaxRequest
                             ' placeholder cells are written to keep the four columns aligned. A
                             ' row with no content produces an empty <tr>. var is reset at the end
                             ' of each pass.
-                            If Not IsDBNull(dtphyTherapy(i)("PDC_DESC")) Or Not IsDBNull(dtphyTherapy(i)("SRESULT")) Or Not IsDBNull(dtphyTherapy(i)("ADVICE")) Or Not IsDBNull(dtphyTherapy(i)("SESSIONDESC")) Then
+                            If Not IsDBNull(dtphyTherapy.Rows(i)("PDC_DESC")) Or Not IsDBNull(dtphyTherapy.Rows(i)("SRESULT")) Or Not IsDBNull(dtphyTherapy.Rows(i)("ADVICE")) Or Not IsDBNull(dtphyTherapy.Rows(i)("SESSIONDESC")) Then
                                 var = 1
                             End If
                             ' Dates are compared as invariant "dd/MM/yyyy" strings, so rows group
@@ -124,7 +124,7 @@ Partial Public Class AjaxRequest
                             ' only compares with the previous row, so rows must arrive ordered by
                             ' date, or one day's header repeats.
                             newdate = CDate(dtphyTherapy.Rows(i)("PHY_RESULTDATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
-                            If Not IsDBNull(dtphyTherapy(i)("PDC_DESC")) Or Not IsDBNull(dtphyTherapy(i)("SRESULT")) Or Not IsDBNull(dtphyTherapy(i)("ADVICE")) Or Not IsDBNull(dtphyTherapy(i)("SESSIONDESC")) Then
+                            If Not IsDBNull(dtphyTherapy.Rows(i)("PDC_DESC")) Or Not IsDBNull(dtphyTherapy.Rows(i)("SRESULT")) Or Not IsDBNull(dtphyTherapy.Rows(i)("ADVICE")) Or Not IsDBNull(dtphyTherapy.Rows(i)("SESSIONDESC")) Then
                                 ' A date header is written only for a row with content that starts
                                 ' a new day.
                                 If lastdate <> newdate Then
@@ -141,31 +141,31 @@ Partial Public Class AjaxRequest
                             ' that day it also has to differ from the tracked previous session
                             ' code.
                             If lastdate <> newdate Then
-                                If Not IsDBNull(dtphyTherapy(i)("sessioncode")) AndAlso (dtphyTherapy(i)("sessioncode") <> 0) AndAlso Not IsDBNull(dtphyTherapy(i)("SESSIONDESC")) Then
-                                    strreturn.AppendLine("<td style='width:20%; colspan='1'>Session: " + HttpUtility.HtmlEncode(dtphyTherapy(i)("SESSIONDESC").ToString) + "</td>")
+                                If Not IsDBNull(dtphyTherapy.Rows(i)("sessioncode")) AndAlso (dtphyTherapy.Rows(i)("sessioncode") <> 0) AndAlso Not IsDBNull(dtphyTherapy.Rows(i)("SESSIONDESC")) Then
+                                    strreturn.AppendLine("<td style='width:20%; colspan='1'>Session: " + HttpUtility.HtmlEncode(dtphyTherapy.Rows(i)("SESSIONDESC").ToString) + "</td>")
                                 ElseIf var = 1 Then
                                     strreturn.AppendLine("<td style='width:20%; colspan='1'></td>")
                                 End If
                             Else
-                                If Not IsDBNull(dtphyTherapy(i)("sessioncode")) AndAlso (dtphyTherapy(i)("sessioncode") <> 0) AndAlso (bFlg <> dtphyTherapy(i)("sessioncode")) AndAlso Not IsDBNull(dtphyTherapy(i)("SESSIONDESC")) Then
-                                    strreturn.AppendLine("<td style='width:20%; colspan='1'>Session: " + HttpUtility.HtmlEncode(dtphyTherapy(i)("SESSIONDESC").ToString) + "</td>")
+                                If Not IsDBNull(dtphyTherapy.Rows(i)("sessioncode")) AndAlso (dtphyTherapy.Rows(i)("sessioncode") <> 0) AndAlso (bFlg <> dtphyTherapy.Rows(i)("sessioncode")) AndAlso Not IsDBNull(dtphyTherapy.Rows(i)("SESSIONDESC")) Then
+                                    strreturn.AppendLine("<td style='width:20%; colspan='1'>Session: " + HttpUtility.HtmlEncode(dtphyTherapy.Rows(i)("SESSIONDESC").ToString) + "</td>")
                                 ElseIf var = 1 Then
                                     strreturn.AppendLine("<td style='width:20%; colspan='1'></td>")
                                 End If
                             End If
 
-                            If Not IsDBNull(dtphyTherapy(i)("PDC_DESC")) Then
-                                strreturn.AppendLine("<td style='width:20%;'>" + HttpUtility.HtmlEncode(dtphyTherapy(i)("PDC_DESC").ToString) + "</td>")
+                            If Not IsDBNull(dtphyTherapy.Rows(i)("PDC_DESC")) Then
+                                strreturn.AppendLine("<td style='width:20%;'>" + HttpUtility.HtmlEncode(dtphyTherapy.Rows(i)("PDC_DESC").ToString) + "</td>")
                             ElseIf var = 1 Then
                                 strreturn.AppendLine("<td style='width:20%;'></td>")
                             End If
-                            If Not IsDBNull(dtphyTherapy(i)("SRESULT")) Then
-                                strreturn.AppendLine("<td style='white-space:pre-wrap;width:30%;'>" + HttpUtility.HtmlEncode(dtphyTherapy(i)("SRESULT").ToString) + "</td>")
+                            If Not IsDBNull(dtphyTherapy.Rows(i)("SRESULT")) Then
+                                strreturn.AppendLine("<td style='white-space:pre-wrap;width:30%;'>" + HttpUtility.HtmlEncode(dtphyTherapy.Rows(i)("SRESULT").ToString) + "</td>")
                             ElseIf var = 1 Then
                                 strreturn.AppendLine("<td style='width:30%;'></td>")
                             End If
-                            If Not IsDBNull(dtphyTherapy(i)("ADVICE")) Then
-                                strreturn.AppendLine("<td style='white-space:pre-wrap;width:30%;'>" + HttpUtility.HtmlEncode(dtphyTherapy(i)("ADVICE").ToString) + "</td>")
+                            If Not IsDBNull(dtphyTherapy.Rows(i)("ADVICE")) Then
+                                strreturn.AppendLine("<td style='white-space:pre-wrap;width:30%;'>" + HttpUtility.HtmlEncode(dtphyTherapy.Rows(i)("ADVICE").ToString) + "</td>")
                             ElseIf var = 1 Then
                                 strreturn.AppendLine("<td style='width:30%;'></td>")
                             End If
@@ -200,12 +200,12 @@ Partial Public Class AjaxRequest
                         Dim lastsession As Integer = 0
 
                         For i As Integer = 0 To dtphyTherapy.Rows.Count - 1
-                            If Not IsDBNull(dtphyTherapy(i)("PDC_DESC")) Or Not IsDBNull(dtphyTherapy(i)("SRESULT")) Or Not IsDBNull(dtphyTherapy(i)("ADVICE")) Or Not IsDBNull(dtphyTherapy(i)("SESSIONDESC")) Then
+                            If Not IsDBNull(dtphyTherapy.Rows(i)("PDC_DESC")) Or Not IsDBNull(dtphyTherapy.Rows(i)("SRESULT")) Or Not IsDBNull(dtphyTherapy.Rows(i)("ADVICE")) Or Not IsDBNull(dtphyTherapy.Rows(i)("SESSIONDESC")) Then
                                 var = 1
                             End If
                             strreturn.AppendLine("<tr>")
                             newdate = CDate(dtphyTherapy.Rows(i)("PHY_RESULTDATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
-                            If Not IsDBNull(dtphyTherapy(i)("PDC_DESC")) Or Not IsDBNull(dtphyTherapy(i)("SRESULT")) Or Not IsDBNull(dtphyTherapy(i)("ADVICE")) Or Not IsDBNull(dtphyTherapy(i)("SESSIONDESC")) Then
+                            If Not IsDBNull(dtphyTherapy.Rows(i)("PDC_DESC")) Or Not IsDBNull(dtphyTherapy.Rows(i)("SRESULT")) Or Not IsDBNull(dtphyTherapy.Rows(i)("ADVICE")) Or Not IsDBNull(dtphyTherapy.Rows(i)("SESSIONDESC")) Then
                                 If lastdate <> newdate Then
                                     ' Only today's group gets the edit icon. Equals compares the
                                     ' full DateTime, so a result date stored with a time of day
@@ -224,8 +224,8 @@ Partial Public Class AjaxRequest
 
 
                             If lastdate <> newdate Then
-                                If Not IsDBNull(dtphyTherapy(i)("sessioncode")) AndAlso (dtphyTherapy(i)("sessioncode") <> 0) AndAlso Not IsDBNull(dtphyTherapy(i)("SESSIONDESC")) Then
-                                    strreturn.AppendLine("<td colspan='1'>Session: " + HttpUtility.HtmlEncode(dtphyTherapy(i)("SESSIONDESC").ToString) + "</td>")
+                                If Not IsDBNull(dtphyTherapy.Rows(i)("sessioncode")) AndAlso (dtphyTherapy.Rows(i)("sessioncode") <> 0) AndAlso Not IsDBNull(dtphyTherapy.Rows(i)("SESSIONDESC")) Then
+                                    strreturn.AppendLine("<td colspan='1'>Session: " + HttpUtility.HtmlEncode(dtphyTherapy.Rows(i)("SESSIONDESC").ToString) + "</td>")
                                 ElseIf var = 1 Then
                                     strreturn.AppendLine("<td colspan='1'></td>")
                                 End If
@@ -234,26 +234,26 @@ Partial Public Class AjaxRequest
                                 ' lastsession holds the previous row's session code. This means a
                                 ' session label appears once per run of rows with the same code
                                 ' within a day.
-                                If Not IsDBNull(dtphyTherapy(i)("sessioncode")) AndAlso (dtphyTherapy(i)("sessioncode") <> 0) AndAlso (lastsession <> dtphyTherapy(i)("sessioncode")) AndAlso Not IsDBNull(dtphyTherapy(i)("SESSIONDESC")) Then
-                                    strreturn.AppendLine("<td colspan='1'>Session: " + HttpUtility.HtmlEncode(dtphyTherapy(i)("SESSIONDESC").ToString) + "</td>")
+                                If Not IsDBNull(dtphyTherapy.Rows(i)("sessioncode")) AndAlso (dtphyTherapy.Rows(i)("sessioncode") <> 0) AndAlso (lastsession <> dtphyTherapy.Rows(i)("sessioncode")) AndAlso Not IsDBNull(dtphyTherapy.Rows(i)("SESSIONDESC")) Then
+                                    strreturn.AppendLine("<td colspan='1'>Session: " + HttpUtility.HtmlEncode(dtphyTherapy.Rows(i)("SESSIONDESC").ToString) + "</td>")
                                 ElseIf var = 1 Then
                                     strreturn.AppendLine("<td colspan='1'></td>")
                                 End If
 
                             End If
 
-                            If Not IsDBNull(dtphyTherapy(i)("PDC_DESC")) Then
-                                strreturn.AppendLine("<td>" + HttpUtility.HtmlEncode(dtphyTherapy(i)("PDC_DESC").ToString) + "</td>")
+                            If Not IsDBNull(dtphyTherapy.Rows(i)("PDC_DESC")) Then
+                                strreturn.AppendLine("<td>" + HttpUtility.HtmlEncode(dtphyTherapy.Rows(i)("PDC_DESC").ToString) + "</td>")
                             ElseIf var = 1 Then
                                 strreturn.AppendLine("<td></td>")
                             End If
-                            If Not IsDBNull(dtphyTherapy(i)("SRESULT")) Then
-                                strreturn.AppendLine("<td style='white-space:pre-wrap;'>" + HttpUtility.HtmlEncode(dtphyTherapy(i)("SRESULT").ToString) + "</td>")
+                            If Not IsDBNull(dtphyTherapy.Rows(i)("SRESULT")) Then
+                                strreturn.AppendLine("<td style='white-space:pre-wrap;'>" + HttpUtility.HtmlEncode(dtphyTherapy.Rows(i)("SRESULT").ToString) + "</td>")
                             ElseIf var = 1 Then
                                 strreturn.AppendLine("<td></td>")
                             End If
-                            If Not IsDBNull(dtphyTherapy(i)("ADVICE")) Then
-                                strreturn.AppendLine("<td style='white-space:pre-wrap;'>" + HttpUtility.HtmlEncode(dtphyTherapy(i)("ADVICE").ToString) + "</td>")
+                            If Not IsDBNull(dtphyTherapy.Rows(i)("ADVICE")) Then
+                                strreturn.AppendLine("<td style='white-space:pre-wrap;'>" + HttpUtility.HtmlEncode(dtphyTherapy.Rows(i)("ADVICE").ToString) + "</td>")
                             ElseIf var = 1 Then
                                 strreturn.AppendLine("<td></td>")
                             End If

@@ -298,20 +298,6 @@ Partial Public Class AjaxRequest
         Return Nothing
     End Function
 
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        ' Convert.ToString turns DBNull and Nothing into an empty string, so null columns render
-        ' as blank cells instead of throwing.
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
-
-    Private Shared Function JsArg(ByVal value As Object) As String
-        ' The value sits inside a JavaScript string literal that is itself inside a double-quoted
-        ' onclick attribute. The browser decodes the HTML entities first and then parses the
-        ' script, so it is JavaScript-escaped first and HTML-encoded second. Swapping the two
-        ' steps would let quotes or backslashes end the literal.
-        Return HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(value)))
-    End Function
-
 #End Region
 
 End Class

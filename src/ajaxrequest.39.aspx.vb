@@ -15,10 +15,6 @@ Imports System.Security.Principal
 Partial Public Class AjaxRequest
     Inherits System.Web.UI.Page
 
-    Private Shared Function JsArg(ByVal value As Object) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(value)).Replace("%", "\u0025"))
-    End Function
-
 #Region "diet"
 
 
@@ -30,7 +26,7 @@ Partial Public Class AjaxRequest
         Dim dt As New DataTable
         Dim stringbuilder As New StringBuilder
         Dim strListItemText As String = ""
-        Dim blObj As New Cylaza.Sysatro.CAS.Domain.HouseKeepingBLL
+        Dim blObj As New Cylaza.Mediware.CAS.Domain.HouseKeepingBLL
         Try
             sFilter = sFilter.ToUpper
             ' Any type other than "D" leaves dt as the empty new table, so nothing is written.
@@ -108,7 +104,7 @@ Partial Public Class AjaxRequest
     ''' placeholder image file is sent instead.
     ''' </summary>
     Private Sub GetDocSignature(ByVal docode As String)
-        Dim blObj As New Cylaza.Sysatro.CAS.Domain.DoctorBLL
+        Dim blObj As New Cylaza.Mediware.CAS.Domain.DoctorBLL
         Dim dt As New DataTable
         Try
             dt = blObj.GetDoctorSignature(docode)
@@ -128,7 +124,7 @@ Partial Public Class AjaxRequest
     ''' Behaves like GetDocSignature, but reads the signature through GetDoctorSignatureforInvst.
     ''' </summary>
     Private Sub GetDocSignatureforInvst(ByVal docode As String)
-        Dim blObj As New Cylaza.Sysatro.CAS.Domain.DoctorBLL
+        Dim blObj As New Cylaza.Mediware.CAS.Domain.DoctorBLL
         Dim dt As New DataTable
         Try
             dt = blObj.GetDoctorSignatureforInvst(docode)
@@ -153,7 +149,7 @@ Partial Public Class AjaxRequest
         Dim dt As New DataTable
         Dim stringbuilder As New StringBuilder
         Dim strListItemText As String = ""
-        Dim blObj As New Cylaza.Sysatro.CAS.Domain.LaundryBLL
+        Dim blObj As New Cylaza.Mediware.CAS.Domain.LaundryBLL
         Try
             sFilter = sFilter.ToUpper
             ' With senderName "NA", the department query receives "uniformRequestHRHOD" as its
@@ -221,7 +217,7 @@ Partial Public Class AjaxRequest
         Dim dt As New DataTable
         Dim stringbuilder As New StringBuilder
         Dim strListItemText As String = ""
-        Dim blObj As New Cylaza.Sysatro.CAS.Domain.LaundryBLL
+        Dim blObj As New Cylaza.Mediware.CAS.Domain.LaundryBLL
         Try
             sFilter = sFilter.ToUpper
 
@@ -269,7 +265,7 @@ Partial Public Class AjaxRequest
         Dim dt As New DataTable
         Dim stringbuilder As New StringBuilder
         Dim strListItemText As String = ""
-        Dim blObj As New Cylaza.Sysatro.CAS.Domain.LaundryBLL
+        Dim blObj As New Cylaza.Mediware.CAS.Domain.LaundryBLL
         Dim Stock As String = ""
         Try
             sFilter = sFilter.ToUpper
@@ -312,7 +308,7 @@ Partial Public Class AjaxRequest
         Dim dt As New DataTable
         Dim stringbuilder As New StringBuilder
         Dim strListItemText As String = ""
-        Dim blObj As New Cylaza.Sysatro.CAS.Domain.LaundryBLL
+        Dim blObj As New Cylaza.Mediware.CAS.Domain.LaundryBLL
         Dim genFunObj As New GenFunction
         Dim newDate As DateTime
         Try
@@ -366,7 +362,7 @@ Partial Public Class AjaxRequest
         Dim dt As New DataTable
         Dim stringbuilder As New StringBuilder
         Dim strListItemText As String = ""
-        Dim blObj As New Cylaza.Sysatro.CAS.Domain.LaundryBLL
+        Dim blObj As New Cylaza.Mediware.CAS.Domain.LaundryBLL
         Try
             sFilter = sFilter.ToUpper
             Dim sAddFilter As String = ""
@@ -421,7 +417,7 @@ Partial Public Class AjaxRequest
         Dim dt As New DataTable
         Dim stringbuilder As New StringBuilder
         Dim strListItemText As String = ""
-        Dim blObj As New Cylaza.Sysatro.CAS.Domain.LaundryBLL
+        Dim blObj As New Cylaza.Mediware.CAS.Domain.LaundryBLL
         Try
             ' Upper-casing happens only for a non-empty filter. An empty filter still splits into
             ' one empty word, which is skipped.

@@ -262,7 +262,7 @@ Partial Public Class AjaxRequest
                                             ' first-week arguments of DateDiff have no effect on
                                             ' the result.
                                             nAppDurtn = DateAndTime.DateDiff(DateInterval.Minute, CDate(dr(0)("CSN_STIME")), CDate(dr(0)("CSN_ETIME")),
-                                                                             FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                                                                             Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
                                             ' The span counts both ends, so leave from 09:00 to
                                             ' 10:00 at 15-minute slots gives 60 / 15 + 1 = 5
                                             ' slots, and the next slot drawn is 10:15. Assigning
@@ -294,7 +294,7 @@ Partial Public Class AjaxRequest
 
                                         If (drBlk.Count > 0) Then
                                             nseconds = DateAndTime.DateDiff(DateInterval.Minute, CDate(drBlk(0)("AB_AppFrom")), CDate(drBlk(0)("AB_AppTo")),
-                                                                                FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                                                                                Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
                                             ' Same inclusive span rule as leave. A block from
                                             ' 10:00 to 10:30 at 15 minutes gives 3 slots and a
                                             ' height of 25 * 3 - 2 = 73 px.
@@ -319,7 +319,7 @@ Partial Public Class AjaxRequest
                                                 ' block plus one slot is no earlier than now plus
                                                 ' the grace days. The block's end time is taken onto
                                                 ' the selected date.
-                                                If Date.TryParseExact(dSelDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + " " + CType(drBlk(0)("AB_AppTo"), Date).ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AdjustToUniversal, newdate) Then
+                                                If Date.TryParseExact(dSelDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + " " + CType(drBlk(0)("AB_AppTo"), Date).ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, newdate) Then
                                                     newdate = newdate.AddMinutes(eachData("SlotDuation"))
                                                     If newdate >= Date.Now.AddDays(sAppGraceTime) Then sClass = sClass + " UnBlockEvent"
                                                 End If
@@ -343,7 +343,7 @@ Partial Public Class AjaxRequest
                                             dataformat = ""
                                         ElseIf ((dSelTime >= eachData("BreakStartTime")) And (dSelTime < eachData("BreakEndTime"))) Then
                                             nAppDurtn = DateAndTime.DateDiff(DateInterval.Minute, CDate(eachData("BreakStartTime")), CDate(eachData("BreakEndTime")),
-                                                                             FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                                                                             Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
                                             ' Unlike leave and blocks, there is no +1 here because
                                             ' BreakEndTime is exclusive. A 13:00 to 14:00 break at
                                             ' 15-minute slots covers 4 slots, and drawing resumes
@@ -409,7 +409,7 @@ Partial Public Class AjaxRequest
                                                                     ' earlier than now plus the grace days.
                                                                     ' NewRegistration also requires the slot to fall on
                                                                     ' exactly today plus the grace days.
-                                                                    If Date.TryParseExact(dSelDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + " " + dSelTime.ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AdjustToUniversal, newdate) Then
+                                                                    If Date.TryParseExact(dSelDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + " " + dSelTime.ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, newdate) Then
                                                                         If newdate >= Date.Now.AddDays(sAppGraceTime) Then
                                                                             sClass = sClass + " NewEvent"
                                                                             If ADC_NewReg.Add Then
@@ -463,7 +463,7 @@ Partial Public Class AjaxRequest
                                                         If (LastSLNo <> drDoc("ApBk_SLNO")) Then
 
                                                             nAppDurtn = DateAndTime.DateDiff(DateInterval.Minute, CDate(drDoc("ApBk_AppFrom")), CDate(drDoc("ApBk_AppTo")),
-                                                                                             FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                                                                                             Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
                                                             ' Same inclusive span rule as leave and blocks. Only
                                                             ' the height of this div reflects the span, because
                                                             ' the cursor still moves one slot.
@@ -631,7 +631,7 @@ Partial Public Class AjaxRequest
                                                             If drDoc("ApBk_AppArrivalMark") = "N" Then
                                                                 If ADC_Rights.Edit = True Then
                                                                     Dim newdate As DateTime
-                                                                    If Date.TryParseExact(dSelDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + " " + dSelTime.ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AdjustToUniversal, newdate) Then
+                                                                    If Date.TryParseExact(dSelDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + " " + dSelTime.ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, newdate) Then
                                                                         If newdate >= Date.Now.AddDays(sAppGraceTime) Then sClass = sClass + " EditEvent"
                                                                     End If
 
@@ -694,7 +694,7 @@ Partial Public Class AjaxRequest
 
                                                             If ADC_Rights.Add = True Then
                                                                 Dim newdate As DateTime
-                                                                If Date.TryParseExact(dSelDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + " " + dSelTime.ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AdjustToUniversal, newdate) Then
+                                                                If Date.TryParseExact(dSelDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + " " + dSelTime.ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, newdate) Then
                                                                     If newdate >= Date.Now.AddDays(sAppGraceTime) Then
                                                                         sClass = sClass + " NewEvent"
                                                                         If ADC_NewReg.Add Then
@@ -737,7 +737,7 @@ Partial Public Class AjaxRequest
                                                         If (LastSpSLNo <> drDoc("ApBk_SLNO")) Then
 
                                                             nAppDurtn = DateAndTime.DateDiff(DateInterval.Minute, CDate(drDoc("ApBk_AppFrom")), CDate(drDoc("ApBk_AppTo")),
-                                                                                             FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                                                                                             Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
                                                             nAppDuration = (nAppDurtn / eachData("SlotDuation")) + 1
 
                                                             dataformat = "data-date='" & eachData("datestring") & "'"
@@ -880,7 +880,7 @@ Partial Public Class AjaxRequest
 
                                                                     If ADC_Rights.Edit = True Then
                                                                         Dim newdate As DateTime
-                                                                        If Date.TryParseExact(dSelDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + " " + dSelTime.ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AdjustToUniversal, newdate) Then
+                                                                        If Date.TryParseExact(dSelDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + " " + dSelTime.ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, newdate) Then
                                                                             If newdate >= Date.Now.AddDays(sAppGraceTime) Then sClass = sClass + " EditEvent"
                                                                         End If
 
@@ -936,7 +936,7 @@ Partial Public Class AjaxRequest
                                                 Dim sClass = "AppNewSlot gray WCPer "
                                                 If ADC_Rights.Add = True Then
                                                     Dim newdate As DateTime
-                                                    If Date.TryParseExact(dSelDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + " " + dSelTime.ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AdjustToUniversal, newdate) Then
+                                                    If Date.TryParseExact(dSelDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + " " + dSelTime.ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, newdate) Then
                                                         If newdate >= Date.Now.AddDays(sAppGraceTime) Then
                                                             sClass = sClass + " NewEvent"
                                                             If ADC_NewReg.Add Then

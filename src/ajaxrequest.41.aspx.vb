@@ -22,16 +22,6 @@ Imports Cylaza.Mediware.CAS.Core
 Partial Public Class AjaxRequest
     Inherits System.Web.UI.Page
 
-    Private Shared Function JsArg(ByVal value As Object) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(value)).Replace("%", "\u0025"))
-    End Function
-
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        ' Used for element text only. Convert.ToString turns Nothing and DBNull into an empty
-        ' cell.
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
-
 
     Private Sub NS_GetAnaesType(ByVal Txid As String, Optional ByVal SearchVal As String = "")
         Dim objTable As New DataTable

@@ -16,18 +16,6 @@ Partial Public Class AjaxRequest
     Inherits System.Web.UI.Page
 
     ''' <summary>
-    ''' Encodes in two layers because the value lands inside a javascript: URL in an href attribute.
-    ''' The JavaScript escape is applied first, so quotes and backslashes can't end the string
-    ''' literal. Percent signs become %25 because the browser percent-decodes a javascript: URL
-    ''' before running it; "50%" is sent as "50%25" and runs as "50%". HTML encoding comes last so
-    ''' the attribute's own decoding happens first.
-    ''' </summary>
-    Private Shared Function ScriptArg(ByVal value As Object) As String
-        Dim text As String = HttpUtility.JavaScriptStringEncode(Convert.ToString(value))
-        Return HttpUtility.HtmlEncode(text.Replace("%", "%25"))
-    End Function
-
-    ''' <summary>
     ''' Both the text and the search word are HTML-encoded, so the word is matched against the same
     ''' encoded form that is displayed.
     ''' </summary>

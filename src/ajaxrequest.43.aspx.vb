@@ -112,9 +112,6 @@ Partial Public Class AjaxRequest
         End Try
     End Sub
 
-    Private Shared Function JsArg(ByVal value As Object) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(value)).Replace("%", "\u0025"))
-    End Function
 #End Region
 
     Private Sub Bbank_BagsForScreening(ByVal RackID As String, Category As String, sWord As String)

@@ -27,21 +27,6 @@ Partial Class AjaxRequest
     Inherits System.Web.UI.Page
 
     ''' <summary>
-    ''' Convert.ToString turns Nothing and DBNull into an empty string, so null columns render as
-    ''' empty text and not as an error.
-    ''' </summary>
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
-
-    Private Shared Function ScriptArg(ByVal value As Object) As String
-        ' Encoding order matters here. The value sits in a JavaScript string inside an HTML
-        ' attribute. The browser decodes the attribute first and then parses the script, so the
-        ' JavaScript escaping has to happen first and the attribute encoding second.
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(value)))
-    End Function
-
-    ''' <summary>
     ''' Writes an HTML list of doctors matching sWord directly to the response. Each item calls
     ''' InsertDoctor with the name and code. An empty result writes a single "No Data Found" item.
     ''' Errors are logged, and nothing is written for them.

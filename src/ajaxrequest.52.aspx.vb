@@ -147,10 +147,6 @@ Partial Class AjaxRequest
         End Try
     End Sub
 
-    Private Shared Function JsArg(ByVal value As Object) As String
-        Return HttpUtility.JavaScriptStringEncode(Convert.ToString(value))
-    End Function
-
     Private Function CheckPatientForInfectiousDisease(ByVal PtNo As String) As String
         Dim objInfectiousDises As New Cylaza.Mediware.CAS.Domain.InfectiousDiseasesBLL
         Dim Result As String = ""

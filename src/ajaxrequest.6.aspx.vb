@@ -175,7 +175,7 @@ Partial Public Class AjaxRequest
 
                         Sb.AppendLine("</div>")
                         ' Check its holiday
-                        dtAppLeaveData = (New Cylaza.Sysatro.CAS.Domain.AppointmentBLL).GetDoctorsLeaveFortheDay(_doctor, DAppDateEnd, CStr(Session("HoCode")))
+                        dtAppLeaveData = (New Cylaza.Mediware.CAS.Domain.AppointmentBLL).GetDoctorsLeaveFortheDay(_doctor, DAppDateEnd, CStr(Session("HoCode")))
                         DoctorName = ""
                         If Not IsNothing(dtHospHoliday) Then
                             If dtHospHoliday.Rows.Count > 0 Then

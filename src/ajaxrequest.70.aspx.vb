@@ -68,10 +68,6 @@ Partial Public Class AjaxRequest
         End Try
     End Sub
 
-    Private Shared Function JsArg(ByVal value As String) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(value).Replace("%", "%25"))
-    End Function
-
     Private Sub GetDiscardReason(ByVal sWord As String)
         Dim objFunc As New GenFunction
         Dim objBloodBankBLL As New BloodBankBLL

@@ -361,15 +361,6 @@ Partial Public Class AjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Every database value goes through here before it is placed in markup. Convert.ToString turns
-    ''' DBNull and Nothing into an empty string, and HtmlEncode escapes characters such as &lt; and
-    ''' &amp; so stored text is shown as text.
-    ''' </summary>
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
-
 #End Region
 
 End Class

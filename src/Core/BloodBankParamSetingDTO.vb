@@ -1,0 +1,8 @@
+Namespace Cylaza.Mediware.CAS.Core
+
+    Public Class BloodBankParamSetingDTO
+
+
+    End Class
+
+End Namespace

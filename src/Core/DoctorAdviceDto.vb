@@ -1,0 +1,8 @@
+Namespace Cylaza.Mediware.CAS.Core
+
+    Public Class DoctorAdviceDto
+
+
+    End Class
+
+End Namespace

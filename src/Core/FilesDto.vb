@@ -1,0 +1,8 @@
+Namespace Cylaza.Mediware.CAS.Core
+
+    Public Class FilesDto
+
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Cylaza.Mediware.CAS.Core
+
+    Public Class HospitalDto
+
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Cylaza.Mediware.CAS.Core
+
+    Public Class VisitDto
+
+
+    End Class
+
+End Namespace

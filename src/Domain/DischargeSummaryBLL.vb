@@ -1,0 +1,31 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class DischargeSummaryBLL
+
+        Public Sub DeletePatientFile(ByVal fileid As String)
+            Throw New NotImplementedException()
+        End Sub
+
+        Public Function GetDischargeSummaryDept(ByVal sFilter As String, ByVal mhCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetEmployeMaster(ByVal sWord As String, ByVal value2 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetReffDoctors(ByVal sWord As String, ByVal value2 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetTemplateDesc(ByVal sDpcode As String, ByVal sWord As String, ByVal sActiveOnly As String, ByVal value4 As Boolean) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function Loadfile(ByVal pT_NO As String, ByVal dsslno As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+    End Class
+
+End Namespace

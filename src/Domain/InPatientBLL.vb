@@ -1,0 +1,83 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class InPatientBLL
+
+        Public Shared Function GetBedDetailsOfPatientByIpNo(ByVal iPNO As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetBedStatus(ByVal outletCode As String, ByVal strCondition As String, ByVal value3 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetCategoryListByLabCode(ByVal labCode As String, ByVal searchval As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetDischargeRequestDetails(ByVal ipno As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetEMRInPatientList(ByVal doCode As String, ByVal dtToDate As Date, ByVal value3 As String, ByVal refSearch As String, ByVal dichargeHours As Object, ByVal value6 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetInPatientList(ByVal outletCode As String, ByVal nSCode As String, ByVal dISCHARGEDPATIENTS As Object, ByVal dgtimelimit As Date, ByVal value5 As Boolean, ByVal value6 As String, ByVal value7 As String, ByVal value8 As String, ByVal value9 As Boolean, ByVal value10 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function GetNSDiagnosisList(ByVal ptNo As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function GetNSOPDiagnosisList(ByVal ptNo As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function GetPendingShiftRequests(ByVal hoCode As String, ByVal ouCode As String, ByVal value3 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetProcedureList(ByVal catCode As String, ByVal labCode As String, ByVal searchVal As String, ByVal hocodeIs As String, ByVal priceClass As String, ByVal doCode As String, ByVal favChkd As Boolean, ByVal consultType As String, ByVal resCode As String, ByVal repCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetProcedureTime(ByVal searchval As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetRelieveRequestCloseList(ByVal outletCode As String, ByVal searchText As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetRelieveRequestList(ByVal outletCode As String, ByVal searchText As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function GetRmallDetails(ByVal value1 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function IsMigratedData(ByVal pt_no As String, ByVal ipno As String) As String
+            Throw New NotImplementedException()
+        End Function
+
+        Public Sub RelieveRequestClose(ByVal ip_no As String, ByVal seriano As String, ByVal rRRemarks As String, ByVal minValue As Object)
+            Throw New NotImplementedException()
+        End Sub
+
+        Public Shared Function SearchRoom(ByVal search_Code As String, Optional ByVal value2 As String = "", Optional ByVal nsCode As String = "", Optional ByVal value4 As Object = Nothing, Optional ByVal rtCode As String = "") As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function SearchRoomCategory(ByVal search_Code As String, ByVal hoCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function SearchRoomType(ByVal search_Code As String, ByVal hoCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,39 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class InvestigationBLL
+
+        Public Function AddRemoveFavourites(ByVal pdCode As String, ByVal doCode As String, ByVal sMode As String, ByVal consultType As String, ByVal coCode As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetGroupwiseProcedures(ByVal value1 As String, ByVal sWord As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function GetOutsideProcedure(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String, ByVal fromOPDate As Object, ByVal toOPDate As Date, ByVal value7 As Integer, ByVal nSCode As String, ByVal value9 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function GetResultAlerts(ByVal doCode As String, ByVal value2 As String, ByVal pt_no As String, ByVal ns_Code As String, ByVal ouCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetResultCount(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String) As Integer
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetResults(ByVal doCode As String, ByVal pt_no As String, ByVal value3 As String, ByVal value4 As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal status As Integer, ByVal nSCode As String, ByVal value9 As String, ByVal value10 As Object, ByVal value11 As String, ByVal value12 As Object, ByVal value13 As String, ByVal value14 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function LoadNursProcedures(ByVal searchVal As String, ByVal ouCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function LoadProcedureForFavourite(ByVal doCode As String, ByVal value2 As String, ByVal sWord As String, ByVal value4 As Boolean, ByVal value5 As String, ByVal value6 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,71 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class MedicineBLL
+
+        Public Function CheckAgeGroupWiseMedBlocked(ByVal value1 As Object, ByVal value2 As String) As Object
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetDosageDesc(ByVal fMCode As String, ByVal filter As String, ByVal value3 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function GetDrugDbCode(ByVal requestType As String, ByVal requestId As Object, ByVal externalMedicine As Boolean) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetExternalMedicineItems(ByVal sMode As String, ByVal doCode As String, ByVal bFavourite As Boolean, ByVal value4 As String, ByVal sFilter As String, ByVal searchMode As Boolean, ByVal enableAllergyDisp As Boolean, ByVal pt_no As String, ByVal genericCode As String, ByVal oraConn As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetFluidsType(ByVal sWord As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetFrequency(ByVal sWord As String, ByVal prescRegLang As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function GetGenericItems(ByVal doCode As String, ByVal bFavourite As Boolean, ByVal sWord As String, ByVal enableAllergyDisp As Boolean, ByVal pt_No As String, ByVal showPharmacywisemedicine As Boolean, ByVal pharmacyCode As String, ByVal isLoadPrcdAndMedcs As Boolean) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetGenericWithSortOrder(ByVal doCode As String, ByVal bFavourite As Boolean, ByVal sFilter As String, ByVal allergyDisp As Boolean, ByVal pt_No As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetMedCategory(ByVal sWord As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetMedGroup(ByVal value1 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function GetMedicineItems(ByVal doCode As String, ByVal bFavourite As Boolean, ByVal consultType As String, ByVal genericCode As String, ByVal sWord As String, ByVal pharmacyCode As String, ByVal value7 As String, ByVal anyWhereSearch As Object, ByVal value9 As Integer, ByVal enableAllergyDisp As Boolean, ByVal pt_No As String, ByVal showStoreStock As Boolean, ByVal cbHideNonSaleable As Boolean, ByVal value14 As Boolean, ByVal accessFrom As String, ByVal schemeCode As String, ByVal insured As Object, ByVal showPharmacywisemedicine As Boolean, ByVal oraConn As String, ByVal showAllPharmacyStockInPresc As String, ByVal value21 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetMedicineWithSortOrder(ByVal doCode As String, ByVal bFavourite As Boolean, ByVal consultType As String, ByVal genericCode As String, ByVal sFilter As String, ByVal pharmacyCode As String, ByVal value7 As String, ByVal anyWhereSearch As String, ByVal value9 As Integer, ByVal allergyDisp As Boolean, ByVal pt_No As String, ByVal showStoreStock As Object, ByVal bHidenonsaleable As Boolean, ByVal oraConn As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetRemarks(ByVal sWord As String, ByVal prescRegLang As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetRoute(ByVal sWord As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GettemplateGenerics(ByVal pt_no As String, ByVal tempCode As String, ByVal doCode As String, ByVal sWord As String, ByVal allergyDisp As Boolean) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetUOM(ByVal sWord As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+    End Class
+
+End Namespace

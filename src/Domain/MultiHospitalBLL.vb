@@ -1,0 +1,8 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class MultiHospitalBLL
+
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class NSBloodTransfusionMonitoringBLL
+
+
+    End Class
+
+End Namespace

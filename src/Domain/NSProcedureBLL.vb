@@ -1,0 +1,23 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class NSProcedureBLL
+
+        Public Function GetItems(ByVal value1 As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As Object, ByVal today As Date, ByVal value6 As String, ByVal value7 As String, ByVal value8 As Integer, ByVal querySample As String, ByVal ouCode As String, ByVal ns_Code As String, ByVal value12 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetNursingStations(ByVal sWord As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetProcedureFrequencyList(ByVal sWord As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetUsers(ByVal sWord As String, ByVal value2 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,39 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class OpConsultBLL
+
+        Public Function DeleteInsClaimForm(ByVal ptno As String, ByVal visitNo As String, ByVal fileid As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function EMR_LoadTreatment_Sum(ByVal pt_no As String, ByVal doCode As String, ByVal opn_key As String, ByVal multiVitals As String, ByVal visitSlNo As String, ByVal exmSum As String, ByVal hIDEPRESCRIPTION As String, ByVal visitDate As String, ByVal eX As String, ByVal hospId As String, ByVal from As String, ByVal visitSlno2 As String, ByVal mode As String, ByVal value14 As String, ByVal cmodule As String, ByVal prescCapital As String) As Object
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function EMR_UpdateMLC(ByVal pTNO As String, ByVal vSCSLNO As String, ByVal mLCFLAG As String) As String
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetAdmissionHistoryTemplate(ByVal sWord As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetInsClaimFormList(ByVal patientNo As String, ByVal visitNo As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function GetOpConsultation(ByVal visitNo As String, ByVal ptNo As String, ByVal doCode As String, ByVal value4 As String) As OpConsultDto
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetPatientAppointmentNotes(ByVal ptno As String, ByVal dt As Date, ByVal bkslno As Double) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetReferenceDetails(ByVal ptno As String, ByVal visitNo As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,43 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class PatientBLL
+
+        Public Function GetAssesmentPlan(ByVal ipNo As String, ByVal ednType As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetDocWisePatientRemarks(ByVal ptNo As String, ByVal docode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function GetPatientById(ByVal ptNo As String, Optional ByVal value2 As String = "", Optional ByVal visitNo As String = "", Optional ByVal value4 As String = "", Optional ByVal value5 As String = "") As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetPatientCardListDt(ByVal sFilter1 As String, ByVal indexNo As Integer) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetPatientExternalAdmit(ByVal visitNo As String, ByVal docCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetPatientRelations(ByVal sPatiantno As String, ByVal value2 As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function LoadApproxDisDate(ByVal ptNo As String, ByVal visitNo As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Sub PatientExternalAdmitCancel(ByVal visitNo As String, ByVal docCode As String)
+            Throw New NotImplementedException()
+        End Sub
+
+        Public Sub RemoveFlagPatientInfoAccess(ByVal userCode As Object, ByVal hoCode As Object, ByVal value3 As String)
+            Throw New NotImplementedException()
+        End Sub
+
+    End Class
+
+End Namespace

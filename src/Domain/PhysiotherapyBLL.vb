@@ -1,0 +1,43 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class PhysiotherapyBLL
+
+        Public Function GetPhysiodetailsofpatient(ByVal pT_NO As String, ByVal dVisitDate As Date, ByVal doCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function GetPhysioDocType(ByVal doCode As String) As String
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetPhysioTherapyDiagnosis(ByVal physioCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetPhysioTherapyEquipments() As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetPhysioTherapyProcedures(ByVal physioCode As String, ByVal doDate As Date, ByVal psnNo As Object, ByVal sWord As String, ByVal pt_No As String, ByVal oPIP As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function Physiotherapy(ByVal physioCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function PhysioTherapyDoctors(Optional ByVal sWord As String = "", Optional ByVal sUsercode As String = "") As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function PhysiotherapyPendingList(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String, ByVal value5 As String, ByVal value6 As String, ByVal value7 As Object, ByVal today As Date, ByVal value9 As String) As Object
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function PhysioTherapyResult(ByVal physioCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class VisitBLL
+
+
+    End Class
+
+End Namespace
