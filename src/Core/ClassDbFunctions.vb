@@ -1,9 +1,11 @@
 Namespace Cylaza.Mediware.CAS.Core
 
+    ''' <summary>The helpers of the clinical summaries for values read from the database.</summary>
     Public Class ClassDbFunctions
 
-        Public Function GetDateString(ByVal value1 As Object, ByVal value2 As String) As String
-            Throw New NotImplementedException()
+        ''' <summary>A date column's value written in sFormat; "" for DBNull.</summary>
+        Public Function GetDateString(ByVal oDate As Object, ByVal sFormat As String) As String
+            Return GenFunction.GetDateString(oDate, sFormat)
         End Function
 
     End Class

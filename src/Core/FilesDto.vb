@@ -2,6 +2,10 @@ Namespace Cylaza.Mediware.CAS.Core
 
     Public Class FilesDto
 
+        Public Enum FileTypes
+            None = 0
+        End Enum
+
 
     End Class
 

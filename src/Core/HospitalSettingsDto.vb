@@ -2,13 +2,20 @@ Namespace Cylaza.Mediware.CAS.Core
 
     Public Class HospitalSettingsDto
 
-        Public Property AppointmentMode As Object
+        Public Enum AppointmentModes
+            SlotBased = 0
+            APPToken = 1
+            ScheduleMode = 2
+            SessionBasedMode = 3
+        End Enum
+
+        Public Property AppointmentMode As AppointmentModes
 
         Public Property CentralHospital As Boolean
 
         Public Property DefaultUnitOfTemp As String
 
-        Public Property DichargeHours As Object
+        Public Property DichargeHours As Integer
 
         Public Property Docwisepatremarks As String
 
@@ -20,7 +27,7 @@ Namespace Cylaza.Mediware.CAS.Core
 
         Public Property HideDrHomePageData As String
 
-        Public Property HospitalDecimal As Object
+        Public Property HospitalDecimal As Integer
 
         Public Property Pharmacywisemedicine As Boolean
 
@@ -30,7 +37,7 @@ Namespace Cylaza.Mediware.CAS.Core
 
         Public Property ShowPatientTypeInList As String
 
-        Public Property TimeformatCAS As Object
+        Public Property TimeformatCAS As String
 
         Public Property WebImagePath As String
 

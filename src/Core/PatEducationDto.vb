@@ -2,6 +2,10 @@ Namespace Cylaza.Mediware.CAS.Core
 
     Public Class PatEducationDto
 
+        Public Enum ShareTypes
+            None = 0
+        End Enum
+
 
     End Class
 

@@ -30,8 +30,22 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetHospitalSettings() As Object
-            Throw New NotImplementedException()
+        ''' <summary>
+        ''' The settings of the hospital, from its row of HOSPITAL_SETTINGS: each column fills the
+        ''' property of HospitalSettingsDto that has its name.
+        ''' </summary>
+        Public Shared Function GetHospitalSettings() As HospitalSettingsDto
+            Dim settings As New HospitalSettingsDto
+            Dim dt As DataTable = DataHelper.GetTable("SELECT * FROM HOSPITAL_SETTINGS ORDER BY HS_SLNO LIMIT 1")
+            If dt.Rows.Count = 0 Then Return settings
+            For Each col As DataColumn In dt.Columns
+                Dim prop = GetType(HospitalSettingsDto).GetProperty(col.ColumnName, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
+                If prop IsNot Nothing AndAlso Not IsDBNull(dt.Rows(0)(col)) Then
+                    Dim t As Type = If(prop.PropertyType.IsEnum, [Enum].GetUnderlyingType(prop.PropertyType), prop.PropertyType)
+                    prop.SetValue(settings, Convert.ChangeType(dt.Rows(0)(col), t))
+                End If
+            Next
+            Return settings
         End Function
 
         Public Function GetInsurance(ByVal sWord As String) As DataTable

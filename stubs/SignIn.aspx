@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="false" EnableSessionState="True" Inherits="Stubs.SignIn" %>
