@@ -2,7 +2,7 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class CareDeskBLL
 
-        Public Shared Function EMR_NursesAssessment(ByVal pt_no As String, ByVal doCode As String, ByVal opn_key As String, ByVal hoCode As String, ByVal cModule As String, ByVal visitNo As String, ByVal entryDate As String, ByVal entryFrom As String, ByVal value9 As String) As Object
+        Public Function EMR_NursesAssessment(ByVal pt_no As String, ByVal doCode As String, ByVal opn_key As String, ByVal hoCode As String, ByVal cModule As String, ByVal visitNo As String, ByVal entryDate As String, ByVal entryFrom As String, ByVal value9 As String) As Object
             Throw New NotImplementedException()
         End Function
 

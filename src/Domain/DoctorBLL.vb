@@ -30,7 +30,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetDatatable(ByVal lWhere As String, Optional ByVal hoCode As String = "", Optional ByVal vstType As String = "", Optional ByVal favourite As String = "") As DataTable
+        Public Function GetDatatable(ByVal lWhere As String, Optional ByVal hoCode As String = "", Optional ByVal vstType As String = "", Optional ByVal favourite As String = "") As DataTable
             Throw New NotImplementedException()
         End Function
 

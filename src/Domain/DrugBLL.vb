@@ -2,7 +2,7 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class DrugBLL
 
-        Public Shared Function GetBroghtDrugApprovalList(ByVal doCode As String, ByVal value2 As String) As Object
+        Public Function GetBroghtDrugApprovalList(ByVal doCode As String, ByVal value2 As String) As Object
             Throw New NotImplementedException()
         End Function
 

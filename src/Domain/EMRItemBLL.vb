@@ -30,11 +30,11 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetDictionaryWords(ByVal value1 As Object, ByVal value2 As Integer) As DataTable
+        Public Function GetDictionaryWords(ByVal value1 As Object, ByVal value2 As Integer) As DataTable
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetEmrItems(ByVal emrType As Object, ByVal doCode As String, ByVal sFilter As String, ByVal value4 As String) As DataTable
+        Public Function GetEmrItems(ByVal emrType As Object, ByVal doCode As String, ByVal sFilter As String, ByVal value4 As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
@@ -46,7 +46,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetTemplates(ByVal sectionCode As String, ByVal sWord As String, ByVal value3 As String, ByVal doCode As String, ByVal value5 As Boolean) As DataTable
+        Public Function GetTemplates(ByVal sectionCode As String, ByVal sWord As String, ByVal value3 As String, ByVal doCode As String, ByVal value5 As Boolean) As DataTable
             Throw New NotImplementedException()
         End Function
 

@@ -10,7 +10,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetIPConsultation(ByVal ipNo As String, ByVal pt_no As String, ByVal doCode As String) As IPConsultDto
+        Public Function GetIPConsultation(ByVal ipNo As String, ByVal pt_no As String, ByVal doCode As String) As IPConsultDto
             Throw New NotImplementedException()
         End Function
 

@@ -22,11 +22,11 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function LoadDietDetails(ByVal value1 As Object) As DataTable
+        Public Function LoadDietDetails(ByVal value1 As Object) As DataTable
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function LoadDietmasterDetails(ByVal inPatDietBookingDto As InPatDietBookingDto) As Object
+        Public Function LoadDietmasterDetails(ByVal inPatDietBookingDto As InPatDietBookingDto) As Object
             Throw New NotImplementedException()
         End Function
 

@@ -2,7 +2,7 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class InPatientBLL
 
-        Public Shared Function GetBedDetailsOfPatientByIpNo(ByVal iPNO As String) As DataTable
+        Public Function GetBedDetailsOfPatientByIpNo(ByVal iPNO As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
@@ -26,15 +26,15 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetNSDiagnosisList(ByVal ptNo As String) As DataTable
+        Public Function GetNSDiagnosisList(ByVal ptNo As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetNSOPDiagnosisList(ByVal ptNo As String) As DataTable
+        Public Function GetNSOPDiagnosisList(ByVal ptNo As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetPendingShiftRequests(ByVal hoCode As String, ByVal ouCode As String, ByVal value3 As String) As DataTable
+        Public Function GetPendingShiftRequests(ByVal hoCode As String, ByVal ouCode As String, ByVal value3 As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
@@ -54,11 +54,11 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetRmallDetails(ByVal value1 As String) As DataTable
+        Public Function GetRmallDetails(ByVal value1 As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function IsMigratedData(ByVal pt_no As String, ByVal ipno As String) As String
+        Public Function IsMigratedData(ByVal pt_no As String, ByVal ipno As String) As String
             Throw New NotImplementedException()
         End Function
 
@@ -66,7 +66,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Sub
 
-        Public Shared Function SearchRoom(ByVal search_Code As String, Optional ByVal value2 As String = "", Optional ByVal nsCode As String = "", Optional ByVal value4 As Object = Nothing, Optional ByVal rtCode As String = "") As DataTable
+        Public Function SearchRoom(ByVal search_Code As String, Optional ByVal value2 As String = "", Optional ByVal nsCode As String = "", Optional ByVal value4 As Object = Nothing, Optional ByVal rtCode As String = "") As DataTable
             Throw New NotImplementedException()
         End Function
 

@@ -10,11 +10,11 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetOutsideProcedure(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String, ByVal fromOPDate As Object, ByVal toOPDate As Date, ByVal value7 As Integer, ByVal nSCode As String, ByVal value9 As String) As DataTable
+        Public Function GetOutsideProcedure(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String, ByVal fromOPDate As Object, ByVal toOPDate As Date, ByVal value7 As Integer, ByVal nSCode As String, ByVal value9 As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetResultAlerts(ByVal doCode As String, ByVal value2 As String, ByVal pt_no As String, ByVal ns_Code As String, ByVal ouCode As String) As DataTable
+        Public Function GetResultAlerts(ByVal doCode As String, ByVal value2 As String, ByVal pt_no As String, ByVal ns_Code As String, ByVal ouCode As String) As DataTable
             Throw New NotImplementedException()
         End Function
 

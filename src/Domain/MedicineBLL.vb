@@ -10,7 +10,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetDrugDbCode(ByVal requestType As String, ByVal requestId As Object, ByVal externalMedicine As Boolean) As DataTable
+        Public Function GetDrugDbCode(ByVal requestType As String, ByVal requestId As Object, ByVal externalMedicine As Boolean) As DataTable
             Throw New NotImplementedException()
         End Function
 
@@ -26,7 +26,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetGenericItems(ByVal doCode As String, ByVal bFavourite As Boolean, ByVal sWord As String, ByVal enableAllergyDisp As Boolean, ByVal pt_No As String, ByVal showPharmacywisemedicine As Boolean, ByVal pharmacyCode As String, ByVal isLoadPrcdAndMedcs As Boolean) As DataTable
+        Public Function GetGenericItems(ByVal doCode As String, ByVal bFavourite As Boolean, ByVal sWord As String, ByVal enableAllergyDisp As Boolean, ByVal pt_No As String, ByVal showPharmacywisemedicine As Boolean, ByVal pharmacyCode As String, ByVal isLoadPrcdAndMedcs As Boolean) As DataTable
             Throw New NotImplementedException()
         End Function
 
@@ -42,7 +42,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetMedicineItems(ByVal doCode As String, ByVal bFavourite As Boolean, ByVal consultType As String, ByVal genericCode As String, ByVal sWord As String, ByVal pharmacyCode As String, ByVal value7 As String, ByVal anyWhereSearch As Object, ByVal value9 As Integer, ByVal enableAllergyDisp As Boolean, ByVal pt_No As String, ByVal showStoreStock As Boolean, ByVal cbHideNonSaleable As Boolean, ByVal value14 As Boolean, ByVal accessFrom As String, ByVal schemeCode As String, ByVal insured As Object, ByVal showPharmacywisemedicine As Boolean, ByVal oraConn As String, ByVal showAllPharmacyStockInPresc As String, ByVal value21 As String) As DataTable
+        Public Function GetMedicineItems(ByVal doCode As String, ByVal bFavourite As Boolean, ByVal consultType As String, ByVal genericCode As String, ByVal sWord As String, ByVal pharmacyCode As String, ByVal value7 As String, ByVal anyWhereSearch As Object, ByVal value9 As Integer, ByVal enableAllergyDisp As Boolean, ByVal pt_No As String, ByVal showStoreStock As Boolean, ByVal cbHideNonSaleable As Boolean, ByVal value14 As Boolean, ByVal accessFrom As String, ByVal schemeCode As String, ByVal insured As Object, ByVal showPharmacywisemedicine As Boolean, ByVal oraConn As String, ByVal showAllPharmacyStockInPresc As String, ByVal value21 As String) As DataTable
             Throw New NotImplementedException()
         End Function
 

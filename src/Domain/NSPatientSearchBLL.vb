@@ -2,7 +2,7 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class NSPatientSearchBLL
 
-        Public Shared Function GetSalutaionList(ByVal userCode As String, ByVal sWord As String) As DataTable
+        Public Function GetSalutaionList(ByVal userCode As String, ByVal sWord As String) As DataTable
             Throw New NotImplementedException()
         End Function
 

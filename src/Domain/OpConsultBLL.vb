@@ -6,7 +6,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function EMR_LoadTreatment_Sum(ByVal pt_no As String, ByVal doCode As String, ByVal opn_key As String, ByVal multiVitals As String, ByVal visitSlNo As String, ByVal exmSum As String, ByVal hIDEPRESCRIPTION As String, ByVal visitDate As String, ByVal eX As String, ByVal hospId As String, ByVal from As String, ByVal visitSlno2 As String, ByVal mode As String, ByVal value14 As String, ByVal cmodule As String, ByVal prescCapital As String) As Object
+        Public Function EMR_LoadTreatment_Sum(ByVal pt_no As String, ByVal doCode As String, ByVal opn_key As String, ByVal multiVitals As String, ByVal visitSlNo As String, ByVal exmSum As String, ByVal hIDEPRESCRIPTION As String, ByVal visitDate As String, ByVal eX As String, ByVal hospId As String, ByVal from As String, ByVal visitSlno2 As String, ByVal mode As String, ByVal value14 As String, ByVal cmodule As String, ByVal prescCapital As String) As Object
             Throw New NotImplementedException()
         End Function
 
@@ -22,7 +22,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetOpConsultation(ByVal visitNo As String, ByVal ptNo As String, ByVal doCode As String, ByVal value4 As String) As OpConsultDto
+        Public Function GetOpConsultation(ByVal visitNo As String, ByVal ptNo As String, ByVal doCode As String, ByVal value4 As String) As OpConsultDto
             Throw New NotImplementedException()
         End Function
 

@@ -18,7 +18,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetOutPatientList(ByVal doCode As String, ByVal docLstDate As Date, ByVal stToDate As Date, ByVal value4 As String, ByVal value5 As String, ByVal value6 As String, ByVal triageCat As String) As DataTable
+        Public Function GetOutPatientList(ByVal doCode As String, ByVal docLstDate As Date, ByVal stToDate As Date, ByVal value4 As String, ByVal value5 As String, ByVal value6 As String, ByVal triageCat As String) As DataTable
             Throw New NotImplementedException()
         End Function
 

@@ -6,7 +6,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetPhysioDocType(ByVal doCode As String) As String
+        Public Function GetPhysioDocType(ByVal doCode As String) As String
             Throw New NotImplementedException()
         End Function
 

@@ -2,11 +2,11 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class PostponeSurgeryScheduleBLL
 
-        Public Shared Function DocSurType(ByVal doCode As String) As String
+        Public Function DocSurType(ByVal doCode As String) As String
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function SurgeryApprovalCount(ByVal doCode As String, ByVal ps_Type As String) As String
+        Public Function SurgeryApprovalCount(ByVal doCode As String, ByVal ps_Type As String) As String
             Throw New NotImplementedException()
         End Function
 

@@ -6,7 +6,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetReferencePatient(ByVal doCode As String, ByVal value2 As String, ByVal dichargeHours As Object, ByVal value4 As String) As Object
+        Public Function GetReferencePatient(ByVal doCode As String, ByVal value2 As String, ByVal dichargeHours As Object, ByVal value4 As String) As Object
             Throw New NotImplementedException()
         End Function
 

@@ -2,7 +2,7 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class ScheduleBLL
 
-        Public Shared Function GetScheduleForDoctor(ByVal sDoctors As String, ByVal actStart As Date, ByVal dtAppDate As Date, ByVal hospital As String) As DataTable
+        Public Function GetScheduleForDoctor(ByVal sDoctors As String, ByVal actStart As Date, ByVal dtAppDate As Date, ByVal hospital As String) As DataTable
             Throw New NotImplementedException()
         End Function
 

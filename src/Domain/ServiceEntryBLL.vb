@@ -14,7 +14,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetEquipProListByProDesc(ByVal procedureName As String, ByVal scode As String, ByVal rccode As String, ByVal hoCode As String) As DataTable
+        Public Function GetEquipProListByProDesc(ByVal procedureName As String, ByVal scode As String, ByVal rccode As String, ByVal hoCode As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
@@ -22,7 +22,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetMultiProListByProDescPK(ByVal iPNO As String, ByVal pKCODE As String, ByVal procedureName As String, ByVal hoCode As String, Optional ByVal value5 As String = "", Optional ByVal value6 As String = "") As DataTable
+        Public Function GetMultiProListByProDescPK(ByVal iPNO As String, ByVal pKCODE As String, ByVal procedureName As String, ByVal hoCode As String, Optional ByVal value5 As String = "", Optional ByVal value6 As String = "") As DataTable
             Throw New NotImplementedException()
         End Function
 

@@ -22,7 +22,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetDoctorSettings(ByVal doCode As String) As DoctorSettingsDto
+        Public Function GetDoctorSettings(ByVal doCode As String) As DoctorSettingsDto
             Throw New NotImplementedException()
         End Function
 
@@ -34,7 +34,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' The settings of the hospital, from its row of HOSPITAL_SETTINGS: each column fills the
         ''' property of HospitalSettingsDto that has its name.
         ''' </summary>
-        Public Shared Function GetHospitalSettings() As HospitalSettingsDto
+        Public Function GetHospitalSettings() As HospitalSettingsDto
             Dim settings As New HospitalSettingsDto
             Dim dt As DataTable = DataHelper.GetTable("SELECT * FROM HOSPITAL_SETTINGS ORDER BY HS_SLNO LIMIT 1")
             If dt.Rows.Count = 0 Then Return settings
@@ -60,7 +60,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Shared Function GetMarkedDoctors(ByVal userCode As Object, ByVal hoCode As Object, ByVal value3 As String, ByVal value4 As String) As DataTable
+        Public Function GetMarkedDoctors(ByVal userCode As Object, ByVal hoCode As Object, ByVal value3 As String, ByVal value4 As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
