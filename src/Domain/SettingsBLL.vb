@@ -41,8 +41,12 @@ Namespace Cylaza.Mediware.CAS.Domain
             For Each col As DataColumn In dt.Columns
                 Dim prop = GetType(HospitalSettingsDto).GetProperty(col.ColumnName, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
                 If prop IsNot Nothing AndAlso Not IsDBNull(dt.Rows(0)(col)) Then
-                    Dim t As Type = If(prop.PropertyType.IsEnum, [Enum].GetUnderlyingType(prop.PropertyType), prop.PropertyType)
-                    prop.SetValue(settings, Convert.ChangeType(dt.Rows(0)(col), t))
+                    Dim value As Object = dt.Rows(0)(col)
+                    If prop.PropertyType.IsEnum Then
+                        prop.SetValue(settings, [Enum].ToObject(prop.PropertyType, value))
+                    Else
+                        prop.SetValue(settings, Convert.ChangeType(value, prop.PropertyType))
+                    End If
                 End If
             Next
             Return settings
