@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
+Imports MySqlConnector
 
 ''' <summary>
 ''' Starts the application as the README does (start.sh), on a fresh database in a folder of
@@ -13,7 +14,13 @@ Public Class AppFixture
     Public ReadOnly Root As String
     Public ReadOnly RunDir As String
     Public ReadOnly BaseUrl As String
+    ''' <summary>An FTP server on loopback (Debian's pyftpdlib) serving FtpRoot to FtpUser/FtpPassword.</summary>
+    Public ReadOnly FtpUrl As String
+    Public ReadOnly FtpRoot As String
+    Public Const FtpUser As String = "his"
+    Public Const FtpPassword As String = "his"
     Private ReadOnly env As New Dictionary(Of String, String)
+    Private ReadOnly ftp As Process
 
     Public Sub New()
         Root = AppDomain.CurrentDomain.BaseDirectory
@@ -30,7 +37,43 @@ Public Class AppFixture
         env("NO_BUILD") = "1"
         Dim output As String = Nothing
         If RunScript("", output) <> 0 Then Throw New Exception("start.sh failed: " & output)
+        FtpRoot = Path.Combine(RunDir, "ftp")
+        Directory.CreateDirectory(FtpRoot)
+        Dim ftpPort As Integer = FreePort()
+        FtpUrl = "ftp://127.0.0.1:" & ftpPort
+        Dim ftpInfo As New ProcessStartInfo("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p " & ftpPort & " -w -d " & Chr(34) & FtpRoot & Chr(34) & " -u " & FtpUser & " -P " & FtpPassword)
+        ftpInfo.UseShellExecute = False
+        ftp = Process.Start(ftpInfo)
+        For i As Integer = 1 To 50
+            Try
+                Using c As New TcpClient("127.0.0.1", ftpPort)
+                End Using
+                Exit For
+            Catch
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
     End Sub
+
+    ''' <summary>Runs SQL on the application's database, @p0, @p1, ... standing for the values.</summary>
+    Public Function Sql(ByVal sSql As String, ByVal ParamArray values() As Object) As Integer
+        Using con As New MySqlConnection("Server=127.0.0.1;Port=" & env("DB_PORT") & ";Database=his;User ID=his;Password=his")
+            con.Open()
+            Using cmd As New MySqlCommand(sSql, con)
+                For i As Integer = 0 To values.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
+                Next
+                Return cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Function
+
+    ''' <summary>Calls a page method as a browser does: POST JSON to AjaxRequest.aspx/NAME; the JSON answer.</summary>
+    Public Function PageMethod(ByVal client As HttpClient, ByVal name As String, ByVal json As String) As String
+        Dim content As New StringContent(json, Text.Encoding.UTF8, "application/json")
+        Dim response As HttpResponseMessage = client.PostAsync("src/AjaxRequest.aspx/" & name, content).Result
+        Return response.Content.ReadAsStringAsync().Result
+    End Function
 
     Private Shared Function FreePort() As Integer
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
@@ -79,6 +122,10 @@ Public Class AppFixture
     Public Sub Dispose() Implements IDisposable.Dispose
         Dim output As String = Nothing
         RunScript("stop", output)
+        Try
+            ftp.Kill()
+        Catch
+        End Try
         Try
             Directory.Delete(RunDir, True)
         Catch
