@@ -34,8 +34,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The medicine categories whose name holds the word, by name.</summary>
         Public Function GetMedCategory(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT MEDCATCODE, MEDCATDESC FROM MED_CATEGORY WHERE UPPER(MEDCATDESC) LIKE @p0 ORDER BY MEDCATDESC", "%" & sWord & "%")
         End Function
 
         Public Function GetMedGroup(ByVal value1 As String) As DataTable
