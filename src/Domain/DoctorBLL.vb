@@ -46,8 +46,29 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The doctors among sDoctors (a comma list) that have token sessions, by name.</summary>
         Public Function GetDoctorHaveAppCession(ByVal sDoctors As String) As List(Of DoctorDto)
-            Throw New NotImplementedException()
+            Return ToDoctors(DataHelper.GetTable("SELECT A.DO_CODE, A.DOC_NAME, NVL(S.SPC_DESC, '') AS SPC_DESC FROM DOCTOR A LEFT JOIN SPECIALITY S ON S.SP_CODE = A.SP_CODE" &
+                " WHERE FIND_IN_SET(A.DO_CODE, @p0) > 0 AND EXISTS (SELECT 1 FROM DOCTOR_SESSION T WHERE T.DO_CODE = A.DO_CODE)" &
+                " ORDER BY A.DOC_NAME", AppointmentBLL.CodeList(sDoctors)))
+        End Function
+
+        Private Shared Function ToDoctors(ByVal dt As DataTable) As List(Of DoctorDto)
+            Dim list As New List(Of DoctorDto)
+            For Each r As DataRow In dt.Rows
+                list.Add(New DoctorDto With {.DoCode = r("DO_CODE").ToString(), .DocName = r("DOC_NAME").ToString(), .Speciality = r("SPC_DESC").ToString()})
+            Next
+            Return list
+        End Function
+
+        ''' <summary>The column of a DoctorDto field (or a column named as it is) for Criteria.</summary>
+        Private Shared Function ColumnOf(ByVal sField As String) As String
+            Select Case sField.ToUpper()
+                Case "DOCODE", "DO_CODE" : Return "A.DO_CODE"
+                Case "DOCNAME", "DOC_NAME" : Return "A.DOC_NAME"
+                Case "SPECIALITY" : Return "S.SPC_DESC"
+                Case Else : Return sField
+            End Select
         End Function
 
         Public Function GetDoctorSignature(ByVal docode As String) As DataTable
@@ -98,8 +119,12 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The doctors that the criteria select (fields DoCode, DocName, Speciality or columns of DOCTOR A), by name.</summary>
         Public Function Retrieve(ByVal objCriteria As Criteria) As List(Of DoctorDto)
-            Throw New NotImplementedException()
+            Dim values As New List(Of Object)
+            Dim where As String = objCriteria.ToSql(AddressOf ColumnOf, values)
+            Return ToDoctors(DataHelper.GetTable("SELECT A.DO_CODE, A.DOC_NAME, NVL(S.SPC_DESC, '') AS SPC_DESC FROM DOCTOR A LEFT JOIN SPECIALITY S ON S.SP_CODE = A.SP_CODE" &
+                If(where.Trim() = "", "", " WHERE " & where) & " ORDER BY A.DOC_NAME", values.ToArray()))
         End Function
 
         Public Function RetrieveAsDt(ByVal objcriteria As Criteria, ByVal hoCode As String) As DataTable

@@ -54,8 +54,11 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Function GetUserRightsCount(ByVal hospital As String, ByVal userCode As Object, ByVal userName As Object, ByVal value4 As String, ByVal value5 As String, ByVal value6 As String) As Integer
-            Throw New NotImplementedException()
+        ''' <summary>How many special rights of the name (e.g. ALLOW_CANCEL_VISIT) and type the user holds in the module at the hospital.</summary>
+        Public Function GetUserRightsCount(ByVal hospital As String, ByVal userCode As Object, ByVal userName As Object, ByVal moduleCode As String, ByVal rightType As String, ByVal rightName As String) As Integer
+            Return CInt(DataHelper.GetScalar("SELECT COUNT(*) FROM USER_SPECIAL_RIGHTS" &
+                " WHERE MH_CODE = @p0 AND USER_CODE = @p1 AND MODULE_CODE = @p2 AND RIGHT_TYPE = @p3 AND RIGHT_NAME = @p4",
+                hospital, CStr(userCode), moduleCode, rightType, rightName))
         End Function
 
         Public Function SelecteLabResulsforRightPanel(ByVal value1 As String) As Integer
