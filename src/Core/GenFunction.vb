@@ -80,16 +80,22 @@ Namespace Cylaza.Mediware.CAS.Core
 
         ''' <summary>
         ''' Sends sData to sUrl with the method sMethod and the headers, as JSON; the body of the
-        ''' answer comes back in sResponse. False when the service can't be reached or answers an error.
+        ''' answer comes back in sResponse; a URL that begins with ~/ is this application's. False when the service can't be reached or answers an error.
         ''' </summary>
         Public Function SendRequest(ByVal sUrl As String, ByVal sData As String, ByVal sMethod As String, ByRef sResponse As String, ByVal headers As Dictionary(Of String, String)) As Boolean
             Try
+                ' A URL that begins with ~/ is one of this application's.
+                If sUrl.StartsWith("~/") Then sUrl = New Uri(HttpContext.Current.Request.Url, VirtualPathUtility.ToAbsolute("~/") & sUrl.Substring(2)).ToString()
                 Dim request As HttpWebRequest = CType(WebRequest.Create(sUrl), HttpWebRequest)
                 request.Method = sMethod
                 request.ContentType = "application/json"
                 If headers IsNot Nothing Then
                     For Each kv As KeyValuePair(Of String, String) In headers
-                        request.Headers(kv.Key) = kv.Value
+                        If kv.Key.Equals("Content-Type", StringComparison.OrdinalIgnoreCase) Then
+                            request.ContentType = kv.Value
+                        Else
+                            request.Headers(kv.Key) = kv.Value
+                        End If
                     Next
                 End If
                 If sMethod <> "GET" AndAlso sData IsNot Nothing Then

@@ -10,8 +10,18 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The drug database's codes of the items requestId (one code or several, comma separated) of
+        ''' the kind requestType (generic, medicine...), the external medicines' when externalMedicine.
+        ''' </summary>
         Public Function GetDrugDbCode(ByVal requestType As String, ByVal requestId As Object, ByVal externalMedicine As Boolean) As DataTable
-            Throw New NotImplementedException()
+            Dim values As New List(Of Object) From {requestType & "", If(externalMedicine, "Y", "N")}
+            Dim names As New List(Of String)
+            For Each code As String In CStr(requestId & "").Split(","c)
+                names.Add("@p" & values.Count)
+                values.Add(code.Trim())
+            Next
+            Return DataHelper.GetTable("SELECT DRUGDBCODE, DM_ITEMCODE FROM DRUGDB_MAPPING WHERE DM_TYPE = @p0 AND DM_EXTERNAL = @p1 AND DM_ITEMCODE IN (" & String.Join(",", names) & ") ORDER BY DM_ITEMCODE", values.ToArray())
         End Function
 
         Public Function GetExternalMedicineItems(ByVal sMode As String, ByVal doCode As String, ByVal bFavourite As Boolean, ByVal value4 As String, ByVal sFilter As String, ByVal searchMode As Boolean, ByVal enableAllergyDisp As Boolean, ByVal pt_no As String, ByVal genericCode As String, ByVal oraConn As String) As DataTable

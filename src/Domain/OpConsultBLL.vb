@@ -14,8 +14,10 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The admission history templates whose name holds sWord.</summary>
         Public Function GetAdmissionHistoryTemplate(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT ADMHIST_NAME, ADMHIST_ISOLATION, ADMHIST_VITALSIGNS, ADMHIST_DIET, ADMHIST_ACTIVITY FROM ADMISSION_HISTORY_TEMPLATE " &
+                "WHERE UPPER(ADMHIST_NAME) LIKE @p0 ORDER BY ADMHIST_NAME", "%" & (sWord & "").ToUpper() & "%")
         End Function
 
         Public Function GetInsClaimFormList(ByVal patientNo As String, ByVal visitNo As String) As DataTable

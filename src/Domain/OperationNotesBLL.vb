@@ -6,16 +6,22 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The anaesthesia airways whose description holds sWord.</summary>
         Public Function GetAnasthesiaAirwayMast(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT AI_CODE, AI_DESC FROM ANAESTHESIA_AIRWAY WHERE UPPER(AI_DESC) LIKE @p0 ORDER BY AI_DESC", "%" & (sWord & "").ToUpper() & "%")
         End Function
 
+        ''' <summary>The anaesthesia IV accesses whose description holds sWord.</summary>
         Public Function GetAnasthesiaIVAccessMast(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT IV_CODE, IV_DESC FROM ANAESTHESIA_IVACCESS WHERE UPPER(IV_DESC) LIKE @p0 ORDER BY IV_DESC", "%" & (sWord & "").ToUpper() & "%")
         End Function
 
+        ''' <summary>
+        ''' The regional anaesthesia entries of the type sType (T techniques, others the local
+        ''' anaesthetics administered) whose description holds sWord.
+        ''' </summary>
         Public Function GetAnasthesiaRegionalMast(ByVal sType As String, ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT RE_CODE, RE_DESC FROM ANAESTHESIA_REGIONAL WHERE REC_TYPE = @p0 AND UPPER(RE_DESC) LIKE @p1 ORDER BY RE_DESC", sType, "%" & (sWord & "").ToUpper() & "%")
         End Function
 
         Public Function GetImplants(ByVal sCondition As String) As DataTable

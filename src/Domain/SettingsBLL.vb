@@ -2,8 +2,15 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class SettingsBLL
 
+        ''' <summary>
+        ''' The users signed in anywhere but userCode, by user group: online ("Y") when their last
+        ''' ping is at most five minutes old.
+        ''' </summary>
         Public Function GetActiveLoginUsers(ByVal userCode As Object) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT G.UGC_NAME AS USERGROUP, U.UG_CODE AS GRP_KEY, U.USC_NAME AS USNAME, L.ULC_TERMINAL, U.US_CODE, L.MH_CODE, " &
+                "CASE WHEN L.ULD_LASTPING >= NOW() - INTERVAL 5 MINUTE THEN 'Y' ELSE 'N' END AS ONLINESTATUS " &
+                "FROM USER_LOGIN L JOIN USERS U ON U.US_CODE = L.US_CODE LEFT JOIN USER_GROUP G ON G.UG_CODE = U.UG_CODE " &
+                "WHERE L.US_CODE <> @p0 ORDER BY G.UGC_NAME, U.UG_CODE, U.USC_NAME", userCode)
         End Function
 
         Public Function GetBillCounter(ByVal value1 As String, ByVal value2 As String) As DataTable
@@ -141,20 +148,58 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " FROM TPA T LEFT JOIN SCHEME S ON S.SCHEMECODE = T.TPASCHEMECODE WHERE T.TPA_NAME LIKE @p0 ORDER BY T.TPA_NAME", "%" & sWord & "%")
         End Function
 
-        Public Function LoadChatHistory(ByVal userCode As String, ByVal mhCode As String, ByVal value3 As Long, ByVal value4 As Integer) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>
+        ''' The chat messages to or from userCode in the hospital mhCode: the newest count of them
+        ''' before the message lastChatId (or the newest when it is 0), oldest first.
+        ''' </summary>
+        Public Function LoadChatHistory(ByVal userCode As String, ByVal mhCode As String, ByVal lastChatId As Long, ByVal count As Integer) As DataTable
+            Return DataHelper.GetTable("SELECT * FROM (SELECT C.UCC_ID, C.US_CODE, C.MH_CODE, C.UCC_TOUSCODE, C.UCC_MESSAGE, C.UCC_GROUPCHAT, C.UCC_VIEWED, C.UCD_DATE, U.USC_NAME " &
+                "FROM USER_CHAT C LEFT JOIN USERS U ON U.US_CODE = C.US_CODE WHERE (C.US_CODE = @p0 OR C.UCC_TOUSCODE = @p0) AND C.MH_CODE = @p1 " &
+                "AND (@p2 = 0 OR C.UCC_ID < @p2) ORDER BY C.UCC_ID DESC LIMIT " & count & ") H ORDER BY UCC_ID", userCode, mhCode, lastChatId)
         End Function
 
+        ''' <summary>The messages to userCode in the hospital mhCode that are not viewed yet, oldest first.</summary>
         Public Function LoadOfflineChat(ByVal userCode As String, ByVal mhCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT C.UCC_ID, C.US_CODE, C.MH_CODE, C.UCC_TOUSCODE, C.UCC_MESSAGE, C.UCC_GROUPCHAT, C.UCC_VIEWED, C.UCD_DATE, U.USC_NAME " &
+                "FROM USER_CHAT C LEFT JOIN USERS U ON U.US_CODE = C.US_CODE WHERE C.UCC_TOUSCODE = @p0 AND C.MH_CODE = @p1 AND C.UCC_VIEWED = 'N' ORDER BY C.UCC_ID", userCode, mhCode)
         End Function
 
+        ''' <summary>
+        ''' Saves each message (its user codes carry the hospital's code, Session("HoCode"), at their
+        ''' end); one without text marks what its addressee sent to its sender as viewed. The id of
+        ''' the last message saved.
+        ''' </summary>
         Public Function SaveChatHistory(ByVal objDto As List(Of ElliderChat)) As String
-            Throw New NotImplementedException()
+            Dim mhCode As String = CStr(HttpContext.Current.Session("HoCode"))
+            Dim lastId As String = ""
+            For Each chat As ElliderChat In objDto
+                Dim fromCode As String = ChatUserCode(chat.Uscode, mhCode)
+                Dim toCode As String = ChatUserCode(chat.ToUsCode, mhCode)
+                If String.IsNullOrEmpty(chat.msg) Then
+                    DataHelper.Execute("UPDATE USER_CHAT SET UCC_VIEWED = 'Y' WHERE US_CODE = @p0 AND UCC_TOUSCODE = @p1 AND MH_CODE = @p2", toCode, fromCode, mhCode)
+                Else
+                    DataHelper.Execute("INSERT INTO USER_CHAT (US_CODE, MH_CODE, UCC_TOUSCODE, UCC_MESSAGE, UCC_GROUPCHAT, UCC_VIEWED, UCD_DATE) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, SYSDATE)",
+                        fromCode, mhCode, toCode, chat.msg, CStr(chat.GroupChat), If(chat.Viewed = "Y", "Y", "N"))
+                    lastId = CStr(DataHelper.GetScalar("SELECT MAX(UCC_ID) FROM USER_CHAT WHERE US_CODE = @p0 AND MH_CODE = @p1", fromCode, mhCode))
+                End If
+            Next
+            Return lastId
         End Function
 
-        Public Function SaveChatSettings(ByVal value1 As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>A chat's user code without the hospital's code at its end.</summary>
+        Private Shared Function ChatUserCode(ByVal code As String, ByVal mhCode As String) As String
+            If code Is Nothing Then Return ""
+            If mhCode <> "" AndAlso code.Length > mhCode.Length AndAlso code.EndsWith(mhCode) Then Return code.Substring(0, code.Length - mhCode.Length)
+            Return code
+        End Function
+
+        ''' <summary>
+        ''' Saves the user's chat hot keys and default display where they are given, and answers the
+        ''' user's chat settings.
+        ''' </summary>
+        Public Function SaveChatSettings(ByVal userCode As String, ByVal hotKeys As String, ByVal defaultDisplay As String, ByVal type As String) As DataTable
+            DataHelper.Execute("UPDATE USERS SET USC_CHATHOTKEY = NVL(@p1, USC_CHATHOTKEY), USC_CHATDISPDEFAULT = NVL(@p2, USC_CHATDISPDEFAULT) WHERE US_CODE = @p0", userCode, hotKeys, defaultDisplay)
+            Return DataHelper.GetTable("SELECT USC_CHATHOTKEY, USC_CHATDISPDEFAULT FROM USERS WHERE US_CODE = @p0", userCode)
         End Function
 
     End Class

@@ -1,0 +1,136 @@
+Imports System.IO
+
+''' <summary>Group L: chat, the drug database, quality look-ups, notification cards and the module session check.</summary>
+<Collection("App")>
+Public Class NotificationChatTests
+
+    Private ReadOnly app As AppFixture
+
+    Public Sub New(ByVal fixture As AppFixture)
+        app = fixture
+    End Sub
+
+    <Fact>
+    Public Sub ChatMessageComesBackInHistoryAndOfflineUntilViewed()
+        app.Sql("INSERT INTO USERS (US_CODE, USC_NAME) VALUES ('L-U1', 'Lena Sender'), ('L-U2', 'Liam Reader')")
+        Using client = app.SignedInClient("L-U1", "LH")
+            Assert.Contains("""d"":""", app.PageMethod(client, "SaveChatMessage", "{""_chatMsgDto"":{""msg"":""ward round at 10"",""Uscode"":""L-U1LH"",""ToUsCode"":""L-U2LH""}}"))
+            Dim history As String = app.PageMethod(client, "LoadChatHistory", "{""UserCode"":""L-U1"",""MhCode"":""LH"",""LastChatId"":""0""}")
+            Assert.Contains("""FromUserName"":""Lena Sender""", history)
+            Assert.Contains("""msg"":""ward round at 10"",""ToUsCode"":""L-U2LH""", history)
+        End Using
+        Using client = app.SignedInClient("L-U2", "LH")
+            Assert.Contains("""msg"":""ward round at 10""", app.PageMethod(client, "LoadOfflineChatMessage", "{""UserCode"":""L-U2"",""MhCode"":""LH""}"))
+            app.PageMethod(client, "SaveChatMessage", "{""_chatMsgDto"":{""msg"":"""",""Viewed"":""Y"",""Uscode"":""L-U2LH"",""ToUsCode"":""L-U1LH""}}")
+            Assert.Equal("{""d"":[]}", app.PageMethod(client, "LoadOfflineChatMessage", "{""UserCode"":""L-U2"",""MhCode"":""LH""}"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ChatSettingsAreSavedAndReadBack()
+        app.Sql("INSERT INTO USERS (US_CODE, USC_NAME, USC_CHATHOTKEY, USC_CHATDISPDEFAULT) VALUES ('L-U3', 'Lara', 'F1', 'N')")
+        Using client = app.SignedInClient("L-U3", "LH")
+            Assert.Equal("{""HotKeys"":""F8"",""Default"":""N""}", app.Ask(client, "SaveChatSettings", "UserCode=L-U3&HotKeys=F8"))
+            Assert.Equal("{""HotKeys"":""F8"",""Default"":""N""}", app.Ask(client, "SaveChatSettings", "UserCode=L-U3"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ActiveUsersListsOthersByGroupAndOnlineState()
+        app.Sql("INSERT INTO USER_GROUP (UG_CODE, UGC_NAME) VALUES (901, 'L Nurses')")
+        app.Sql("INSERT INTO USERS (US_CODE, USC_NAME, UG_CODE) VALUES ('L-U4', 'Lola Online', 901), ('L-U5', 'Leo Away', 901)")
+        app.Sql("INSERT INTO USER_LOGIN (US_CODE, MH_CODE, ULC_TERMINAL, ULD_LASTPING) VALUES ('L-U4', 'LH', 'PC-4', NOW()), ('L-U5', 'LH', 'PC-5', NOW() - INTERVAL 1 HOUR)")
+        Using client = app.SignedInClient("L-U4", "LH")
+            Dim answer As String = Text.RegularExpressions.Regex.Unescape(app.Ask(client, "GetActiveUsers"))
+            Assert.Contains("User-Group='901' >L Nurses</td>", answer)
+            Assert.Contains("data-uscode='L-U5LH'", answer)
+            Assert.Contains("<div class='divActive ClsOffline'></div><div class='divUserName'>Leo Away</div>", answer)
+            Assert.DoesNotContain("Lola Online", answer)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DrugInfoAnswersMappedItemsAndTellsUnmappedAndServiceErrors()
+        app.Sql("INSERT INTO DRUGDB_MAPPING (DM_TYPE, DM_ITEMCODE, DM_EXTERNAL, DRUGDBCODE) VALUES ('medicine', 'L-M1', 'N', 'DB-WARF'), ('medicine', 'L-M2', 'N', 'DB-UNKNOWN'), ('medicine', 'L-M1', 'Y', 'DB-AMOX')")
+        Using client = app.SignedInClient("L-U1", "LH")
+            Assert.Contains("u003eWarfarin\u003c", app.PageMethod(client, "GetDrugInfo", "{""druginfoRequest"":{""requestType"":""medicine"",""requestId"":""L-M1""}}"))
+            Assert.Contains("u003eAmoxicillin\u003c", app.PageMethod(client, "GetDrugInfo", "{""druginfoRequest"":{""requestType"":""medicine"",""requestId"":""L-M1"",""externalMedicine"":""Y""}}"))
+            Assert.Contains("This item is not mapped with drug database.", app.PageMethod(client, "GetDrugInfo", "{""druginfoRequest"":{""requestType"":""medicine"",""requestId"":""L-M3""}}"))
+            Assert.Contains("Error occured while fetching information from drug database", app.PageMethod(client, "GetDrugInfo", "{""druginfoRequest"":{""requestType"":""medicine"",""requestId"":""L-M2""}}"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DrugInteractionComputesTheInteractionsOfTheMappedGenerics()
+        app.Sql("INSERT INTO DRUGDB_MAPPING (DM_TYPE, DM_ITEMCODE, DM_EXTERNAL, DRUGDBCODE) VALUES ('generic', 'L-G1', 'N', 'DB-WARF'), ('generic', 'L-G2', 'N', 'DB-ASPI'), ('generic', 'L-G3', 'N', 'DB-PARA')")
+        Using client = app.SignedInClient("L-U1", "LH")
+            Dim answer As String = app.PageMethod(client, "GetDrugInteraction", "{""druginteractionRequest"":{""genericCodes"":[""L-G1"",""L-G2"",""L-G3""]}}")
+            Assert.Contains("Aspirin + Warfarin\u003c/td\u003e\u003ctd\u003eMajor", answer)
+            Assert.DoesNotContain("Paracetamol", answer)
+            Assert.Contains("No interactions found.", app.PageMethod(client, "GetDrugInteraction", "{""druginteractionRequest"":{""genericCodes"":[""L-G3""]}}"))
+            Assert.Contains("There is no drugs provided to check interaction.", app.PageMethod(client, "GetDrugInteraction", "{""druginteractionRequest"":{""genericCodes"":[]}}"))
+            Assert.Contains("Error occured while fetching drug interaction from drug database", app.PageMethod(client, "GetDrugInteraction", "{""druginteractionRequest"":{""genericCodes"":[""L-G9""]}}"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DrugDatabaseMethodsTellWhenItIsNotConfigured()
+        Dim config As String = Path.Combine(app.Root, "Web.config")
+        Dim original As String = File.ReadAllText(config)
+        Try
+            File.WriteAllText(config, original.Replace("<add key=""DrugDatabase.AuthID"" value=""local"" />", "<add key=""DrugDatabase.AuthID"" value="""" />"))
+            Dim info As String = ""
+            For i As Integer = 1 To 60
+                Using client = app.SignedInClient("L-U1", "LH")
+                    info = app.PageMethod(client, "GetDrugInfo", "{""druginfoRequest"":{""requestType"":""medicine"",""requestId"":""L-M1""}}")
+                    If info.Contains("Drug database not configured") Then
+                        Assert.Contains("Drug database not configured", app.PageMethod(client, "GetDrugInteraction", "{""druginteractionRequest"":{""genericCodes"":[""L-G1""]}}"))
+                        Exit For
+                    End If
+                End Using
+                Threading.Thread.Sleep(500)
+            Next
+            Assert.Contains("Drug database not configured", info)
+        Finally
+            File.WriteAllText(config, original)
+            For i As Integer = 1 To 60
+                Threading.Thread.Sleep(500)
+                Try
+                    Using client = app.SignedInClient("L-U1", "LH")
+                        If Not app.PageMethod(client, "GetDrugInfo", "{""druginfoRequest"":{""requestType"":""medicine"",""requestId"":""L-M0""}}").Contains("not configured") Then Exit For
+                    End Using
+                Catch
+                End Try
+            Next
+        End Try
+    End Sub
+
+    <Theory>
+    <InlineData("INSERT INTO SALUTATION (SA_CODE, SAC_ALIAS, SAN_ORDER) VALUES ('L-S1', 'LDR.', 1)", "OP_RPSalutation", "searchval=ldr&orderby=Rank", "InsertSalutation('LDR.','L-S1');")>
+    <InlineData("INSERT INTO ADMISSION_HISTORY_TEMPLATE VALUES ('L Fever', 'None', 'QID', 'Soft', 'Bed rest')", "EMR-GetAdmissionhistTemplate", "Word=l fev", "InsertTemplate('L Fever','None','QID','Soft','Bed rest');")>
+    <InlineData("INSERT INTO ANAESTHESIA_REGIONAL VALUES ('L-R1', 'L Spinal block', 'T')", "EMR-GetRegionalAnasthesia", "Word=spinal&Type=T", "InsertRegionalTechnique('L-R1','L Spinal block');")>
+    <InlineData("INSERT INTO ANAESTHESIA_REGIONAL VALUES ('L-R2', 'L Bupivacaine', 'M')", "EMR-GetRegionalAnasthesia", "Word=bupi&Type=M", "InsertRegionalMedication('L-R2','L Bupivacaine');")>
+    <InlineData("INSERT INTO ANAESTHESIA_AIRWAY VALUES ('L-A1', 'L Laryngeal mask')", "EMR-GetAnasthesiaAirway", "Word=laryn", "InsertAirway('L-A1','L Laryngeal mask');")>
+    <InlineData("INSERT INTO ANAESTHESIA_IVACCESS VALUES ('L-V1', 'L Central line')", "EMR-GetAnasthesiaIVAccess", "Word=central", "InsertIVAccess('L-V1','L Central line');")>
+    <InlineData("INSERT INTO INCIDENT_CATEGORY VALUES ('L-C1', 'L Medication error')", "Quality-IncidentCategory", "Word=medication", "InsertIncidentcategory('L-C1','L Medication error');")>
+    <InlineData("INSERT INTO INCIDENT_TYPE VALUES ('L-T1', 'L Wrong dose', 'L-C2')", "Quality-IncidentType", "Code=L-C2&Word=dose", "InsertIncidentType('L-T1','L Wrong dose','L-C2','L Drug event');")>
+    <InlineData("INSERT INTO HOSPITAL_LOCATION VALUES ('L-H1', 'L Ward 3')", "Quality-LoadLocation", "Word=ward 3", "InsertLocation('L Ward 3','L-H1');")>
+    <InlineData("INSERT INTO HOSPITAL_LOCATION VALUES ('L-H2', 'L Ward 4')", "Quality-LoadLocation", "Word=ward 4&ctrlId=txtLoc", "InsertLocation('L Ward 4','txtLoc','L-H2');")>
+    Public Sub LookUpListsTheRowsThatHoldTheWord(ByVal rows As String, ByVal reqType As String, ByVal query As String, ByVal expected As String)
+        If reqType = "Quality-IncidentType" Then app.Sql("INSERT INTO INCIDENT_CATEGORY VALUES ('L-C2', 'L Drug event')")
+        app.Sql(rows)
+        Using client = app.SignedInClient("L-U1", "LH")
+            Assert.Contains(expected, app.Ask(client, reqType, query))
+            Assert.Equal("", app.Ask(client, reqType, query.Insert(query.IndexOf("="c) + 1, "zzq")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ModuleSessionCheckComparesTheCounterAndTheUser()
+        Using client = app.SignedInClient("L-U1", "LH")
+            Assert.Equal("1|", app.Ask(client, "CheckModuleSession", "ModuleCode=NS&CurCode=OU1&CurUserCode=L-U1LH"))
+            Assert.Equal("2|", app.Ask(client, "CheckModuleSession", "ModuleCode=NS&CurCode=OU1&CurUserCode=L-U9LH"))
+        End Using
+    End Sub
+
+End Class
