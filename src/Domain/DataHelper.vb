@@ -34,8 +34,10 @@ Namespace Cylaza.Mediware.CAS.Domain
         Public Shared Function GetTable(ByVal sSql As String, ByVal ParamArray values() As Object) As DataTable
             Dim dt As New DataTable()
             Using con As MySqlConnection = OpenConnection()
-                Using reader As MySqlDataReader = NewCommand(con, sSql, values).ExecuteReader()
-                    dt.Load(reader)
+                ' Fill, not DataTable.Load: Load takes the key columns of the tables read as the
+                ' table's key and so merges the rows of a join that share such a column.
+                Using adapter As New MySqlDataAdapter(NewCommand(con, sSql, values))
+                    adapter.Fill(dt)
                 End Using
             End Using
             Return dt

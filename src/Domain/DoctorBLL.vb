@@ -6,8 +6,14 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The departments that have an active doctor, whose name holds the filter, by name;
+        ''' favourite "Y" keeps the favourite departments only.
+        ''' </summary>
         Public Function EMR_GetDepartment(ByVal sFilter As String, ByVal favourite As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT D.DP_CODE, D.DPC_DESC FROM DEPARTMENT D WHERE D.DPC_DESC LIKE @p0" &
+                " AND EXISTS (SELECT 1 FROM DOCTOR A JOIN SPECIALITY S ON S.SP_CODE = A.SP_CODE WHERE S.DP_CODE = D.DP_CODE AND A.DOC_STATUS = 'Y')" &
+                If(favourite = "Y", " AND D.DPC_FAVOURITE = 'Y'", "") & " ORDER BY D.DPC_DESC", "%" & sFilter & "%")
         End Function
 
         Public Function EMR_GetDepartmentHead(ByVal spcode As String, ByVal sFilter As String) As DataTable
@@ -18,28 +24,63 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>All departments whose name holds the filter, by name.</summary>
         Public Function GetAllDepartment(ByVal sFilter As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT DP_CODE, DPC_DESC FROM DEPARTMENT WHERE DPC_DESC LIKE @p0 ORDER BY DPC_DESC", "%" & sFilter & "%")
         End Function
 
+        ''' <summary>
+        ''' The departments whose name holds the filter and that have an active doctor of the
+        ''' hospital (VW_DOCTOR), by name.
+        ''' </summary>
         Public Function GetAllDepartmentListRefReq(ByVal sFilter As String, ByVal mhCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT D.DP_CODE, D.DPC_DESC FROM DEPARTMENT D WHERE D.DPC_DESC LIKE @p0" &
+                " AND EXISTS (SELECT 1 FROM DOCTOR A JOIN SPECIALITY S ON S.SP_CODE = A.SP_CODE JOIN VW_DOCTOR V ON V.DO_CODE = A.DO_CODE" &
+                " WHERE S.DP_CODE = D.DP_CODE AND A.DOC_STATUS = 'Y' AND V.MH_CODE = @p1) ORDER BY D.DPC_DESC", "%" & sFilter & "%", mhCode)
         End Function
 
         Public Function GetAllDoctorsfromSpeciality(ByVal doCode As String, ByVal sWord As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The doctors that the given where-clause keeps (DOCTOR A, SPECIALITY S, DEPARTMENT D),
+        ''' with their speciality and department and Active "Yes"/"No"; a hospital keeps the
+        ''' doctors of that hospital (VW_DOCTOR), a visit type those of that visit type, and
+        ''' favourite "Y" the favourite doctors.
+        ''' </summary>
         Public Function GetDatatable(ByVal lWhere As String, Optional ByVal hoCode As String = "", Optional ByVal vstType As String = "", Optional ByVal favourite As String = "") As DataTable
-            Throw New NotImplementedException()
+            Dim conditions As New List(Of String)
+            If Not String.IsNullOrEmpty(lWhere) AndAlso lWhere.Trim() <> "" Then conditions.Add("(" & lWhere & ")")
+            If Not String.IsNullOrEmpty(hoCode) Then conditions.Add("EXISTS (SELECT 1 FROM VW_DOCTOR V WHERE V.DO_CODE = A.DO_CODE AND V.MH_CODE = @p0)")
+            If Not String.IsNullOrEmpty(vstType) Then conditions.Add("A.DOC_VISITTYPE = @p1")
+            If favourite = "Y" Then conditions.Add("A.DOC_FAVOURITE = 'Y'")
+            Return DataHelper.GetTable("SELECT A.DO_CODE AS DoCode, A.DOC_NAME AS DocName, A.DOC_PHONE AS DocPhone, A.DOC_MOBILE AS DocMobile," &
+                " A.SP_CODE, S.SPC_DESC AS DocSpeciality, D.DP_CODE AS DepartmentCode, D.DPC_DESC, DECODE(A.DOC_STATUS, 'Y', 'Yes', 'No') AS Active" &
+                " FROM DOCTOR A LEFT JOIN SPECIALITY S ON S.SP_CODE = A.SP_CODE LEFT JOIN DEPARTMENT D ON D.DP_CODE = S.DP_CODE" &
+                If(conditions.Count = 0, "", " WHERE " & String.Join(" AND ", conditions)) & " ORDER BY A.DOC_NAME", hoCode, vstType)
         End Function
 
-        Public Function GetDeptDoctors(ByVal docode As String, Optional ByVal value2 As Object = Nothing, Optional ByVal value3 As String = "") As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>
+        ''' The doctor and the other doctors of his department, the doctor first (Spec_code is a
+        ''' doctor's speciality); include "N" leaves out the inactive ones.
+        ''' </summary>
+        Public Function GetDeptDoctors(ByVal docode As String, Optional ByVal value2 As Object = Nothing, Optional ByVal includeInactive As String = "") As DataTable
+            Return DataHelper.GetTable("SELECT A.DO_CODE AS Do_Code, A.DOC_NAME AS Doc_Name, A.SP_CODE AS Spec_code, S.DP_CODE AS Dp_Code" &
+                " FROM DOCTOR A JOIN SPECIALITY S ON S.SP_CODE = A.SP_CODE" &
+                " WHERE S.DP_CODE = (SELECT S2.DP_CODE FROM DOCTOR A2 JOIN SPECIALITY S2 ON S2.SP_CODE = A2.SP_CODE WHERE A2.DO_CODE = @p0)" &
+                If(includeInactive = "N", " AND (A.DOC_STATUS = 'Y' OR A.DO_CODE = @p0)", "") &
+                " ORDER BY DECODE(A.DO_CODE, @p0, 0, 1), A.DOC_NAME", docode)
         End Function
 
+        ''' <summary>
+        ''' The active doctors that the given conditions keep (" AND ..." on DOCTOR, SPECIALITY and
+        ''' DEPARTMENT), by name.
+        ''' </summary>
         Public Function GetDeptWiseAvailDoctors(ByVal sFilter As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT DOCTOR.DO_CODE AS DoCode, DOCTOR.DOC_NAME AS DocName, DEPARTMENT.DP_CODE, DEPARTMENT.DPC_DESC" &
+                " FROM DOCTOR, SPECIALITY, DEPARTMENT WHERE SPECIALITY.SP_CODE = DOCTOR.SP_CODE AND DEPARTMENT.DP_CODE = SPECIALITY.DP_CODE" &
+                " AND DOCTOR.DOC_STATUS = 'Y' " & sFilter & " ORDER BY DOCTOR.DOC_NAME")
         End Function
 
         Public Function GetDeptWiseAvailDoctorsRefReq(ByVal sFilter As String, ByVal mhCode As String, ByVal refReqdate As Date) As DataTable
@@ -115,8 +156,11 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The active doctors the user works for (USER_DOCTOR), in the hospital when one is given, whose name holds the word.</summary>
         Public Function GetUserWiseDoctors(ByVal userCode As String, ByVal sWord As String, ByVal multiHospitalCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT DISTINCT A.DO_CODE AS DoCode, A.DOC_NAME AS DocName FROM USER_DOCTOR U JOIN DOCTOR A ON A.DO_CODE = U.DO_CODE" &
+                " WHERE U.US_CODE = @p0 AND A.DOC_STATUS = 'Y' AND A.DOC_NAME LIKE @p1" &
+                If(String.IsNullOrEmpty(multiHospitalCode), "", " AND U.MH_CODE = @p2") & " ORDER BY A.DOC_NAME", userCode, "%" & sWord & "%", multiHospitalCode)
         End Function
 
         ''' <summary>The doctors that the criteria select (fields DoCode, DocName, Speciality or columns of DOCTOR A), by name.</summary>

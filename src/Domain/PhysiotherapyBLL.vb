@@ -26,8 +26,14 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The active physiotherapists whose name holds the word, by name; with a user, the
+        ''' physiotherapists that user works for (USER_DOCTOR).
+        ''' </summary>
         Public Function PhysioTherapyDoctors(Optional ByVal sWord As String = "", Optional ByVal sUsercode As String = "") As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT A.DO_CODE, A.DOC_NAME FROM DOCTOR A WHERE A.DOC_STATUS = 'Y' AND A.DOC_PHYSIO = 'Y' AND A.DOC_NAME LIKE @p0" &
+                If(String.IsNullOrEmpty(sUsercode), "", " AND EXISTS (SELECT 1 FROM USER_DOCTOR U WHERE U.DO_CODE = A.DO_CODE AND U.US_CODE = @p1)") &
+                " ORDER BY A.DOC_NAME", "%" & sWord & "%", sUsercode)
         End Function
 
         Public Function PhysiotherapyPendingList(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String, ByVal value5 As String, ByVal value6 As String, ByVal value7 As Object, ByVal today As Date, ByVal value9 As String) As Object
