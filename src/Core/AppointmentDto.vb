@@ -2,6 +2,9 @@ Namespace Cylaza.Mediware.CAS.Core
 
     Public Class AppointmentDto
 
+        ''' <summary>The booking's serial (APPOINTMENT.APBK_SLNO).</summary>
+        Public Property ApBk_SLNO As Long
+
         Public Property ApBk_AppArrivalMark As String
 
         Public Property ApBk_AppCancel As String

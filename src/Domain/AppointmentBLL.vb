@@ -2,12 +2,88 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class AppointmentBLL
 
-        Public Sub Create(ByVal oValueAppointmentDto As AppointmentDto, ByVal value2 As Boolean, ByVal value3 As Boolean, ByVal oldValueAppointmentDto As AppointmentDto, ByVal value5 As String, ByVal value6 As String)
-            Throw New NotImplementedException()
+        ''' <summary>Each column of APPOINTMENT with the property of AppointmentDto that it holds.</summary>
+        Private Shared ReadOnly Columns As String(,) = {
+            {"APBK_SLNO", "ApBk_SLNO"}, {"APBK_LOCALHOSPITALCODE", "ApBk_LocalHospitalCode"},
+            {"APBK_APPHOSPITALCODE", "ApBk_AppHospitalCode"}, {"APBK_DOCTORCODE", "ApBk_DoctorCode"},
+            {"APBK_APPDATE", "ApBk_AppDate"}, {"APBK_APPFROM", "ApBk_AppFrom"}, {"APBK_APPTO", "ApBk_AppTo"},
+            {"APBK_APPMODE", "ApBk_AppMode"}, {"APBK_SESSIONCODE", "ApBk_SessionCode"},
+            {"APBK_APPTOKEN", "ApBk_AppToken"}, {"APBK_SCHEDULESERIAL", "ApBk_ScheduleSerial"},
+            {"APBK_OPDCODE", "ApBk_OPDCode"}, {"APBK_APPROXTIME", "ApBk_ApproxTime"},
+            {"APBK_PTNO", "ApBk_PtNo"}, {"APBK_PTNAME", "ApBk_PtName"}, {"APBK_PTADDRESS", "ApBk_PtAddress"},
+            {"APBK_PTMOBILE", "ApBk_PtMobile"}, {"APBK_PTEMAIL", "ApBk_PtEmail"}, {"APBK_PTPHONE", "ApBk_PtPhone"},
+            {"APBK_PTSALUTATIONCODE", "ApBk_PtSalutationCode"}, {"APBK_APPREMARKS", "ApBk_AppRemarks"},
+            {"APBK_APPCANCEL", "ApBk_AppCancel"}, {"APBK_APPCANCELREMARK", "ApBk_AppCancelRemark"},
+            {"APBK_APPCONFIRM", "ApBk_AppConfirm"}, {"APBK_APPARRIVALMARK", "ApBk_AppArrivalMark"},
+            {"APBK_APPSTANDBY", "ApBk_AppStandBy"}, {"APBK_USERCODE", "UserCode"},
+            {"APBK_APPUSERCODE", "ApBk_AppUserCode"}, {"APC_COLLECTFEE", "ApcCollectFee"},
+            {"APC_RECEIPTSLNO", "ApcReceiptSlno"}, {"APC_ACTFEESLNO", "ApcActFeeSlno"},
+            {"APC_DOCCONSTYPE", "ApcDocConsType"}, {"APN_SERIALNO", "ApnSerialNo"}, {"OPC_KEY", "OPC_KEY"}}
+
+        Private Shared Function ColumnOf(ByVal sField As String) As String
+            For i As Integer = 0 To Columns.GetUpperBound(0)
+                If String.Equals(Columns(i, 1), sField, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(Columns(i, 0), sField, StringComparison.OrdinalIgnoreCase) Then Return Columns(i, 0)
+            Next
+            Return sField
+        End Function
+
+        ''' <summary>Writes the booking as a new row of APPOINTMENT under the next serial; that serial.</summary>
+        Private Shared Function InsertBooking(ByVal dto As AppointmentDto) As Long
+            dto.ApBk_SLNO = CLng(DataHelper.GetScalar("SELECT NVL(MAX(APBK_SLNO), 0) + 1 FROM APPOINTMENT"))
+            Dim names As New List(Of String), params As New List(Of String), values As New List(Of Object)
+            For i As Integer = 0 To Columns.GetUpperBound(0)
+                Dim value As Object = GetType(AppointmentDto).GetProperty(Columns(i, 1)).GetValue(dto)
+                If TypeOf value Is Date AndAlso CDate(value) = Date.MinValue Then value = Nothing
+                If TypeOf value Is [Enum] Then value = Convert.ToInt32(value)
+                names.Add(Columns(i, 0))
+                params.Add("@p" & values.Count)
+                values.Add(value)
+            Next
+            DataHelper.Execute("INSERT INTO APPOINTMENT (" & String.Join(", ", names) & ", APBK_APPCREATEDON) VALUES (" & String.Join(", ", params) & ", SYSDATE)", values.ToArray())
+            Return dto.ApBk_SLNO
+        End Function
+
+        ''' <summary>
+        ''' Throws when the slot of the booking is taken by another booking of the doctor that is not
+        ''' cancelled nor standby: the same token of the session in session mode, the same start
+        ''' time otherwise. A standby booking takes no slot; nExceptSlno is the booking being moved.
+        ''' </summary>
+        Private Shared Sub CheckSlotIsFree(ByVal dto As AppointmentDto, ByVal nExceptSlno As Long)
+            If dto.ApBk_AppStandBy = "Y" Then Exit Sub
+            Dim sSql As String = "SELECT COUNT(*) FROM APPOINTMENT WHERE APBK_DOCTORCODE = @p0 AND APBK_LOCALHOSPITALCODE = @p1 AND APBK_APPDATE = @p2 AND NVL(APBK_APPCANCEL, 'N') <> 'Y' AND NVL(APBK_APPSTANDBY, 'N') <> 'Y' AND NOT (APBK_SLNO = @p5 AND APBK_LOCALHOSPITALCODE = @p1)"
+            Dim nTaken As Integer
+            If dto.ApBk_AppMode IsNot Nothing AndAlso CInt(dto.ApBk_AppMode) = HospitalSettingsDto.AppointmentModes.SessionBasedMode Then
+                nTaken = CInt(DataHelper.GetScalar(sSql & " AND APBK_SESSIONCODE = @p3 AND APBK_APPTOKEN = @p4", dto.ApBk_DoctorCode, dto.ApBk_LocalHospitalCode, dto.ApBk_AppDate.Date, dto.ApBk_SessionCode, dto.ApBk_AppToken, nExceptSlno))
+            Else
+                nTaken = CInt(DataHelper.GetScalar(sSql & " AND TO_CHAR(APBK_APPFROM, 'HH24:MI') = @p3", dto.ApBk_DoctorCode, dto.ApBk_LocalHospitalCode, dto.ApBk_AppDate.Date, dto.ApBk_AppFrom.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture), Nothing, nExceptSlno))
+            End If
+            If nTaken > 0 Then Throw New ApplicationException("The slot is already booked.")
         End Sub
 
+        ''' <summary>
+        ''' Saves a copied or moved booking as a new appointment (bNewBooking). With sCheckSlot "Y" a
+        ''' slot that another booking holds is refused (an exception); with bMove the old booking
+        ''' (oldValueAppointmentDto, as read) then gets its cancel flag and remark.
+        ''' </summary>
+        Public Sub Create(ByVal oValueAppointmentDto As AppointmentDto, ByVal bNewBooking As Boolean, ByVal bMove As Boolean, ByVal oldValueAppointmentDto As AppointmentDto, ByVal value5 As String, ByVal sCheckSlot As String)
+            bMove = bMove AndAlso oldValueAppointmentDto IsNot Nothing
+            If sCheckSlot = "Y" Then CheckSlotIsFree(oValueAppointmentDto, If(bMove, oldValueAppointmentDto.ApBk_SLNO, 0))
+            If bMove Then
+                DataHelper.Execute("UPDATE APPOINTMENT SET APBK_APPCANCEL = @p0, APBK_APPCANCELREMARK = @p1, APBK_EDITUSERCODE = @p2, APBK_EDITDATE = SYSDATE WHERE APBK_SLNO = @p3 AND APBK_LOCALHOSPITALCODE = @p4", oldValueAppointmentDto.ApBk_AppCancel, oldValueAppointmentDto.ApBk_AppCancelRemark, oValueAppointmentDto.UserCode, oldValueAppointmentDto.ApBk_SLNO, oldValueAppointmentDto.ApBk_LocalHospitalCode)
+            End If
+            If bNewBooking Then InsertBooking(oValueAppointmentDto)
+        End Sub
+
+        ''' <summary>
+        ''' Books the appointment that a pending request (APPOINTMENT_REQUEST, serial slno) asks for:
+        ''' a new row of APPOINTMENT, and the request marked as booked ("B") with it. The saved booking.
+        ''' </summary>
         Public Function CreateAppointment(ByVal oValueAppointment As AppointmentDto, ByVal slno As String) As AppointmentDto
-            Throw New NotImplementedException()
+            InsertBooking(oValueAppointment)
+            If Trim(slno & "") <> "" Then
+                DataHelper.Execute("UPDATE APPOINTMENT_REQUEST SET APRC_STATUS = 'B', APBK_SLNO = @p0, APBK_LOCALHOSPITALCODE = @p1 WHERE APR_SLNO = @p2", oValueAppointment.ApBk_SLNO, oValueAppointment.ApBk_LocalHospitalCode, Trim(slno))
+            End If
+            Return oValueAppointment
         End Function
 
         Public Function GetAgentName(ByVal sWord As String) As DataTable
@@ -64,8 +140,19 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return AppointmentRows(sDoctors, fromDate, toDate, hoCode)
         End Function
 
+        ''' <summary>
+        ''' The booking with its hospital, doctor, speciality, patient (DOB, sex) and the users who
+        ''' created and last edited it; TIMESLOT is its approximate time.
+        ''' </summary>
         Public Function GetAppointmentInfo(ByVal nAppBlockSlno As Long, ByVal appBKLhcode As String, ByVal slotSerial As String, ByVal value4 As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT A.*, M.MHC_NAME AS AppHospital, D.DOC_NAME, S.SPC_DESC, P.PTD_DOB AS DOB, P.PTC_SEX AS Sex, " &
+                "TO_CHAR(A.APBK_APPDATE, 'DD/MM/YYYY') AS ApBk_CAppDate, UC.USC_NAME AS CreatedBy, A.APBK_EDITDATE AS EditDate, UE.USC_NAME AS EditedBy, " &
+                "NULLIF(TRIM(A.APBK_APPROXTIME), '') AS TIMESLOT " &
+                "FROM APPOINTMENT A LEFT JOIN MULTI_HOSPITAL M ON M.MH_CODE = A.APBK_APPHOSPITALCODE " &
+                "LEFT JOIN DOCTOR D ON D.DO_CODE = A.APBK_DOCTORCODE LEFT JOIN SPECIALITY S ON S.SP_CODE = D.SP_CODE " &
+                "LEFT JOIN PATIENT P ON P.PT_NO = A.APBK_PTNO LEFT JOIN USERS UC ON UC.US_CODE = A.APBK_USERCODE " &
+                "LEFT JOIN USERS UE ON UE.US_CODE = A.APBK_EDITUSERCODE " &
+                "WHERE A.APBK_SLNO = @p0 AND A.APBK_LOCALHOSPITALCODE = @p1", nAppBlockSlno, appBKLhcode)
         End Function
 
         Public Function GetCancelledAppointment(ByVal apBkSlNo As String) As DataTable
@@ -84,8 +171,11 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " ORDER BY D.DOC_NAME, C.CSN_STIME", CodeList(sDoctors), hospital, If(csCode, ""))
         End Function
 
+        ''' <summary>The consultation type of the doctor (DOCTOR.DOC_CONSTYPE); Nothing for an unknown doctor.</summary>
         Public Function GetDoctorConType(ByVal sNewAppDocCode As String) As Object
-            Throw New NotImplementedException()
+            Dim value As Object = DataHelper.GetScalar("SELECT DOC_CONSTYPE FROM DOCTOR WHERE DO_CODE = @p0", sNewAppDocCode)
+            If IsDBNull(value) Then Return Nothing
+            Return value
         End Function
 
         ''' <summary>
@@ -124,12 +214,18 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return New String() {If(sFormat.Contains("H"), "24", "12"), sFormat, dt.Rows(0)("ShowStandbyApp").ToString()}
         End Function
 
-        Public Function GetLastFourAdmissionDetl(ByVal ptNo As String, ByVal value2 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>The patient's last four admissions (IPADMISS), newest first, with doctor and clinic; sHospital limits them to one clinic.</summary>
+        Public Function GetLastFourAdmissionDetl(ByVal ptNo As String, ByVal sHospital As String) As DataTable
+            Return DataHelper.GetTable("SELECT I.IP_NO, I.IPD_DATE, I.IPD_DISC, NVL(D.DOC_NAME, '') AS DOC_NAME, M.MHC_ALIAS FROM IPADMISS I " &
+                "LEFT JOIN DOCTOR D ON D.DO_CODE = I.DO_CODE LEFT JOIN MULTI_HOSPITAL M ON M.MH_CODE = I.IPC_MHCODE " &
+                "WHERE I.PT_NO = @p0 AND (@p1 = '' OR I.IPC_MHCODE = @p1) ORDER BY I.IPD_DATE DESC LIMIT 4", ptNo, If(sHospital, ""))
         End Function
 
-        Public Function GetLastFourVisits(ByVal ptNo As String, ByVal value2 As String) As Object
-            Throw New NotImplementedException()
+        ''' <summary>The patient's last four OP visits (VISIT), newest first, with doctor, fee flag and clinic; sHospital limits them to one clinic.</summary>
+        Public Function GetLastFourVisits(ByVal ptNo As String, ByVal sHospital As String) As DataTable
+            Return DataHelper.GetTable("SELECT V.VSD_DATE, NVL(D.DOC_NAME, '') AS DOC_NAME, V.VSC_FEES, M.MHC_ALIAS FROM VISIT V " &
+                "LEFT JOIN DOCTOR D ON D.DO_CODE = V.DO_CODE LEFT JOIN MULTI_HOSPITAL M ON M.MH_CODE = V.VS_MHCODE " &
+                "WHERE V.PT_NO = @p0 AND (@p1 = '' OR V.VS_MHCODE = @p1) ORDER BY V.VSD_DATE DESC LIMIT 4", ptNo, If(sHospital, ""))
         End Function
 
         ''' <summary>The week days (DOC_NONCON, e.g. "SUN,SAT") the doctors (a comma list) do not consult at the hospital.</summary>
@@ -142,16 +238,37 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Function GetSheduleSlotDuration(ByVal slotSerial As String) As Object
-            Throw New NotImplementedException()
+        ''' <summary>The slot duration in minutes of the schedule (DOCTOR_SCHEDULE); 0 for an unknown schedule.</summary>
+        Public Function GetSheduleSlotDuration(ByVal slotSerial As String) As Integer
+            Dim value As Object = DataHelper.GetScalar("SELECT SCH_SLOTDURATION FROM DOCTOR_SCHEDULE WHERE SCH_CODE = @p0", slotSerial)
+            If value Is Nothing OrElse IsDBNull(value) Then Return 0
+            Return CInt(value)
         End Function
 
         Public Function GetSourceOfInformation(ByVal sWord As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The bookings of APPOINTMENT that meet the criteria (fields: AppointmentDto's properties or the columns).</summary>
         Public Function Retrieve(ByVal oCriteria As Criteria) As List(Of AppointmentDto)
-            Throw New NotImplementedException()
+            Dim values As New List(Of Object)
+            Dim where As String = oCriteria.ToSql(AddressOf ColumnOf, values)
+            Dim dt As DataTable = DataHelper.GetTable("SELECT * FROM APPOINTMENT" & If(where.Trim() = "", "", " WHERE " & where) & " ORDER BY APBK_SLNO", values.ToArray())
+            Dim list As New List(Of AppointmentDto)
+            For Each dr As DataRow In dt.Rows
+                Dim dto As New AppointmentDto
+                For i As Integer = 0 To Columns.GetUpperBound(0)
+                    If IsDBNull(dr(Columns(i, 0))) Then Continue For
+                    Dim prop = GetType(AppointmentDto).GetProperty(Columns(i, 1))
+                    If prop.PropertyType Is GetType(Object) Then
+                        prop.SetValue(dto, dr(Columns(i, 0)))
+                    Else
+                        prop.SetValue(dto, Convert.ChangeType(dr(Columns(i, 0)), prop.PropertyType))
+                    End If
+                Next
+                list.Add(dto)
+            Next
+            Return list
         End Function
 
     End Class

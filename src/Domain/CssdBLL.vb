@@ -2,16 +2,24 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class CssdBLL
 
+        ''' <summary>Cancels the radiology booking Slno of the Dto, with its Remarks as the reason.</summary>
         Public Sub CancelCSSDAppoinment(ByVal objCSSDbookingSaveDtoOld As CSSDbookingSaveDto)
-            Throw New NotImplementedException()
+            DataHelper.Execute("UPDATE RADIOLOGY_BOOKING SET PTC_CANCEL = 'Y', PTC_CANCELREMARKS = @p0, RBD_EDITDATE = SYSDATE WHERE RB_SLNO = @p1", objCSSDbookingSaveDtoOld.Remarks, objCSSDbookingSaveDtoOld.Slno)
         End Sub
 
+        ''' <summary>The radiology booking (RADIOLOGY_BOOKING) with the serial bkslno.</summary>
         Public Function GetAppoinmentDTO(ByVal bkslno As Long) As RadiologyDTO
-            Throw New NotImplementedException()
+            Return BookingRows.Fill(Of RadiologyDTO)(DataHelper.GetTable("SELECT PT_NO AS PatientNo, PTC_PTNAME AS PatientName, PTD_DOB AS DOB, PTC_SEX AS Gender, " &
+                "PTC_ADD1 AS Address1, PTC_EMAIL AS Email, PTC_MOBILE AS Mobile, DO_CODE AS DoCode, DATE(RBD_FROMTIME) AS BookDate, RBD_FROMTIME AS FromTime, " &
+                "RBD_TOTIME AS ToTime, PTC_CONFIRM, PTC_MARK, RBD_ENTDATE AS EntryDate, RBD_EDITDATE AS EditDate, US_CODE AS UserCode " &
+                "FROM RADIOLOGY_BOOKING WHERE RB_SLNO = @p0", bkslno))
         End Function
 
+        ''' <summary>The radiology booking nAppBlockSlno (RADIOLOGY_BOOKING) with every field that a copy of it carries.</summary>
         Public Function GetAppointmentDetailsDto(ByVal nAppBlockSlno As Long) As CSSDbookingSaveDto
-            Throw New NotImplementedException()
+            Return BookingRows.Fill(Of CSSDbookingSaveDto)(DataHelper.GetTable("SELECT RB_SLNO AS Slno, EQ_CODE AS Equipment, RBD_FROMTIME AS startTime, RBD_TOTIME AS endTime, " &
+                "PTC_REMARKS AS Remarks, PT_NO AS PatientNo, PTC_PTNAME AS PatientName, DO_CODE AS DoCode, PTD_DOB AS DOB, PTC_SEX AS Gender, PTC_ADD1 AS Address1, " &
+                "PTC_EMAIL AS Email, PTC_MOBILE AS Mobile, PTC_CONFIRM AS Confirm, US_CODE AS UserCode FROM RADIOLOGY_BOOKING WHERE RB_SLNO = @p0", nAppBlockSlno))
         End Function
 
         Public Function GetCSSDBatchno(ByVal sFilter As String) As DataTable
@@ -46,8 +54,16 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' Saves the booking as a new radiology booking of its equipment from startTime to endTime,
+        ''' under the next serial.
+        ''' </summary>
         Public Sub SaveCSSDbooking(ByVal objCSSDbookingSaveDto As CSSDbookingSaveDto, ByVal value2 As String)
-            Throw New NotImplementedException()
+            Dim o As CSSDbookingSaveDto = objCSSDbookingSaveDto
+            o.Slno = CLng(DataHelper.GetScalar("SELECT NVL(MAX(RB_SLNO), 0) + 1 FROM RADIOLOGY_BOOKING"))
+            DataHelper.Execute("INSERT INTO RADIOLOGY_BOOKING (RB_SLNO, EQ_CODE, RBD_FROMTIME, RBD_TOTIME, PTC_REMARKS, PT_NO, PTC_PTNAME, DO_CODE, PTD_DOB, PTC_SEX, PTC_ADD1, PTC_EMAIL, PTC_MOBILE, PTC_CONFIRM, US_CODE, RBD_ENTDATE) " &
+                "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11, @p12, @p13, @p14, SYSDATE)",
+                o.Slno, o.Equipment, o.startTime, o.endTime, o.Remarks, o.PatientNo, o.PatientName, o.DoCode, If(IsDBNull(o.DOB), Nothing, o.DOB), o.Gender, o.Address1, o.Email, o.Mobile, If(o.Confirm = "", "N", o.Confirm), o.UserCode)
         End Sub
 
     End Class

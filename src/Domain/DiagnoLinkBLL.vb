@@ -14,12 +14,14 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The insurance companies (INSURANCE) whose name holds sWord; tpaCode, when given, keeps those of that TPA.</summary>
         Public Function LoadInsurances(ByVal sWord As String, ByVal tpaCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT IN_CODE, INC_DESC, TP_CODE FROM INSURANCE WHERE INC_DESC LIKE @p0 AND (@p1 = '' OR TP_CODE = @p1) ORDER BY INC_DESC", "%" & sWord & "%", If(tpaCode, ""))
         End Function
 
+        ''' <summary>The third-party administrators (TPA) whose name holds sWord.</summary>
         Public Function LoadTPAList(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT TP_CODE, TPA_NAME FROM TPA WHERE TPA_NAME LIKE @p0 ORDER BY TPA_NAME", "%" & sWord & "%")
         End Function
 
     End Class

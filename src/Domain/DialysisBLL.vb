@@ -2,16 +2,20 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class DialysisBLL
 
+        ''' <summary>The dialysis booking (DIALYSIS_BOOKING) with the serial bkslno.</summary>
         Public Function GetAppoinmentDTO(ByVal bkslno As Long) As DialAppoinment
-            Throw New NotImplementedException()
+            Return BookingRows.Fill(Of DialAppoinment)(DataHelper.GetTable("SELECT DV_SLNO, PT_NO, DBC_PTNAME, DBD_PTDOB, DBC_PTSEX, DBC_PTADD1, DBC_PTEMAIL, DBC_PTMOBILE, " &
+                "TO_CHAR(DBD_BOOKDATE, 'DD/MM/YYYY') AS DBD_BOOKDATE, DBD_BOOKFRMTIME, DBD_BOOKTOTIME, DBC_CONFIRM, DBC_MARK, DBD_ENTDATE, DBD_EDITDATE " &
+                "FROM DIALYSIS_BOOKING WHERE DB_SLNO = @p0", bkslno))
         End Function
 
         Public Shared Function GetDiagnosis(ByVal ptNo As String, ByVal ipNo As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
-        Public Function GetDialysisVisits(ByVal dV_SLNO As Object, ByVal value2 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>The dialysis visit dV_SLNO (DIALYSIS_VISIT) with its doctor; sFilter, when given, is a further condition on it.</summary>
+        Public Function GetDialysisVisits(ByVal dV_SLNO As Object, ByVal sFilter As String) As DataTable
+            Return DataHelper.GetTable("SELECT * FROM DIALYSIS_VISIT WHERE DV_SLNO = @p0" & If(Trim(sFilter & "") = "", "", " AND " & sFilter), dV_SLNO)
         End Function
 
         Public Function GetOutlets(ByVal sFilter As String, ByVal value2 As String) As DataTable

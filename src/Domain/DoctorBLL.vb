@@ -128,8 +128,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The laser treatment areas (LASER_TREATMENT) that the given conditions (" AND ..." on its columns) choose.</summary>
         Public Function GetLaserTreatment(ByVal objcriteria As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT LT_CODE, LT_DESC, DP_CODE FROM LASER_TREATMENT WHERE 1 = 1 " & objcriteria & " ORDER BY LT_DESC")
         End Function
 
         Public Function GetLaserTreatmentDetails(ByVal sDoctor As String, ByVal sPatientNo As String, ByVal visitno As String, ByVal hoCode As Object, ByVal opnKey As String) As DataTable
@@ -144,8 +145,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The laser side effects (LASER_SIDEEFFECT) that the given conditions ("AND ..." on its columns) choose.</summary>
         Public Function GetSideEffects(ByVal objcriteria As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT LS_CODE, LS_DESC, DP_CODE FROM LASER_SIDEEFFECT WHERE 1 = 1 " & objcriteria & " ORDER BY LS_DESC")
         End Function
 
         Public Function GetTreatmentDetails(ByVal sDoctor As String, ByVal sPatientNo As String, ByVal visitno As String, ByVal hoCode As Object, ByVal opnKey As String) As DataTable
@@ -171,8 +173,27 @@ Namespace Cylaza.Mediware.CAS.Domain
                 If(where.Trim() = "", "", " WHERE " & where) & " ORDER BY A.DOC_NAME", values.ToArray()))
         End Function
 
+        ''' <summary>
+        ''' The doctors that the criteria select (fields DoCode, DocName, Active or columns of DOCTOR A),
+        ''' with their speciality; hoCode, when given, keeps those who consult at that hospital (VW_DOCTOR).
+        ''' </summary>
         Public Function RetrieveAsDt(ByVal objcriteria As Criteria, ByVal hoCode As String) As DataTable
-            Throw New NotImplementedException()
+            Dim values As New List(Of Object)
+            values.Add(If(hoCode, ""))
+            Dim where As String = objcriteria.ToSql(AddressOf DtColumnOf, values)
+            Return DataHelper.GetTable("SELECT A.DO_CODE AS DoCode, A.DOC_NAME AS DocName, NVL(S.SPC_DESC, '') AS DocSpeciality, A.DOC_REGNO AS DocRegNo FROM DOCTOR A " &
+                "LEFT JOIN SPECIALITY S ON S.SP_CODE = A.SP_CODE WHERE (@p0 = '' OR A.DO_CODE IN (SELECT DO_CODE FROM VW_DOCTOR WHERE MH_CODE = @p0))" &
+                If(where.Trim() = "", "", " AND (" & where & ")") & " ORDER BY A.DOC_NAME", values.ToArray())
+        End Function
+
+        ''' <summary>The column of DOCTOR A that a criteria field of RetrieveAsDt names.</summary>
+        Private Shared Function DtColumnOf(ByVal sField As String) As String
+            Select Case sField.ToUpper()
+                Case "DOCODE" : Return "A.DO_CODE"
+                Case "DOCNAME" : Return "A.DOC_NAME"
+                Case "ACTIVE" : Return "A.DOC_STATUS"
+                Case Else : Return "A." & sField
+            End Select
         End Function
 
     End Class

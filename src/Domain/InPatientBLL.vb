@@ -70,12 +70,17 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The room categories of the hospital (ROOM_CATEGORY) whose name holds search_Code.</summary>
         Public Function SearchRoomCategory(ByVal search_Code As String, ByVal hoCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT RC_CODE AS Room_CategoryCode, RCC_DESC AS Room_CategoryName FROM ROOM_CATEGORY " &
+                "WHERE MH_CODE = @p0 AND RCC_DESC LIKE @p1 ORDER BY RCC_DESC", hoCode, "%" & search_Code & "%")
         End Function
 
+        ''' <summary>The room types of the hospital (ROOM_TYPE) whose name holds search_Code, with their room category (ROOM_CATEGORY).</summary>
         Public Function SearchRoomType(ByVal search_Code As String, ByVal hoCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT T.RT_CODE AS Room_TypeCode, T.RTC_DESC AS Room_TypeName, T.RC_CODE AS Room_CategoryCode, NVL(C.RCC_DESC, '') AS Room_CategoryName, " &
+                "T.RTC_ICU AS ICU, T.RMC_COMMONOCCUPTYPE FROM ROOM_TYPE T LEFT JOIN ROOM_CATEGORY C ON C.RC_CODE = T.RC_CODE " &
+                "WHERE T.MH_CODE = @p0 AND T.RTC_DESC LIKE @p1 ORDER BY T.RTC_DESC", hoCode, "%" & search_Code & "%")
         End Function
 
     End Class

@@ -6,8 +6,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The nursing stations (NURSING_STATION) whose name holds sWord.</summary>
         Public Function GetNursingStations(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT NS_CODE, NSC_DESC, OU_CODE FROM NURSING_STATION WHERE NSC_DESC LIKE @p0 ORDER BY NSC_DESC", "%" & sWord & "%")
         End Function
 
         Public Function GetProcedureFrequencyList(ByVal sWord As String) As DataTable

@@ -10,8 +10,10 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>Sets the medico-legal case flag (VISIT.VSC_MLC) of the patient's visit: "S" when the visit was found, "F" when not.</summary>
         Public Function EMR_UpdateMLC(ByVal pTNO As String, ByVal vSCSLNO As String, ByVal mLCFLAG As String) As String
-            Throw New NotImplementedException()
+            Dim n As Integer = DataHelper.Execute("UPDATE VISIT SET VSC_MLC = @p0 WHERE PT_NO = @p1 AND VS_SLNO = @p2", mLCFLAG, pTNO, vSCSLNO)
+            Return If(n > 0, "S", "F")
         End Function
 
         ''' <summary>The admission history templates whose name holds sWord.</summary>

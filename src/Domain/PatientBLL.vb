@@ -6,12 +6,15 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The remarks that doctors wrote on the patient (DOC_PATIENT_REMARKS), newest first; docode, when given, keeps that doctor's.</summary>
         Public Function GetDocWisePatientRemarks(ByVal ptNo As String, ByVal docode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT R.PT_NO, R.DO_CODE, R.DRD_DATE, R.DRC_REMARKS, D.DOC_NAME FROM DOC_PATIENT_REMARKS R LEFT JOIN DOCTOR D ON D.DO_CODE = R.DO_CODE " &
+                "WHERE R.PT_NO = @p0 AND (@p1 = '' OR R.DO_CODE = @p1) ORDER BY R.DRD_DATE DESC", ptNo, If(docode, ""))
         End Function
 
+        ''' <summary>The patient ptNo (PATIENT).</summary>
         Public Function GetPatientById(ByVal ptNo As String, Optional ByVal value2 As String = "", Optional ByVal visitNo As String = "", Optional ByVal value4 As String = "", Optional ByVal value5 As String = "") As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT P.* FROM PATIENT P WHERE P.PT_NO = @p0", ptNo)
         End Function
 
         Public Function GetPatientCardListDt(ByVal sFilter1 As String, ByVal indexNo As Integer) As DataTable
