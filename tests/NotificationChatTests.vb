@@ -125,6 +125,44 @@ Public Class NotificationChatTests
         End Using
     End Sub
 
+    <Theory>
+    <InlineData("INSERT INTO OP_STOP_CONSULT_REQUEST (MH_CODE, DO_CODE, SCD_DATE, SCC_STATUS) VALUES ('LO1', 'L-D1', NOW(), 'P')", "LO1", "OP_GetNotifications", "docode=L-D1", "LO9", "", "DivOPStopConsult", 1)>
+    <InlineData("INSERT INTO VISIT_REQUISITION (PT_NO, MH_CODE, VRC_MODULE, VRC_STATUS) VALUES ('L-P1', 'LO2', 'OP', 'V'), ('L-P2', 'LO2', 'OP', 'V')", "LO2", "OP_GetNotifications", "docode=L-D1", "LO9", "", "DivOPVisitReq", 2)>
+    <InlineData("INSERT INTO APPOINTMENT_REQUEST (APRC_PTNAME, APRC_STATUS, APRD_DATE, APBK_LOCALHOSPITALCODE) VALUES ('L Patient', 'P', NOW(), 'LC1')", "LC1", "CAS_GetNotifications", "AppDate=", "LC9", "", "DivPendingRequest", 1)>
+    <InlineData("INSERT INTO THEATRE_POSTPONE_REQUEST (TB_SLNO, MH_CODE, TPC_STATUS) VALUES (1, 'LT1', 'P')", "LT1", "TH_GetNotifications", "MhCode=LT1&ShowPostponeRequests=Y", "LT1", "MhCode=LT1&ShowPostponeRequests=N", "DivPostponerequestNew", 1)>
+    <InlineData("INSERT INTO THEATRE_RELEASE_REQUEST (TB_SLNO, MH_CODE, TRC_STATUS) VALUES (1, 'LT2', 'P')", "LT2", "TH_GetNotifications", "MhCode=LT2&ShowReleaseRequests=Y", "LT2", "MhCode=LT9&ShowReleaseRequests=Y", "DivpatreleaseRequest1", 1)>
+    <InlineData("INSERT INTO CSSD_RECALL (IT_CODE, PMC_BATCHNO, RKC_REQFROM, RKC_STATUS) VALUES ('L-K1', 'B1', 'TH', 'P')", "LT3", "TH_GetNotifications", "MhCode=LT3&ShowRecalledKits=Y", "LT3", "MhCode=LT3&ShowRecalledKits=N", "DivRecallKitsNew", 1)>
+    <InlineData("INSERT INTO THEATRE_BOOKING (TB_SLNO, MH_CODE, TBD_DATE, TBD_ENDDATE, TBC_APPROVED) VALUES (9101, 'LT4', NOW() + INTERVAL 1 DAY, NOW() + INTERVAL 26 HOUR, 'Y'), (9102, 'LT4', NOW() + INTERVAL 25 HOUR, NOW() + INTERVAL 27 HOUR, 'Y'), (9103, 'LT4', NOW() + INTERVAL 30 HOUR, NOW() + INTERVAL 31 HOUR, 'Y'); " &
+        "INSERT INTO THEATRE_RESOURCE (TB_SLNO, TBC_TYPE, DO_CODE) VALUES (9101, 'SR', 'L-D7'), (9102, 'SR', 'L-D7'), (9103, 'SR', 'L-D7')", "LT4", "TH_GetNotifications", "MhCode=LT4&ShowResourceOverlapping=Y", "LT4", "MhCode=LT4&ShowResourceOverlapping=N", "DivResourceOverlapping1", 2)>
+    <InlineData("", "LP1", "PA_GetNotifications", "From=PA&VsdDate=01/01/2026", "LP1", "From=OP&VsdDate=01/01/2026", "PendingVerbalApproval", 0)>
+    <InlineData("", "LP1", "DL_GetNotifications", "From=DL&VsdDate=01/01/2026", "LP1", "From=OP&VsdDate=01/01/2026", "DialysisRequestView1", 0)>
+    Public Sub NotificationCardShowsItsCount(ByVal rows As String, ByVal hoCode As String, ByVal reqType As String, ByVal shownQuery As String, ByVal hiddenHoCode As String, ByVal hiddenQuery As String, ByVal cardId As String, ByVal count As Integer)
+        If rows <> "" Then app.Sql(rows)
+        Using client = app.SignedInClient("L-U1", hoCode)
+            Assert.Matches("<div id ='" & cardId & "' class='NotificationCard'[^>]* data-count='" & count & "'", app.Ask(client, reqType, shownQuery))
+        End Using
+        Using client = app.SignedInClient("L-U1", hiddenHoCode)
+            Assert.DoesNotContain("id ='" & cardId & "'", app.Ask(client, reqType, If(hiddenQuery = "", shownQuery, hiddenQuery)))
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("LD", "WASHINGSENDAPPROVAL", "INSERT INTO LL_WASHING_REQUEST (MH_CODE, WRD_DATE, WRC_STATUS) VALUES ('LL1', NOW(), 'P')", "LD_GetNotifications", "Div_IDWashingRequests", 1)>
+    <InlineData("QA", "NEWINCIDENTPOPUP", "INSERT INTO INCIDENT_REPORT (IRD_DATE, INDSTATUS) VALUES (NOW(), 'E'), (NOW() - INTERVAL 2 DAY, 'E'), (NOW() - INTERVAL 9 DAY, 'E')", "Quality-GetNotifications", "NewIncident", 2)>
+    <InlineData("QA", "PENDINCIDENTPOPUP", "INSERT INTO INCIDENT_REPORT (IRD_DATE, INDSTATUS, IRC_CONCERNEDHOD) VALUES (NOW(), 'E', 'L-R1'), (NOW(), 'C', 'L-R1')", "Quality-GetNotifications", "PendingIncidents", 1)>
+    Public Sub NotificationCardNeedsTheMenuRight(ByVal moduleCode As String, ByVal uniqueId As String, ByVal rows As String, ByVal reqType As String, ByVal cardId As String, ByVal count As Integer)
+        Dim menuId As Integer = 9000 + Math.Abs(uniqueId.GetHashCode() Mod 900)
+        app.Sql("INSERT INTO MENU (MENU_ID, CMENU_UNIQUEID, CMENU_MODULE, CMENU_TYPE, MENUGROUPID, MENUNAME) VALUES (@p0, @p1, @p2, 'S', 1, @p1)", menuId, uniqueId, moduleCode)
+        app.Sql("INSERT INTO USER_MENU (US_CODE, MH_CODE, MENU_ID) VALUES ('L-R1', 'LL1', @p0)", menuId)
+        app.Sql(rows)
+        Using client = app.SignedInClient("L-R1", "LL1")
+            Assert.Matches("<div id ='" & cardId & "' class='NotificationCard'[^>]* data-count='" & count & "'", app.Ask(client, reqType))
+        End Using
+        Using client = app.SignedInClient("L-R2", "LL1")
+            Assert.Equal("", app.Ask(client, reqType))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ModuleSessionCheckComparesTheCounterAndTheUser()
         Using client = app.SignedInClient("L-U1", "LH")

@@ -234,8 +234,10 @@ Namespace Cylaza.Mediware.CAS.Domain
                                        CodeList(sDoctors), hospital)
         End Function
 
-        Public Function GetPendingProcedures(ByVal value1 As Object, ByVal value2 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>The hospital's appointment requests for the day appDate that are still pending.</summary>
+        Public Function GetPendingProcedures(ByVal appDate As Date, ByVal hoCode As String) As DataTable
+            Return DataHelper.GetTable("SELECT APR_SLNO, APRC_PTNAME, APRD_DATE FROM APPOINTMENT_REQUEST WHERE APBK_LOCALHOSPITALCODE = @p0 AND APRC_STATUS = 'P' " &
+                "AND APRD_DATE >= @p1 AND APRD_DATE < @p2 ORDER BY APR_SLNO", hoCode, appDate.Date, appDate.Date.AddDays(1))
         End Function
 
         ''' <summary>The slot duration in minutes of the schedule (DOCTOR_SCHEDULE); 0 for an unknown schedule.</summary>

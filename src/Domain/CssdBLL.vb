@@ -42,8 +42,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Function GetRecalledKitsfromCSSD(ByVal value1 As String, ByVal value2 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>The kits that the CSSD recalled from the requester reqFrom (NS, TH) and that are not returned yet.</summary>
+        Public Function GetRecalledKitsfromCSSD(ByVal value1 As String, ByVal reqFrom As String) As DataTable
+            Return DataHelper.GetTable("SELECT RK_SLNO, IT_CODE, PMC_BATCHNO FROM CSSD_RECALL WHERE RKC_REQFROM = @p0 AND RKC_STATUS = 'P' ORDER BY RK_SLNO", reqFrom)
         End Function
 
         Public Function GetRemarks(ByVal value1 As String) As DataTable

@@ -2,8 +2,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class DrugBLL
 
-        Public Function GetBroghtDrugApprovalList(ByVal doCode As String, ByVal value2 As String) As Object
-            Throw New NotImplementedException()
+        ''' <summary>The drugs that the doctor's patients brought and that wait for the doctor's approval in the module.</summary>
+        Public Function GetBroghtDrugApprovalList(ByVal doCode As String, ByVal moduleCode As String) As DataTable
+            Return DataHelper.GetTable("SELECT BD_SLNO, PT_NO, IP_NO, BDC_DESC FROM BROUGHT_DRUG WHERE DO_CODE = @p0 AND BDC_MODULE = @p1 AND BDC_APPROVED = 'N' ORDER BY BD_SLNO", doCode, moduleCode)
         End Function
 
         Public Function GetDosageFrequencyList(ByVal sWord As String) As DataTable

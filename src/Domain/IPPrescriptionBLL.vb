@@ -10,8 +10,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Function GetpendingDrugRequisition(ByVal value1 As Object, ByVal today As Date) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>The in-patients' medicine requisitions raised from fromDate to toDate (whole days) and still pending.</summary>
+        Public Function GetpendingDrugRequisition(ByVal fromDate As Date, ByVal toDate As Date) As DataTable
+            Return DataHelper.GetTable("SELECT MQ_SLNO, IP_NO, PT_NO, MQD_DATE FROM MED_REQUISITION WHERE MQC_STATUS = 'P' AND MQD_DATE >= @p0 AND MQD_DATE < @p1 ORDER BY MQ_SLNO", fromDate.Date, toDate.Date.AddDays(1))
         End Function
 
         Public Function LoadPrescription(ByVal value1 As Integer, ByVal value2 As Object, ByVal value3 As String, ByVal value4 As String, ByVal value5 As Object, ByVal value6 As String, ByVal value7 As String) As DataTable

@@ -34,8 +34,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Function GetPendingShiftRequests(ByVal hoCode As String, ByVal ouCode As String, ByVal value3 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>The requests of the hospital to shift an in-patient to the outlet ouCode, in the status (P requested, Y arrived).</summary>
+        Public Function GetPendingShiftRequests(ByVal hoCode As String, ByVal ouCode As String, ByVal status As String) As DataTable
+            Return DataHelper.GetTable("SELECT SR_SLNO, IP_NO, SRD_DATE FROM SHIFT_REQUEST WHERE MH_CODE = @p0 AND OU_CODE = @p1 AND SRC_STATUS = @p2 ORDER BY SR_SLNO", hoCode, ouCode, status)
         End Function
 
         Public Function GetProcedureList(ByVal catCode As String, ByVal labCode As String, ByVal searchVal As String, ByVal hocodeIs As String, ByVal priceClass As String, ByVal doCode As String, ByVal favChkd As Boolean, ByVal consultType As String, ByVal resCode As String, ByVal repCode As String) As DataTable

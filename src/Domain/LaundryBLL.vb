@@ -50,8 +50,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The hospital's washing requests that wait to be accepted or rejected.</summary>
         Public Function GetWahingListforAcceptReject(ByVal hoCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT WR_SLNO, WRD_DATE FROM LL_WASHING_REQUEST WHERE MH_CODE = @p0 AND WRC_STATUS = 'P' ORDER BY WR_SLNO", hoCode)
         End Function
 
         Public Function GetWashingRateOFvendor(ByVal vendorCode As String, ByVal itemCode As String) As Double

@@ -14,16 +14,19 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Function GetInsuranceQuery(ByVal value1 As String, ByVal doCode As String, ByVal value3 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>The insurance queries that wait for the doctor's answer.</summary>
+        Public Function GetInsuranceQuery(ByVal callFrom As String, ByVal doCode As String, ByVal value3 As String) As DataTable
+            Return DataHelper.GetTable("SELECT IQ_SLNO, PT_NO, DO_CODE, IQC_QUERY FROM INSURANCE_QUERY WHERE DO_CODE = @p0 AND IQC_STATUS = 'P' ORDER BY IQ_SLNO", doCode)
         End Function
 
         Public Function GetOutPatientList(ByVal doCode As String, ByVal docLstDate As Date, ByVal stToDate As Date, ByVal value4 As String, ByVal value5 As String, ByVal value6 As String, ByVal triageCat As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
-        Public Function GetStopConsultationDet(ByVal hoCode As Object, ByVal value2 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>The pending requests of the hospital to stop a consultation on the day sDate (dd/MM/yyyy).</summary>
+        Public Function GetStopConsultationDet(ByVal hoCode As Object, ByVal sDate As String) As DataTable
+            Return DataHelper.GetTable("SELECT SC_SLNO, DO_CODE, PT_NO, SCD_DATE FROM OP_STOP_CONSULT_REQUEST WHERE MH_CODE = @p0 AND SCC_STATUS = 'P' " &
+                "AND SCD_DATE >= TO_DATE(@p1, 'dd/MM/yyyy') AND SCD_DATE < TO_DATE(@p1, 'dd/MM/yyyy') + INTERVAL 1 DAY ORDER BY SC_SLNO", hoCode, sDate)
         End Function
 
     End Class

@@ -6,8 +6,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>"P" when the doctor is a physiotherapist (DOCTOR.DOC_PHYSIO Y), else "".</summary>
         Public Function GetPhysioDocType(ByVal doCode As String) As String
-            Throw New NotImplementedException()
+            Return If(CStr(DataHelper.GetScalar("SELECT DOC_PHYSIO FROM DOCTOR WHERE DO_CODE = @p0", doCode) & "") = "Y", "P", "")
         End Function
 
         Public Function GetPhysioTherapyDiagnosis(ByVal physioCode As String) As DataTable

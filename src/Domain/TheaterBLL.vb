@@ -21,20 +21,30 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The theatre bookings that wait for approval and are not cancelled.</summary>
         Public Function GetPendingApprovalRequestsAsDT() As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT TB_SLNO, PT_NO, IP_NO, TBD_DATE, TBD_ENDDATE FROM THEATRE_BOOKING WHERE TBC_APPROVED = 'N' AND NVL(TB_CANCEL, 'N') <> 'Y' ORDER BY TBD_DATE")
         End Function
 
+        ''' <summary>The pending requests of the hospital to postpone a surgery.</summary>
         Public Function GetPendingPostPoneRequests(ByVal mhCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT P.TP_SLNO, P.TB_SLNO, P.TPD_DATE FROM THEATRE_POSTPONE_REQUEST P WHERE P.MH_CODE = @p0 AND P.TPC_STATUS = 'P' ORDER BY P.TPD_DATE", mhCode)
         End Function
 
+        ''' <summary>The pending requests of the hospital to release a patient from the theatre.</summary>
         Public Function GetPendingReleaseRequest(ByVal mhCode As String, ByVal value2 As String, ByVal value3 As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT R.TR_SLNO, R.TB_SLNO, R.TRD_DATE FROM THEATRE_RELEASE_REQUEST R WHERE R.MH_CODE = @p0 AND R.TRC_STATUS = 'P' ORDER BY R.TRD_DATE", mhCode)
         End Function
 
+        ''' <summary>
+        ''' The resources (surgeons SR, anaesthetists AN, nurses SN) of the hospital's coming theatre
+        ''' bookings whose time overlaps another booking of the same resource.
+        ''' </summary>
         Public Function GetResourcesForTimePeriod(ByVal mhCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT R.TB_SLNO, R.DO_CODE, R.NR_SLNO, R.TBC_TYPE, B.TBD_DATE, B.TBD_ENDDATE FROM THEATRE_RESOURCE R JOIN THEATRE_BOOKING B ON B.TB_SLNO = R.TB_SLNO " &
+                "WHERE B.MH_CODE = @p0 AND B.TBD_ENDDATE >= SYSDATE AND NVL(B.TB_CANCEL, 'N') <> 'Y' AND EXISTS (SELECT 1 FROM THEATRE_RESOURCE R2 JOIN THEATRE_BOOKING B2 ON B2.TB_SLNO = R2.TB_SLNO " &
+                "WHERE R2.TB_SLNO <> R.TB_SLNO AND R2.TBC_TYPE = R.TBC_TYPE AND (R2.DO_CODE = R.DO_CODE OR R2.NR_SLNO = R.NR_SLNO) AND NVL(B2.TB_CANCEL, 'N') <> 'Y' " &
+                "AND B2.TBD_DATE < B.TBD_ENDDATE AND B.TBD_DATE < B2.TBD_ENDDATE) ORDER BY R.TB_SLNO", mhCode)
         End Function
 
     End Class
