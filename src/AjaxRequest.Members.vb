@@ -3,28 +3,142 @@
 Partial Public Class AjaxRequest
     Inherits System.Web.UI.Page
 
+    ' Closes the result table of the plain (N, I, X) lab tests that LoadLabResult opened, once it has rows.
     Private Function NIXString(ByVal nCount As Integer) As String
-        Throw New NotImplementedException()
+        If nCount > 0 Then Return "</tbody></table></div>"
+        Return ""
     End Function
 
+    ' The heading of a lab report (histopathology, culture, ...): the test's print name and the result date,
+    ' written once for a test (when the previous line was of another test).
     Private Function Categorize(ByVal PrevPDC_DESC As String, ByVal PrevPD_Code As String, ByVal GroupDesc As Object, ByVal ResultDate As Object, ByVal PrintFlag As Object) As String
-        Throw New NotImplementedException()
+        If PrevPDC_DESC = PrevPD_Code Then Return ""
+        Dim objGen As New GenFunction
+        Return "<div class='Items'>" & HttpUtility.HtmlEncode(Convert.ToString(PrintFlag)) & " <span class='TLabel'>" & objGen.GetDateString(ResultDate, "dd/MM/yyyy hh:mm:ss tt") & "</span></div>"
     End Function
 
+    ' The text of an RTF document (a text that is not RTF stays as it is): bKeepFormat keeps its paragraphs as
+    ' HTML line breaks and its bold text as <b>; bPlainText drops every character outside plain ASCII.
     Private Function ConvertRtfToText(ByVal sRtf As String, ByVal bKeepFormat As Boolean, ByVal bPlainText As Boolean) As String
-        Throw New NotImplementedException()
+        If sRtf Is Nothing Then Return ""
+        If Not sRtf.TrimStart().StartsWith("{\rtf") Then Return sRtf
+        Dim sb As New Text.StringBuilder()
+        Dim skipDepth As New Stack(Of Boolean)
+        Dim skipping As Boolean = False
+        Dim bold As Boolean = False
+        Dim i As Integer = 0
+        While i < sRtf.Length
+            Dim c As Char = sRtf(i)
+            If c = "{"c Then
+                skipDepth.Push(skipping)
+                i += 1
+                ' Destinations that hold no text: font and colour tables, style sheets, \* groups, pictures.
+                Dim rest As String = sRtf.Substring(i, Math.Min(12, sRtf.Length - i))
+                If rest.StartsWith("\*") OrElse rest.StartsWith("\fonttbl") OrElse rest.StartsWith("\colortbl") OrElse rest.StartsWith("\stylesheet") OrElse rest.StartsWith("\info") OrElse rest.StartsWith("\pict") Then skipping = True
+            ElseIf c = "}"c Then
+                skipping = If(skipDepth.Count > 0, skipDepth.Pop(), False)
+                i += 1
+            ElseIf c = "\"c AndAlso i + 1 < sRtf.Length Then
+                Dim n As Char = sRtf(i + 1)
+                If n = "\"c OrElse n = "{"c OrElse n = "}"c Then
+                    If Not skipping Then sb.Append(n)
+                    i += 2
+                ElseIf n = "'"c AndAlso i + 3 < sRtf.Length Then
+                    If Not skipping Then sb.Append(ChrW(Convert.ToInt32(sRtf.Substring(i + 2, 2), 16)))
+                    i += 4
+                ElseIf Char.IsLetter(n) Then
+                    Dim j As Integer = i + 1
+                    While j < sRtf.Length AndAlso Char.IsLetter(sRtf(j))
+                        j += 1
+                    End While
+                    Dim word As String = sRtf.Substring(i + 1, j - i - 1)
+                    Dim k As Integer = j
+                    If k < sRtf.Length AndAlso sRtf(k) = "-"c Then k += 1
+                    While k < sRtf.Length AndAlso Char.IsDigit(sRtf(k))
+                        k += 1
+                    End While
+                    Dim param As String = sRtf.Substring(j, k - j)
+                    If k < sRtf.Length AndAlso sRtf(k) = " "c Then k += 1
+                    If Not skipping Then
+                        Select Case word
+                            Case "par", "line"
+                                sb.Append(If(bKeepFormat, "<br />", vbCrLf))
+                            Case "tab"
+                                sb.Append(vbTab)
+                            Case "b"
+                                If bKeepFormat Then
+                                    If param = "0" Then
+                                        If bold Then sb.Append("</b>")
+                                        bold = False
+                                    ElseIf Not bold Then
+                                        sb.Append("<b>")
+                                        bold = True
+                                    End If
+                                End If
+                            Case "u"
+                                If param <> "" Then sb.Append(ChrW(CInt(param) And &HFFFF))
+                        End Select
+                    End If
+                    i = k
+                Else
+                    i += 2
+                End If
+            ElseIf c = vbCr OrElse c = vbLf Then
+                i += 1
+            Else
+                If Not skipping Then sb.Append(c)
+                i += 1
+            End If
+        End While
+        If bold Then sb.Append("</b>")
+        Dim sText As String = sb.ToString().Trim()
+        If bPlainText Then sText = New String(sText.Where(Function(ch) AscW(ch) < 128).ToArray())
+        Return sText
     End Function
 
+    ' The text with each line break as an HTML line break.
     Private Function NL2BR(ByVal sText As String) As String
-        Throw New NotImplementedException()
+        If sText Is Nothing Then Return ""
+        Return sText.Replace(vbCrLf, "<br />").Replace(vbLf, "<br />").Replace(vbCr, "<br />")
     End Function
 
+    ' The in-patient treatment summary: the patient's admission on IpDate, its diagnoses, the latest vital signs
+    ' of the stay and the treatment summary of the consultation opn_key.
     Private Sub Treatment_Summary(ByVal pt_no As String, ByVal DoCode As String, ByVal opn_key As String, ByVal IpDate As Date)
-        Throw New NotImplementedException()
-    End Sub
-
-    Private Sub ER_NursesAssessment(ByVal pt_no As String, ByVal SelDoCode As String, ByVal opn_key As String, ByVal Mhcode As String, ByVal ER As String)
-        Throw New NotImplementedException()
+        Dim objGen As New GenFunction
+        Try
+            Dim sb As New Text.StringBuilder()
+            Dim dtAdmission As DataTable = New InPatientBLL().GetAdmissionOnDate(pt_no, IpDate)
+            If dtAdmission.Rows.Count > 0 Then
+                Dim ip_no As String = CStr(dtAdmission.Rows(0)("IP_NO"))
+                sb.AppendLine("<div class='TSDashBoard W98'>")
+                sb.AppendLine("<h4>Admission " & HttpUtility.HtmlEncode(ip_no) & " - " & CDate(dtAdmission.Rows(0)("IPD_DATE")).ToString("dd/MM/yyyy hh:mm tt", Globalization.CultureInfo.InvariantCulture) & If(IsDBNull(dtAdmission.Rows(0)("DOC_NAME")), "", "<label style='float:right;'> By: " & HttpUtility.HtmlEncode(CStr(dtAdmission.Rows(0)("DOC_NAME"))) & "</label>") & "</h4>")
+                sb.AppendLine("<div class='DashContent'>")
+                Dim dtDiagnosis As DataTable = New IpDiagnosisBLL().LoadDiagnosis(pt_no, opn_key, Nothing, "", ip_no, "")
+                If dtDiagnosis.Rows.Count > 0 Then
+                    sb.AppendLine("<div class='SubText'>Diagnosis</div>")
+                    For Each dr As DataRow In dtDiagnosis.Rows
+                        sb.AppendLine("<article>" & If(CInt(dr("ICD_LEVEL")) = 1, "Primary", "Secondary") & ": " & If(CInt(dr("ICD_TYPE")) = 1, "? ", "") & HttpUtility.HtmlEncode(Convert.ToString(dr("ICD_CODE"))) & " - " & HttpUtility.HtmlEncode(Convert.ToString(dr("ICD_DESC"))) & "</article>")
+                    Next
+                End If
+                Dim dtVitals As DataTable = New VitalsBLL().RetrieveVitalsPanicAlertIP(ip_no)
+                If dtVitals.Rows.Count > 0 Then
+                    sb.AppendLine("<div class='SubText'>Vital Signs - " & CDate(dtVitals.Rows(0)("VSD_DATE")).ToString("dd/MM/yyyy hh:mm tt", Globalization.CultureInfo.InvariantCulture) & "</div>")
+                    sb.AppendLine("<table class='TableData FS11'>" & EMRVitalswithPanicDataColorIndication(dtVitals.Rows(0)) & "</table>")
+                End If
+                sb.AppendLine("</div>")
+                sb.AppendLine("</div>")
+            End If
+            If Val(opn_key) > 0 Then
+                Dim sConsult As String = New OpConsultBLL().EMR_LoadTreatment_Sum(pt_no, DoCode, opn_key, "N", "", "", "", "", "", "", "", "", "", "D", "", "")
+                If Not sConsult.Contains("divNoData") Then sb.AppendLine(sConsult)
+            End If
+            If sb.Length = 0 Then sb.AppendLine("<div id='divNoData'>There is no Treatment Summary available.</div>")
+            Response.Write(sb.ToString())
+        Catch ex As Exception
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            Response.Write("Failed to load Treatment Summary.")
+        End Try
     End Sub
 
     Private Sub EMR_EyeExamSummary(ByVal pt_no As String, ByVal DoCode As String, ByVal VisitNo As String, ByVal Type As String)

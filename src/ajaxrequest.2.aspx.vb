@@ -376,10 +376,9 @@ Partial Class AjaxRequest
                 Case "EMR_GetMaritalStatus"
                     EMR_MaritalStatusList(Request("sWord"), Request("Orderby"))
                 Case "EMR-NursesAssessment"
-                    Dim CareDeskBLL As New CareDeskBLL
-                    Response.Write(CareDeskBLL.EMR_NursesAssessment(Request("pt_no"), Request("DoCode"), Request("opn_key"), Request("HoCode"), Request("CModule"), Request("VisitNo"), Request("EntryDate"), Request("EntryFrom"), ""))
+                    EMR_NursesAssessment(Request("pt_no"), Request("DoCode"), Request("opn_key"), Request("HoCode"))
                 Case "ER-NursesAssessment"
-                    ER_NursesAssessment(Request("pt_no"), Request("SelDoCode"), Request("opn_key"), Request("Mhcode"), Request("ER"))
+                    EMR_NursesAssessment(Request("pt_no"), Request("SelDoCode"), Request("opn_key"), Request("Mhcode"))
                 Case "EMR-EyeExamSummary"
                     EMR_EyeExamSummary(Request("pt_no"), Request("DoCode"), Request("VisitNo"), Request("Type"))
                 Case "EMR-EyeExaminSummary"

@@ -7,8 +7,12 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetScalar("SELECT S.DP_CODE FROM DOCTOR D JOIN SPECIALITY S ON S.SP_CODE = D.SP_CODE WHERE D.DO_CODE = @p0", docode) & ""
         End Function
 
-        Public Function GetNursingNotes(ByVal ip_no As String, ByVal value2 As Object, ByVal value3 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>
+        ''' The nurses' progress notes of an in-patient stay. sSource "ORA": the notes migrated from the old
+        ''' system (MgNs_Note), oldest first, from dtFrom on when a date is given.
+        ''' </summary>
+        Public Function GetNursingNotes(ByVal ip_no As String, ByVal dtFrom As Object, ByVal sSource As String) As DataTable
+            Return DataHelper.GetTable("SELECT MN_SLNO, IP_NO, MGNS_DATE AS MgNs_Date, MGNS_NOTE AS MgNs_Note FROM MIGRATED_IP_NURSING_NOTES WHERE IP_NO = @p0 AND (@p1 IS NULL OR MGNS_DATE >= @p1) ORDER BY MGNS_DATE, MN_SLNO", ip_no, If(dtFrom Is Nothing OrElse IsDBNull(dtFrom), Nothing, dtFrom))
         End Function
 
         Public Function LoadTemplate(ByVal value1 As String, ByVal dmCode As String, ByVal dtnSlNo As Integer) As DataTable

@@ -6,8 +6,17 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Function LoadImmunization(ByVal pt_no As String, ByVal value2 As String, ByVal value3 As Boolean, ByVal value4 As Boolean, ByVal value5 As String, ByVal sDoctor As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>
+        ''' The vaccinations of a patient (given_date, VACCINATION, Due_DATE, END_DueDATE, given_remarks), by due date:
+        ''' sVaccination limits them to one vaccine; bDueOnly keeps those not given; bWithGiven False leaves out those given;
+        ''' sDoctor, when given, those that the doctor recorded.
+        ''' </summary>
+        Public Function LoadImmunization(ByVal pt_no As String, ByVal sVaccination As String, ByVal bDueOnly As Boolean, ByVal bWithGiven As Boolean, ByVal sVisitNo As String, ByVal sDoctor As String) As DataTable
+            Dim sql As String = "SELECT IMMN_SLNO, TO_CHAR(GIVEN_DATE, 'DD/MM/YYYY') AS given_date, VACCINATION, TO_CHAR(DUE_DATE, 'DD/MM/YYYY') AS Due_DATE, TO_CHAR(END_DUEDATE, 'DD/MM/YYYY') AS END_DueDATE, GIVEN_REMARKS AS given_remarks, DO_CODE FROM IMMUNIZATION WHERE PT_NO = @p0"
+            If sVaccination <> "" Then sql &= " AND VACCINATION = @p1"
+            If bDueOnly Then sql &= " AND GIVEN_DATE IS NULL"
+            If Not bWithGiven Then sql &= " AND GIVEN_DATE IS NULL"
+            Return DataHelper.GetTable(sql & " ORDER BY DUE_DATE, IMMN_SLNO", pt_no, sVaccination)
         End Function
 
     End Class

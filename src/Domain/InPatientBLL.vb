@@ -59,8 +59,16 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The patient's admission on the day of ipDate (IP_NO, IPD_DATE, DOC_NAME of its doctor), the latest that day.</summary>
+        Public Function GetAdmissionOnDate(ByVal pt_no As String, ByVal ipDate As Date) As DataTable
+            Return DataHelper.GetTable("SELECT A.IP_NO, A.IPD_DATE, D.DOC_NAME FROM IPADMISS A LEFT JOIN DOCTOR D ON D.DO_CODE = A.DO_CODE WHERE A.PT_NO = @p0 AND A.IPD_DATE >= @p1 AND A.IPD_DATE < @p2 ORDER BY A.IPD_DATE DESC LIMIT 1", pt_no, ipDate.Date, ipDate.Date.AddDays(1))
+        End Function
+
+        ''' <summary>"Y" when the in-patient stay's data came from the old system (IPADMISS.IPC_MIGRATED), else "N".</summary>
         Public Function IsMigratedData(ByVal pt_no As String, ByVal ipno As String) As String
-            Throw New NotImplementedException()
+            Dim flag As Object = DataHelper.GetScalar("SELECT IPC_MIGRATED FROM IPADMISS WHERE PT_NO = @p0 AND IP_NO = @p1", pt_no, ipno)
+            If flag Is Nothing OrElse IsDBNull(flag) Then Return "N"
+            Return CStr(flag)
         End Function
 
         Public Sub RelieveRequestClose(ByVal ip_no As String, ByVal seriano As String, ByVal rRRemarks As String, ByVal minValue As Object)

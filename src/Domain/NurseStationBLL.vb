@@ -26,8 +26,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The active nurses (NR_SLNO, NR_NAME, UserCode); strWhere: given conditions, each starting with AND.</summary>
         Public Function GetNurses(ByVal strWhere As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT NR_SLNO, NR_NAME, US_CODE AS UserCode FROM NURSE WHERE NR_ACTIVE = 'Y' " & strWhere & " ORDER BY NR_NAME")
         End Function
 
         Public Function GetNurseStations(ByVal ou_code As String, ByVal sWord As String, ByVal rtCode As String) As DataTable

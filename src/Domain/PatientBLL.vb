@@ -29,8 +29,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The expected discharge date (IPD_PREDISDATE) of the patient's in-patient stay visitNo.</summary>
         Public Function LoadApproxDisDate(ByVal ptNo As String, ByVal visitNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT IP_NO, IPD_PREDISDATE FROM IPADMISS WHERE PT_NO = @p0 AND IP_NO = @p1", ptNo, visitNo)
         End Function
 
         Public Sub PatientExternalAdmitCancel(ByVal visitNo As String, ByVal docCode As String)

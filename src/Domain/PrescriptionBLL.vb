@@ -10,12 +10,14 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The infusions given in the emergency room for the consultation nOpnKey, in the order they were entered.</summary>
         Public Function LoadERInfusions(ByVal nOpnKey As Long) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT I.ERI_EDITTIME AS EditTime, NVL(F.FTC_DESC, I.FTN_CODE) AS FluidName, I.ERI_ORDERDATE AS OrderDate, I.ERI_ORDERTIME AS OrderTime, I.ERI_INFTIME AS InfTime, I.ERI_ADDITIVES AS Additives, D.DOC_NAME AS OrderedDRName, I.ERI_STARTTIME AS StartTime, I.ERI_ENDTIME AS EndTime, I.ERI_GIVENBY AS GivenBy, I.ERI_CHECKEDBY AS CheckedBy FROM ER_INFUSION I LEFT JOIN FLUID_TYPE F ON F.FTN_CODE = I.FTN_CODE LEFT JOIN DOCTOR D ON D.DO_CODE = I.ORDER_DOCODE WHERE I.OPN_KEY = @p0 ORDER BY I.ERI_SLNO", nOpnKey)
         End Function
 
+        ''' <summary>The medicines given in the emergency room for the consultation nOpnKey (USERNAME: who entered each), in the order they were entered.</summary>
         Public Function LoadERMedications(ByVal nOpnKey As Long) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT M.ERM_EDITTIME AS EditTime, NVL(I.ITC_DESC, M.IT_CODE) AS FullMedicineName, M.ERM_ORDERTIME AS OrderTime, M.ERM_DOSAGE AS Dosage, M.ERM_UOM AS UOM, M.ERM_ROUTE AS Route, D.DOC_NAME AS OrderedDoc, M.ERM_CHECKEDBY AS CheckedBy, M.ERM_GIVENBY AS GivenBy, M.ERM_GIVENTIME AS GivenTime, U.USC_NAME AS USERNAME FROM ER_MEDICATION M LEFT JOIN ITEM_MASTER I ON I.IT_CODE = M.IT_CODE LEFT JOIN DOCTOR D ON D.DO_CODE = M.ORDER_DOCODE LEFT JOIN USERS U ON U.US_CODE = M.US_CODE WHERE M.OPN_KEY = @p0 ORDER BY M.ERM_SLNO", nOpnKey)
         End Function
 
         Public Function PrescriptionTemplateAll(ByVal pt_no As String, ByVal tempCode As String, ByVal doCode As String, ByVal sWord As String, ByVal genericCode As Object, ByVal pharmacyCode As Object, ByVal consultType As Object, ByVal allergyDisp As Boolean) As DataTable

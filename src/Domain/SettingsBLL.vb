@@ -27,16 +27,39 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT DISTRICTCODE, DISTRICT FROM DISTRICT WHERE DISTRICT LIKE @p0 ORDER BY DISTRICT", "%" & sWord & "%")
         End Function
 
+        ''' <summary>Whether the doctor's summaries show a patient's "no known allergies" (DOCTOR_SETTINGS.NKA Y).</summary>
         Public Function GetDoctorNKASettings(ByVal doCode As Object) As Boolean
-            Throw New NotImplementedException()
+            Dim flag As Object = DataHelper.GetScalar("SELECT NKA FROM DOCTOR_SETTINGS WHERE DO_CODE = @p0", doCode)
+            Return flag IsNot Nothing AndAlso Not IsDBNull(flag) AndAlso CStr(flag) = "Y"
         End Function
 
+        ''' <summary>
+        ''' The doctor's settings, from the doctor's row of DOCTOR_SETTINGS: each column fills the property of
+        ''' DoctorSettingsDto that has its name. A doctor without a row gets the defaults.
+        ''' </summary>
         Public Function GetDoctorSettings(ByVal doCode As String) As DoctorSettingsDto
-            Throw New NotImplementedException()
+            Dim settings As New DoctorSettingsDto
+            Dim dt As DataTable = DataHelper.GetTable("SELECT * FROM DOCTOR_SETTINGS WHERE DO_CODE = @p0", doCode)
+            If dt.Rows.Count = 0 Then Return settings
+            For Each col As DataColumn In dt.Columns
+                Dim prop = GetType(DoctorSettingsDto).GetProperty(col.ColumnName, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
+                If prop IsNot Nothing AndAlso Not IsDBNull(dt.Rows(0)(col)) Then
+                    If prop.PropertyType Is GetType(Object) Then
+                        prop.SetValue(settings, dt.Rows(0)(col))
+                    Else
+                        prop.SetValue(settings, Convert.ChangeType(dt.Rows(0)(col), prop.PropertyType))
+                    End If
+                End If
+            Next
+            Return settings
         End Function
 
-        Public Function GetExternalReferenceDetails(ByVal visitNo As String, ByVal ptNo As String, ByVal doCode As String, ByVal value4 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>
+        ''' The references of the patient to outside hospitals (Vsd_Date, Rhc_Desc, Doc_Name the doctor referred to,
+        ''' Comments, Entdoctor who entered it, Ref_Mailsend): sScope "A" all of the patient's, else those of the visit.
+        ''' </summary>
+        Public Function GetExternalReferenceDetails(ByVal visitNo As String, ByVal ptNo As String, ByVal doCode As String, ByVal sScope As String) As DataTable
+            Return DataHelper.GetTable("SELECT TO_CHAR(R.VSD_DATE, 'DD/MM/YYYY') AS Vsd_Date, R.RHC_DESC AS Rhc_Desc, R.REF_DOCNAME AS Doc_Name, R.COMMENTS AS Comments, D.DOC_NAME AS Entdoctor, R.REF_MAILSEND AS Ref_Mailsend FROM EXTERNAL_REFERENCE R LEFT JOIN DOCTOR D ON D.DO_CODE = R.DO_CODE WHERE R.PT_NO = @p0 AND (@p1 = 'A' OR R.VISIT_NO = @p2) ORDER BY R.VSD_DATE DESC, R.REF_SLNO DESC", ptNo, sScope, visitNo)
         End Function
 
         ''' <summary>
