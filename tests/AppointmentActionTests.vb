@@ -225,6 +225,72 @@ Public Class AppointmentActionTests
         End Using
     End Sub
 
+    ' ---- schedules and pending requests ----
+
+    <Fact>
+    Public Sub DocScheduleShowsTheDoctorsMonth()
+        app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, SP_CODE) VALUES ('B-D4', 'BHASKAR SCHED', 'B-SP1')")
+        app.Sql("INSERT INTO DOCTOR_SCHEDULE (SCH_CODE, DO_CODE, MH_CODE, SCH_DAYS, SCH_FROMDATE, SCH_FROMTIME, SCH_TOTIME, SCH_SLOTDURATION) VALUES ('B-S4', 'B-D4', 'B-H1', 'MON', '2030-01-01', '2000-01-01 09:00', '2000-01-01 12:00', 20)")
+        Dim NL As String = Environment.NewLine
+        Using client = SignIn()
+            Dim answer As String = app.Ask(client, "DocSchedule", "Date=15/03/2030&Doctor=B-D4")
+            Assert.Contains("<span class='CalMonth'>March 2030 </span>", answer)
+            Assert.Contains("LoadScheduleView('28/02/2030','B-D4')", answer)
+            Assert.Contains("LoadScheduleView('01/04/2030','B-D4')", answer)
+            Dim sClinic As String = "<div class='CalClinic' >" & NL & "09:00 - 12:00" & NL & "<input type='hidden' id='txtSchedule' value='B-S4' >"
+            Assert.Contains("value='04/03/2030' >" & NL & "</div>" & NL & sClinic, answer)
+            Assert.Contains("value='25/03/2030' >" & NL & "</div>" & NL & sClinic, answer)
+            Assert.Equal(4, answer.Split(New String() {sClinic}, StringSplitOptions.None).Length - 1)
+            ' A date it can't read shows the current month.
+            Dim sNow As String = "<span class='CalMonth'>" & Date.Today.ToString("MMMM yyyy", CultureInfo.InvariantCulture) & " </span>"
+            Assert.Contains(sNow, app.Ask(client, "DocSchedule", "Date=no-date&Doctor=B-D4"))
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData(2, "B-R1", "2030-07-01")>
+    <InlineData(3, "B-R2", "2030-07-02")>
+    Public Sub PendingRequestBecomesAnAppointment(ByVal nMode As Integer, ByVal sRequest As String, ByVal sDate As String)
+        app.Sql("INSERT INTO APPOINTMENT_REQUEST (APR_SLNO, APRC_PTNAME) VALUES (@p0, 'Rani Pending')", sRequest)
+        Dim sDay As String = Date.ParseExact(sDate, "yyyy-MM-dd", CultureInfo.InvariantCulture).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
+        app.Sql("UPDATE HOSPITAL_SETTINGS SET AppointmentMode = @p0", nMode)
+        Try
+            Using client = SignIn()
+                Dim answer As String = app.Ask(client, "createappointmentfrompending", Q("AppSerial", "0", "AppLhCode", "B-H1", "docode", "B-D1", "Date", sDay, "Time", "10:40",
+                                                 "Token", "5", "Schedule", "B-S1", "Session", "B-CS1", "slno", sRequest, "PatientName", "Rani Pending", "MobNo", "0509998888",
+                                                 "Email", "rani@example.com", "Address", "Palm Street", "sacode", "MRS", "Remarks", "", "ptno", ""))
+                Assert.Equal("1", answer)
+                Assert.Equal(1, Renumber("B-D1", sDate, 0, 96000 + nMode))
+                Dim sInfo As String = Info(client, 96000 + nMode)
+                Assert.Contains("<h1 class='tPatientName'>RANI PENDING</h1>", sInfo)
+                Assert.Contains("<h2 class='tDate'>" & sDay & "</h2>", sInfo)
+                Assert.Contains("<h3 class='tAddress'>Palm Street</h3>", sInfo)
+                Assert.Contains("<h3 class='tAddress'>RANI@EXAMPLE.COM</h3>", sInfo)
+                Assert.Contains("<h3 class='tAddress'>0509998888</h3>", sInfo)
+                Assert.Equal(1, app.Sql("UPDATE APPOINTMENT_REQUEST SET APRC_STATUS = 'B' WHERE APR_SLNO = @p0 AND APRC_STATUS = 'B'", sRequest))
+                If nMode = 2 Then
+                    ' Schedule mode: the slot of the schedule, from the time to the end of its 15 minutes.
+                    Assert.Equal(1, app.Sql("UPDATE APPOINTMENT SET APBK_APPTOKEN = APBK_APPTOKEN WHERE APBK_SLNO = @p0 AND APBK_SCHEDULESERIAL = 'B-S1' AND APBK_OPDCODE = 'B-OP1' AND TO_CHAR(APBK_APPFROM, 'HH24:MI') = '10:40' AND TO_CHAR(APBK_APPTO, 'HH24:MI') = '10:55' AND APBK_APPREMARKS = 'Created From Pending Requestion'", 96000 + nMode))
+                Else
+                    ' Session mode: the token of the session.
+                    Assert.Equal(1, app.Sql("UPDATE APPOINTMENT SET APBK_APPTOKEN = APBK_APPTOKEN WHERE APBK_SLNO = @p0 AND APBK_SESSIONCODE = 'B-CS1' AND APBK_APPTOKEN = 5 AND APBK_APPFROM IS NULL", 96000 + nMode))
+                End If
+            End Using
+        Finally
+            app.Sql("UPDATE HOSPITAL_SETTINGS SET AppointmentMode = 0")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PendingRequestWithATokenItCannotReadIsNotBooked()
+        Using client = SignIn()
+            Dim answer As String = app.Ask(client, "createappointmentfrompending", Q("AppSerial", "0", "AppLhCode", "B-H1", "docode", "B-D1", "Date", "03/07/2030", "Time", "10:40", "Token", "first", "slno", "B-R3", "PatientName", "Nobody"))
+            ' The dispatcher cannot pass it as the token number: the request ends with an empty answer.
+            Assert.Equal("", answer)
+            Assert.Equal(0, app.Sql("UPDATE APPOINTMENT SET APBK_PTNAME = APBK_PTNAME WHERE APBK_PTNAME = 'NOBODY'"))
+        End Using
+    End Sub
+
     ' ---- history, remarks, MLC ----
 
     <Theory>
