@@ -49,7 +49,7 @@ Partial Class AjaxRequest
                     strCondition = strCondition + " and BED.BDC_OCCUP='" & bedStatusFilter & "' and  (select count(bd_code) from rmall where rmall.bd_code=bed.bd_code and rmall.RMD_RELESEDATE is null)<=1"
                 ElseIf bedStatusFilter = "M" Then
                     strCondition = strCondition + " and  (select count(bd_code) from rmall where rmall.bd_code=bed.bd_code and rmall.RMD_RELESEDATE is null)>1"
-                ElseIf RcCatCode = "H" Then
+                ElseIf bedStatusFilter = "H" Then
                     strCondition = " and REQ_STATUS='H' "
                 ElseIf bedStatusFilter = "S" Then
                     strCondition = " and BED.BD_CODE In (Select Rmall.Bd_Code From Rmall,Ipadmiss Where Rmall.Ip_No = Ipadmiss.Ip_No And Rmall.Rmc_Occupby = 'B' "

@@ -209,6 +209,7 @@ Partial Class AjaxRequest
         Dim objBloodTrans As New NSBloodTransfusionMonitoringBLL
         Try
 
+            dt = objBloodTrans.GetBagDetails(sFilter, Pt_No, IpNo)
             If Not IsNothing(Request("ctrlId")) Then
                 ctrlID = Request("ctrlId")
             End If

@@ -22,8 +22,10 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>Blood bags of the hospital issued to the patient (to any patient when ptno is empty) whose number holds the word.</summary>
         Public Function GetBagNumberListForReactionNotes(ByVal sWord As String, ByVal ptno As String, ByVal hoCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT BCSD_FINALBAGNO, BC_CODE, PT_NO, IP_NO FROM BB_COMPONENT_STOCK WHERE MH_CODE = @p0 AND PT_NO IS NOT NULL " &
+                "AND (@p1 = '' OR PT_NO = @p1) AND UPPER(BCSD_FINALBAGNO) LIKE @p2 ORDER BY BCSD_FINALBAGNO", If(hoCode, ""), If(ptno, ""), "%" & If(sWord, "").ToUpper() & "%")
         End Function
 
         Public Function GetBagNumbers(ByVal hoCode As Object, ByVal sFilter As String, ByVal status As String) As DataTable
@@ -50,8 +52,10 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>Blood components whose name holds the word.</summary>
         Public Function GetBloodComponents(ByVal sFilter As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT BC_CODE, BCC_COMPONENTNAME, BCC_ALIAS FROM BB_COMPONENT WHERE UPPER(BCC_COMPONENTNAME) LIKE @p0 ORDER BY BCC_COMPONENTNAME",
+                "%" & If(sFilter, "").ToUpper() & "%")
         End Function
 
         Public Function GetBloodGroups(ByVal value1 As String) As DataTable

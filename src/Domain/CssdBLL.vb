@@ -47,8 +47,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT RK_SLNO, IT_CODE, PMC_BATCHNO FROM CSSD_RECALL WHERE RKC_REQFROM = @p0 AND RKC_STATUS = 'P' ORDER BY RK_SLNO", reqFrom)
         End Function
 
+        ''' <summary>The remarks whose text holds value1 (all when it is empty).</summary>
         Public Function GetRemarks(ByVal value1 As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT REMARKS_KEY, REMARKS FROM REMARKS_MASTER WHERE UPPER(REMARKS) LIKE @p0 ORDER BY REMARKS", "%" & If(value1, "").ToUpper() & "%")
         End Function
 
         Public Function GetStaff(ByVal sFilter As String) As DataTable

@@ -18,8 +18,19 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT * FROM DIALYSIS_VISIT WHERE DV_SLNO = @p0" & If(Trim(sFilter & "") = "", "", " AND " & sFilter), dV_SLNO)
         End Function
 
+        ''' <summary>Outlets whose code is sFilter or whose name holds it, of the types listed in value2 ("N", "O,C"...) when given.</summary>
         Public Function GetOutlets(ByVal sFilter As String, ByVal value2 As String) As DataTable
-            Throw New NotImplementedException()
+            Dim values As New List(Of Object) From {If(sFilter, "").Trim(), "%" & If(sFilter, "").Trim().ToUpper() & "%"}
+            Dim sql As String = "SELECT OU_CODE, OUC_DESC, OUC_TYPE FROM OUTLET WHERE (OU_CODE = @p0 OR UPPER(OUC_DESC) LIKE @p1)"
+            If Not String.IsNullOrEmpty(value2) Then
+                Dim marks As New List(Of String)
+                For Each t As String In value2.Split(","c)
+                    values.Add(t.Trim())
+                    marks.Add("@p" & (values.Count - 1))
+                Next
+                sql &= " AND OUC_TYPE IN (" & String.Join(", ", marks) & ")"
+            End If
+            Return DataHelper.GetTable(sql & " ORDER BY OUC_DESC", values.ToArray())
         End Function
 
     End Class

@@ -2,8 +2,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class DiataryBLL
 
+        ''' <summary>The dietary parameters.</summary>
         Public Function LoadParameters() As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT DPC_PTDIETCHARGEWITHROOM, DPC_PTEXTRAITEMDEFCHARGABLE FROM DIETARY_PARAMETERS")
         End Function
 
     End Class

@@ -7,8 +7,10 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT BD_SLNO, PT_NO, IP_NO, BDC_DESC FROM BROUGHT_DRUG WHERE DO_CODE = @p0 AND BDC_MODULE = @p1 AND BDC_APPROVED = 'N' ORDER BY BD_SLNO", doCode, moduleCode)
         End Function
 
+        ''' <summary>Dosages whose alias holds the word, with their frequency.</summary>
         Public Function GetDosageFrequencyList(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT DS_CODE, DSC_ALIAS, FM_CODE, DSN_QTY AS QTY, DSC_FIRSTDOSE AS firstDose FROM DOSAGE_FREQUENCY WHERE UPPER(DSC_ALIAS) LIKE @p0 ORDER BY DSC_ALIAS",
+                "%" & If(sWord, "").ToUpper() & "%")
         End Function
 
     End Class

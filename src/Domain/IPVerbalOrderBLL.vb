@@ -6,8 +6,10 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>Active doctors whose name holds the word, the doctor doCode first.</summary>
         Public Function GetDoctorList(ByVal doCode As String, ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT DO_CODE, DOC_NAME FROM DOCTOR WHERE NVL(DOC_STATUS, 'Y') = 'Y' AND UPPER(DOC_NAME) LIKE @p1 " &
+                "ORDER BY CASE WHEN DO_CODE = @p0 THEN 0 ELSE 1 END, DOC_NAME", If(doCode, ""), "%" & If(sWord, "").ToUpper() & "%")
         End Function
 
         Public Function GetPatientOutlet(ByVal iP_No As String) As Object

@@ -26,12 +26,17 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>Nursing procedures whose name or alias holds the word.</summary>
         Public Function LoadNursProcedures(ByVal searchVal As String, ByVal ouCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT PD_CODE, PDC_DESC, NVL(PDC_ALIAS, '') AS PDC_ALIAS FROM PROCEDURES WHERE PDC_NURSEPROC = 'Y' AND NVL(PDC_STATUS, 'Y') = 'Y' " &
+                "AND (UPPER(PDC_DESC) LIKE @p0 OR UPPER(NVL(PDC_ALIAS, ' ')) LIKE @p0) ORDER BY PDC_DESC", "%" & If(searchVal, "").ToUpper() & "%")
         End Function
 
+        ''' <summary>Active procedures whose name or alias holds the word (value2 "ALL": of every kind; else the physiotherapy ones).</summary>
         Public Function LoadProcedureForFavourite(ByVal doCode As String, ByVal value2 As String, ByVal sWord As String, ByVal value4 As Boolean, ByVal value5 As String, ByVal value6 As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT PD_CODE, PDC_DESC, PDC_ALIAS FROM PROCEDURES WHERE NVL(PDC_STATUS, 'Y') = 'Y' " &
+                "AND (UPPER(PDC_DESC) LIKE @p0 OR UPPER(NVL(PDC_ALIAS, ' ')) LIKE @p0)" & If(value2 = "ALL", "", " AND PDC_PHYSIO = 'Y'") & " ORDER BY PDC_DESC",
+                "%" & If(sWord, "").ToUpper() & "%")
         End Function
 
     End Class

@@ -2,8 +2,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class LaundryBLL
 
+        ''' <summary>Departments whose name holds the word.</summary>
         Public Function GetDepartments(ByVal sFilter As String, ByVal value2 As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT DP_CODE, DPC_DESC FROM DEPARTMENT WHERE UPPER(DPC_DESC) LIKE @p0 ORDER BY DPC_DESC", "%" & If(sFilter, "").ToUpper() & "%")
         End Function
 
         Public Function GetDocNumbers(ByVal value1 As String, ByVal dEPTnsName As String, ByVal newDate As Date) As DataTable
@@ -38,8 +39,12 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>Outlets of the type value3 (N nursing station, T theatre, O other) whose name holds the word, of the hospital value1 when given.</summary>
         Public Function GetOutlets(ByVal value1 As String, ByVal sFilter As String, ByVal value3 As String) As DataTable
-            Throw New NotImplementedException()
+            If String.IsNullOrEmpty(value1) Then
+                Return DataHelper.GetTable("SELECT OU_CODE, OUC_DESC, OUC_TYPE FROM OUTLET WHERE OUC_TYPE = @p0 AND UPPER(OUC_DESC) LIKE @p1 ORDER BY OUC_DESC", value3, "%" & If(sFilter, "").ToUpper() & "%")
+            End If
+            Return DataHelper.GetTable("SELECT OU_CODE, OUC_DESC, OUC_TYPE FROM OUTLET WHERE OUC_TYPE = @p0 AND UPPER(OUC_DESC) LIKE @p1 AND MH_CODE = @p2 ORDER BY OUC_DESC", value3, "%" & If(sFilter, "").ToUpper() & "%", value1)
         End Function
 
         Public Function GetSavedOutlets(ByVal hoCode As Object) As DataTable

@@ -11,8 +11,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT NS_CODE, NSC_DESC, OU_CODE FROM NURSING_STATION WHERE NSC_DESC LIKE @p0 ORDER BY NSC_DESC", "%" & sWord & "%")
         End Function
 
+        ''' <summary>Frequencies whose name holds the word.</summary>
         Public Function GetProcedureFrequencyList(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT FM_CODE, FMC_DESC FROM FREQUENCY WHERE UPPER(FMC_DESC) LIKE @p0 ORDER BY FMC_DESC", "%" & If(sWord, "").ToUpper() & "%")
         End Function
 
         Public Function GetUsers(ByVal sWord As String, ByVal value2 As String) As DataTable

@@ -2,8 +2,10 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class PhysiotherapyBLL
 
+        ''' <summary>The patient's physiotherapy request whose period holds the day, with the count of its procedures on that day.</summary>
         Public Function GetPhysiodetailsofpatient(ByVal pT_NO As String, ByVal dVisitDate As Date, ByVal doCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT P.PHYSIOCODE, (SELECT COUNT(*) FROM PHYSIO_PROCEDURE X WHERE X.PHYSIOCODE = P.PHYSIOCODE AND DATE(X.PPD_DATE) = DATE(@p1)) AS PHYCNT " &
+                "FROM PHYSIOTHERAPY P WHERE P.PT_NO = @p0 AND DATE(@p1) BETWEEN DATE(P.PHY_STARTDATE) AND DATE(NVL(P.PHY_ENDDATE, @p1)) ORDER BY P.PHY_STARTDATE DESC", pT_NO, dVisitDate.Date)
         End Function
 
         ''' <summary>"P" when the doctor is a physiotherapist (DOCTOR.DOC_PHYSIO Y), else "".</summary>
@@ -11,20 +13,39 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return If(CStr(DataHelper.GetScalar("SELECT DOC_PHYSIO FROM DOCTOR WHERE DO_CODE = @p0", doCode) & "") = "Y", "P", "")
         End Function
 
+        ''' <summary>The diagnoses of the physiotherapy request.</summary>
         Public Function GetPhysioTherapyDiagnosis(ByVal physioCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT PHYSIOCODE, DIAG_DESC, PDC_REMARKS FROM PHYSIO_DIAGNOSIS WHERE PHYSIOCODE = @p0", physioCode)
         End Function
 
+        ''' <summary>The physiotherapy equipments (EQUIPMENT of type PHYSIO).</summary>
         Public Function GetPhysioTherapyEquipments() As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT EQ_CODE, EQ_NAME FROM EQUIPMENT WHERE EQ_TYPE = 'PHYSIO' ORDER BY EQ_NAME")
         End Function
 
+        ''' <summary>
+        ''' The procedures of the physiotherapy request whose name holds the word: of the session psnNo
+        ''' when it is above 0 and of the day doDate (or undated) when it is given.
+        ''' </summary>
         Public Function GetPhysioTherapyProcedures(ByVal physioCode As String, ByVal doDate As Date, ByVal psnNo As Object, ByVal sWord As String, ByVal pt_No As String, ByVal oPIP As String) As DataTable
-            Throw New NotImplementedException()
+            Dim values As New List(Of Object) From {physioCode, "%" & If(sWord, "").ToUpper() & "%"}
+            Dim sql As String = "SELECT X.PHYSIOCODE, X.PD_CODE, P.PDC_DESC, X.PHY_REMARKS, X.PSN_NO, X.PPD_DATE FROM PHYSIO_PROCEDURE X JOIN PROCEDURES P ON P.PD_CODE = X.PD_CODE " &
+                "WHERE X.PHYSIOCODE = @p0 AND UPPER(P.PDC_DESC) LIKE @p1"
+            If Val(If(psnNo, 0).ToString()) > 0 Then
+                values.Add(CInt(Val(psnNo.ToString())))
+                sql &= " AND X.PSN_NO = @p" & (values.Count - 1)
+            End If
+            If doDate <> Date.MinValue Then
+                values.Add(doDate.Date)
+                sql &= " AND (X.PPD_DATE IS NULL OR DATE(X.PPD_DATE) = @p" & (values.Count - 1) & ")"
+            End If
+            Return DataHelper.GetTable(sql & " ORDER BY P.PDC_DESC", values.ToArray())
         End Function
 
+        ''' <summary>The physiotherapy request with its requesting doctor.</summary>
         Public Function Physiotherapy(ByVal physioCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT P.PHYSIOCODE, P.PT_NO, P.DO_CODE, D.DOC_NAME, P.VSC_SLNO, P.PHY_STARTDATE AS Phy_StartDate, P.PHY_ENDDATE AS Phy_EndDate, P.TREATMENT " &
+                "FROM PHYSIOTHERAPY P LEFT JOIN DOCTOR D ON D.DO_CODE = P.DO_CODE WHERE P.PHYSIOCODE = @p0", physioCode)
         End Function
 
         ''' <summary>

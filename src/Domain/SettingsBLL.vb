@@ -13,8 +13,12 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "WHERE L.US_CODE <> @p0 ORDER BY G.UGC_NAME, U.UG_CODE, U.USC_NAME", userCode)
         End Function
 
+        ''' <summary>Bill counters whose name holds value1, of the outlet value2 when given, with their outlet.</summary>
         Public Function GetBillCounter(ByVal value1 As String, ByVal value2 As String) As DataTable
-            Throw New NotImplementedException()
+            If String.IsNullOrEmpty(value2) Then
+                Return DataHelper.GetTable("SELECT BC_CODE, BCC_DESC, OU_CODE FROM BILL_COUNTER WHERE UPPER(BCC_DESC) LIKE @p0 ORDER BY BCC_DESC", "%" & If(value1, "").ToUpper() & "%")
+            End If
+            Return DataHelper.GetTable("SELECT BC_CODE, BCC_DESC, OU_CODE FROM BILL_COUNTER WHERE UPPER(BCC_DESC) LIKE @p0 AND OU_CODE = @p1 ORDER BY BCC_DESC", "%" & If(value1, "").ToUpper() & "%", value2)
         End Function
 
         ''' <summary>The blood groups whose name holds the word, by name.</summary>
