@@ -73,7 +73,7 @@ Partial Class AjaxRequest
                 strOtherInfo += "data-ptno='" & dr("PT_NO") & "' "
 
                 If IsDBNull(dr("IPD_DATE")) = False Then
-                    strOtherInfo += "data-admitdate='" & objGenFunction.GetDateString(CDate(dr("IPD_DATE")), "dd/MM/yyyy HH:MM:ss") & "' "
+                    strOtherInfo += "data-admitdate='" & objGenFunction.GetDateString(CDate(dr("IPD_DATE")), "dd/MM/yyyy HH:mm:ss") & "' "
                 End If
 
                 If IsDBNull(dr("BD_CODE")) = False Then
@@ -88,15 +88,15 @@ Partial Class AjaxRequest
                 sb.AppendLine("<td class='tblRwIndx'>" & intIndex & "</td>")
                 sb.AppendLine("<td  style='display:none'>" & dr("IPC_SLNO") & "</td>")
                 sb.AppendLine("<td style='display:none'>" & dr("IP_NO") & "</td>")
-                sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("IRD_DATE")), "dd/MM/yyyy HH:MM:ss") & "</td>")
+                sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("IRD_DATE")), "dd/MM/yyyy HH:mm:ss") & "</td>")
 
                 If IsDBNull(dr("DMD_DATE")) = False Then
-                    sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("DMD_DATE")), "dd/MM/yyyy HH:MM:ss") & "</td>")
+                    sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("DMD_DATE")), "dd/MM/yyyy HH:mm:ss") & "</td>")
                 Else
                     sb.AppendLine("<td></td>")
                 End If
 
-                sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("IPD_DATE")), "dd/MM/yyyy HH:MM:ss") & "</td>")
+                sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("IPD_DATE")), "dd/MM/yyyy HH:mm:ss") & "</td>")
                 sb.AppendLine("<td>" & dr("PT_NO") & "</td>")
                 sb.AppendLine("<td style='vertical-align:middle;' class='PInfoTd' valign='middle'>")
                 sb.AppendLine("<span class='spnPatientName'>" & dr("PatientName") & "</span></td>")
@@ -196,7 +196,7 @@ Partial Class AjaxRequest
                 strOtherInfo += "data-ptno='" & dr("PT_NO") & "' "
 
                 If IsDBNull(dr("IPD_DATE")) = False Then
-                    strOtherInfo += "data-admitdate='" & objGenFunction.GetDateString(CDate(dr("IPD_DATE")), "dd/MM/yyyy HH:MM:ss") & "' "
+                    strOtherInfo += "data-admitdate='" & objGenFunction.GetDateString(CDate(dr("IPD_DATE")), "dd/MM/yyyy HH:mm:ss") & "' "
                 End If
 
                 If IsDBNull(dr("BD_CODE")) = False Then
@@ -212,15 +212,15 @@ Partial Class AjaxRequest
                 sb.AppendLine("<td  style='display:none'>" & dr("IPC_SLNO") & "</td>")
                 sb.AppendLine("<td style='display:none'>" & dr("IP_NO") & "</td>")
                 If IsDBNull(dr("IRD_DATE")) = False Then
-                    sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("IRD_DATE")), "dd/MM/yyyy HH:MM:ss") & "</td>")
+                    sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("IRD_DATE")), "dd/MM/yyyy HH:mm:ss") & "</td>")
                 End If
 
                 If IsDBNull(dr("DMD_DATE")) = False Then
-                    sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("DMD_DATE")), "dd/MM/yyyy HH:MM:ss") & "</td>")
+                    sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("DMD_DATE")), "dd/MM/yyyy HH:mm:ss") & "</td>")
                 End If
 
                 If IsDBNull(dr("IPD_DATE")) = False Then
-                    sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("IPD_DATE")), "dd/MM/yyyy HH:MM:ss") & "</td>")
+                    sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("IPD_DATE")), "dd/MM/yyyy HH:mm:ss") & "</td>")
                 End If
                 sb.AppendLine("<td>" & dr("PT_NO") & "</td>")
                 sb.AppendLine("<td style='vertical-align:middle;' class='PInfoTd' valign='middle'>")
