@@ -10,8 +10,15 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The investigations of the admission value2 that the verbal order value1 asked for: kind
+        ''' (PROCNAME, the category's type), time of request as dd/MM/yyyy hh:mm:ss AM, name and remarks.
+        ''' </summary>
         Public Function LoadInvestigationsForVerbalOrder(ByVal value1 As Object, ByVal value2 As Object, ByVal value3 As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT X.IPI_SLNO, NVL(C.PCC_TYPE, 'PROCEDURE') AS PROCNAME, DATE_FORMAT(X.IPD_REQDATE, '%d/%m/%Y %h:%i:%s %p') AS ReqDate, " &
+                "P.PDC_DESC AS Description, X.IPC_REMARKS AS Remarks FROM IP_INVESTIGATION X JOIN PROCEDURES P ON P.PD_CODE = X.PD_CODE " &
+                "LEFT JOIN PROCEDURE_CATEGORY C ON C.PC_CODE = P.PC_CODE WHERE X.VO_SLNO = @p0 AND X.IP_NO = @p1 ORDER BY X.IPD_REQDATE",
+                CInt(Val(If(value1, 0).ToString())), If(value2, "").ToString())
         End Function
 
     End Class
