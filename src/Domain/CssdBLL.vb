@@ -23,7 +23,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetCSSDBatchno(ByVal sFilter As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT ITC_BATCHNO, ITC_DOCNO, ITC_DOCTYPE, ITC_SLNO FROM CSSD_BATCH WHERE UPPER(ITC_BATCHNO) LIKE @p0 ORDER BY ITC_BATCHNO", SqlText.LikeWord(sFilter))
         End Function
 
         Public Function GetCssdKitsForIssue(ByVal value1 As String, ByVal outletCode As Object) As DataTable
@@ -34,8 +34,10 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The machines of the kind value1 (C: CSSD) whose name holds sFilter, with their schedule times.</summary>
         Public Function GetMachinesWithScheduleTimes(ByVal value1 As String, ByVal sFilter As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT EQ_CODE, EQ_NAME, SCH_TIME_FROM, SCH_TIME_TO, SCH_BREAK_FROM, SCH_BREAK_TO, SCH_DURATION FROM EQUIPMENT " &
+                "WHERE EQ_TYPE = @p0 AND UPPER(EQ_NAME) LIKE @p1 ORDER BY EQ_NAME", SqlText.Str(value1), SqlText.LikeWord(sFilter))
         End Function
 
         Public Function GetOutlets(ByVal sWord As String) As DataTable
@@ -52,8 +54,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT REMARKS_KEY, REMARKS FROM REMARKS_MASTER WHERE UPPER(REMARKS) LIKE @p0 ORDER BY REMARKS", "%" & If(value1, "").ToUpper() & "%")
         End Function
 
+        ''' <summary>The CSSD staff (employees with EMC_CSSDSTAFF Y) whose name holds sFilter.</summary>
         Public Function GetStaff(ByVal sFilter As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT EM_CODE, EMC_NAME FROM EMPLOYEE WHERE NVL(EMC_CSSDSTAFF, 'N') = 'Y' AND UPPER(EMC_NAME) LIKE @p0 ORDER BY EMC_NAME", SqlText.LikeWord(sFilter))
         End Function
 
         ''' <summary>

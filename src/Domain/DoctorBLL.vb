@@ -16,8 +16,10 @@ Namespace Cylaza.Mediware.CAS.Domain
                 If(favourite = "Y", " AND D.DPC_FAVOURITE = 'Y'", "") & " ORDER BY D.DPC_DESC", "%" & sFilter & "%")
         End Function
 
+        ''' <summary>The doctors marked heads of department (of the speciality, when given) whose name holds sFilter.</summary>
         Public Function EMR_GetDepartmentHead(ByVal spcode As String, ByVal sFilter As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT DO_CODE, DOC_NAME, DOC_MOBILE, DOC_EMAIL, DOC_QUAL, DOC_REGNO FROM DOCTOR WHERE NVL(DOC_HOD, 'N') = 'Y' " &
+                "AND (@p0 = '' OR SP_CODE = @p0) AND UPPER(DOC_NAME) LIKE @p1 ORDER BY DOC_NAME", SqlText.Str(spcode), SqlText.LikeWord(sFilter))
         End Function
 
         Public Function EMR_GetSpeciality(ByVal dpcode As String, ByVal sFilter As String) As DataTable
@@ -112,12 +114,14 @@ Namespace Cylaza.Mediware.CAS.Domain
             End Select
         End Function
 
+        ''' <summary>The doctor's signature image (kind G) as the column sig.</summary>
         Public Function GetDoctorSignature(ByVal docode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT SIG FROM DOCTOR_SIGNATURE WHERE DO_CODE = @p0 AND DSC_TYPE = 'G'", SqlText.Str(docode))
         End Function
 
+        ''' <summary>The doctor's signature image for investigation reports (kind I) as the column sig.</summary>
         Public Function GetDoctorSignatureforInvst(ByVal docode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT SIG FROM DOCTOR_SIGNATURE WHERE DO_CODE = @p0 AND DSC_TYPE = 'I'", SqlText.Str(docode))
         End Function
 
         Public Function GetDoctorSpeciality(ByVal doCode As String) As String

@@ -2,16 +2,23 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class HouseKeepingBLL
 
+        ''' <summary>The departments whose name holds sFilter.</summary>
         Public Function GetDepartment(ByVal sFilter As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT DP_CODE, DPC_DESC FROM DEPARTMENT WHERE UPPER(DPC_DESC) LIKE @p0 ORDER BY DPC_DESC", SqlText.LikeWord(sFilter))
         End Function
 
         Public Function GetEmployee(ByVal value1 As String, ByVal value2 As String, ByVal value3 As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The housekeeping locations (only value2, when given) whose name holds value1, each with
+        ''' its STATUS, Active or Inactive. value1 comes with its quotes doubled, as for SQL text.
+        ''' </summary>
         Public Function RetriveHKLocation(ByVal value1 As String, ByVal value2 As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT HL_CODE, HLC_LOCATION, CASE WHEN NVL(HLC_STATUS, 'Y') = 'Y' THEN 'Active' ELSE 'Inactive' END AS STATUS " &
+                "FROM HK_LOCATION WHERE (@p0 = '' OR HL_CODE = @p0) AND UPPER(HLC_LOCATION) LIKE @p1 ORDER BY HLC_LOCATION",
+                SqlText.Str(value2), SqlText.LikeWord(SqlText.Str(value1).Replace("''", "'")))
         End Function
 
     End Class

@@ -84,12 +84,14 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return s = "TRUE" OrElse s = "Y" OrElse s = "1"
         End Function
 
+        ''' <summary>The diagnoses marked for the patient in admissions, the latest first.</summary>
         Public Function GetNSDiagnosisList(ByVal ptNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DiagnosisList(ptNo, "NVL(P.IP_NO, '') <> ''")
         End Function
 
+        ''' <summary>The diagnoses marked for the patient out of admission, the latest first.</summary>
         Public Function GetNSOPDiagnosisList(ByVal ptNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DiagnosisList(ptNo, "NVL(P.IP_NO, '') = ''")
         End Function
 
         ''' <summary>The requests of the hospital to shift an in-patient to the outlet ouCode, in the status (P requested, Y arrived).</summary>
@@ -208,6 +210,12 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT T.RT_CODE AS Room_TypeCode, T.RTC_DESC AS Room_TypeName, T.RC_CODE AS Room_CategoryCode, NVL(C.RCC_DESC, '') AS Room_CategoryName, " &
                 "T.RTC_ICU AS ICU, T.RMC_COMMONOCCUPTYPE FROM ROOM_TYPE T LEFT JOIN ROOM_CATEGORY C ON C.RC_CODE = T.RC_CODE " &
                 "WHERE T.MH_CODE = @p0 AND T.RTC_DESC LIKE @p1 ORDER BY T.RTC_DESC", hoCode, "%" & search_Code & "%")
+        End Function
+
+        Private Function DiagnosisList(ByVal ptNo As String, ByVal sKind As String) As DataTable
+            Return DataHelper.GetTable("SELECT D.DOC_NAME AS DOCNAME, P.PDC_DIAGNOSIS AS DIAGNOSIS, P.ICD_CODE, P.PDN_STATUS AS STATUS, P.PDD_DATE AS VSD_DATE " &
+                "FROM PATIENT_DIAGNOSIS P LEFT JOIN DOCTOR D ON D.DO_CODE = P.DO_CODE WHERE P.PT_NO = @p0 AND " & sKind & " ORDER BY P.PDD_DATE DESC",
+                SqlText.Str(ptNo))
         End Function
 
     End Class

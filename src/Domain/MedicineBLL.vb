@@ -2,8 +2,10 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class MedicineBLL
 
-        Public Function CheckAgeGroupWiseMedBlocked(ByVal value1 As Object, ByVal value2 As String) As Object
-            Throw New NotImplementedException()
+        ''' <summary>True when the medicine is blocked for a patient of the age value1 (in days).</summary>
+        Public Function CheckAgeGroupWiseMedBlocked(ByVal value1 As Object, ByVal value2 As String) As Boolean
+            Return CInt(DataHelper.GetScalar("SELECT COUNT(*) FROM MEDICINE_AGE_BLOCK WHERE IT_CODE = @p0 AND @p1 BETWEEN MAB_FROMDAYS AND MAB_TODAYS",
+                SqlText.Str(value2), CInt(value1))) > 0
         End Function
 
         Public Function GetDosageDesc(ByVal fMCode As String, ByVal filter As String, ByVal value3 As String) As DataTable

@@ -2,8 +2,10 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class PAssessmentBLL
 
+        ''' <summary>The reasons for admission (REASON of kind A; only value2, when given) that hold sWord.</summary>
         Public Function GetAdmissionReason(ByVal sWord As String, ByVal value2 As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT RS_CODE, RSC_DESC, RSC_COLOR FROM REASON WHERE RSC_TYPE = 'A' AND (@p0 = '' OR RS_CODE = @p0) AND UPPER(RSC_DESC) LIKE @p1 ORDER BY RSC_DESC",
+                SqlText.Str(value2), SqlText.LikeWord(sWord))
         End Function
 
         Public Function LoadPatientype(ByVal sFilter As String) As DataTable

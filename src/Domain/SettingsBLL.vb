@@ -98,8 +98,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT ORGANISATIONCODE, ORGANISATION FROM ORGANISATION WHERE ORG_INSURANCE = 'Y' AND ORGANISATION LIKE @p0 ORDER BY ORGANISATION", "%" & sWord & "%")
         End Function
 
-        Public Function GetMandatoryFieldsForModule(ByVal value1 As String) As Object
-            Throw New NotImplementedException()
+        ''' <summary>The fields made mandatory on the screens of the module, as MDC_SCREEN and MDC_FIELD.</summary>
+        Public Function GetMandatoryFieldsForModule(ByVal value1 As String) As DataTable
+            Return DataHelper.GetTable("SELECT MDC_SCREEN, MDC_FIELD FROM MANDATORY_FIELD WHERE MDC_MODULE = @p0", SqlText.Str(value1))
         End Function
 
         Public Function GetMarkedDoctors(ByVal userCode As Object, ByVal hoCode As Object, ByVal value3 As String, ByVal value4 As String) As DataTable

@@ -2,8 +2,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class TheaterBLL
 
+        ''' <summary>The diagnosis marked when the patient was admitted under ipNo (Nothing when there is no such admission).</summary>
         Public Function GetDiagnosisatAdmittime(ByVal ptNo As String, ByVal ipNo As String) As Object
-            Throw New NotImplementedException()
+            Return DataHelper.GetScalar("SELECT IPC_ADMITDIAGNOSIS FROM IPADMISS WHERE PT_NO = @p0 AND IP_NO = @p1", SqlText.Str(ptNo), SqlText.Str(ipNo))
         End Function
 
         ''' <summary>
@@ -17,8 +18,9 @@ Namespace Cylaza.Mediware.CAS.Domain
                 If(String.IsNullOrEmpty(dpCode), "", " AND S.DP_CODE = @p3") & " ORDER BY A.DOC_NAME", sSurgeon, "%" & sWord & "%", hoCode, dpCode)
         End Function
 
+        ''' <summary>The outlets of the kind value1 (U: laundry) of the hospital.</summary>
         Public Function Getoutlets(ByVal value1 As String, ByVal hoCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT OU_CODE, OUC_DESC FROM OUTLET WHERE OUC_TYPE = @p0 AND MH_CODE = @p1 ORDER BY OUC_DESC", SqlText.Str(value1), SqlText.Str(hoCode))
         End Function
 
         ''' <summary>The theatre bookings that wait for approval and are not cancelled.</summary>

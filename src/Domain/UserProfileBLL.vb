@@ -2,9 +2,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class UserProfileBLL
 
-        ''' <summary>The users (USERS A) that lWhere (given SQL on alias A) chooses: UserCode and UserName.</summary>
+        ''' <summary>The users (USERS A) that lWhere (given SQL on alias A, with its own order by or else by name) chooses: UserCode and UserName.</summary>
         Public Function GetDatatable(ByVal lWhere As String) As DataTable
-            Return DataHelper.GetTable("SELECT A.US_CODE AS UserCode, A.USC_NAME AS UserName FROM USERS A" & If(Trim(lWhere & "") = "", "", " WHERE " & lWhere) & " ORDER BY A.USC_NAME")
+            Return DataHelper.GetTable("SELECT A.US_CODE AS UserCode, A.USC_NAME AS UserName FROM USERS A" & If(Trim(lWhere & "") = "", "", " WHERE " & lWhere) & If(InStr(lWhere & "", "order by", CompareMethod.Text) > 0, "", " ORDER BY A.USC_NAME"))
         End Function
 
         ''' <summary>The user's rights (add, edit, delete) on a screen of a module at the hospital; none when no row grants them.</summary>
