@@ -2,8 +2,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class CareDeskBLL
 
-        Public Function GetNurseNotes(ByVal sPatientNo As String, ByVal visitno As String, ByVal value3 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>The nurses' assessments of kind naCode (e.g. ERASSESSMENT) of the patient's visit (NA_SLNO, ENT_DATE), the first entered first.</summary>
+        Public Function GetNurseNotes(ByVal sPatientNo As String, ByVal visitno As String, ByVal naCode As String) As DataTable
+            Return DataHelper.GetTable("SELECT NA_SLNO, ENT_DATE FROM NURSES_ASSESSMENT WHERE PT_NO = @p0 AND VISIT_NO = @p1 AND NA_CODE = @p2 ORDER BY ENT_DATE, NA_SLNO", sPatientNo, visitno, naCode)
         End Function
 
         ''' <summary>The procedures done at a nurses' assessment (PD_CODE, PDC_DESC).</summary>
@@ -16,12 +17,17 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT CONTACTPERSON AS ContactPerson, CONTACTNO AS ContactNo FROM PATIENT WHERE PT_NO = @p0 AND (CONTACTPERSON IS NOT NULL OR CONTACTNO IS NOT NULL)", pt_no)
         End Function
 
-        Public Function LoadArrivalDate(ByVal currenttimetouse As Date, ByVal nurseNotesSlno As Integer, ByVal userProf As String, ByVal pt_no As String, ByVal doCode As String, ByVal visitno As String, ByVal value7 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>
+        ''' The arrival time (NAD_ARRIVALTIME) recorded on the nurses' assessment nurseNotesSlno (0: the patient's first of
+        ''' kind naCode for the visit); currenttimetouse when it has none.
+        ''' </summary>
+        Public Function LoadArrivalDate(ByVal currenttimetouse As Date, ByVal nurseNotesSlno As Integer, ByVal userProf As String, ByVal pt_no As String, ByVal doCode As String, ByVal visitno As String, ByVal naCode As String) As DataTable
+            Return DataHelper.GetTable("SELECT NA_SLNO, NVL(NAD_ARRIVALTIME, @p0) AS NAD_ARRIVALTIME FROM NURSES_ASSESSMENT WHERE (NA_SLNO = @p1 OR (@p1 = 0 AND PT_NO = @p2 AND VISIT_NO = @p3 AND NA_CODE = @p4)) ORDER BY ENT_DATE, NA_SLNO LIMIT 1", currenttimetouse, nurseNotesSlno, pt_no, visitno, naCode)
         End Function
 
+        ''' <summary>The doctor's ER discharge summary of the patient's visit, the latest.</summary>
         Public Function loadERDischargeSummary(ByVal sDoctor As String, ByVal sPatientNo As String, ByVal visitno As String, ByVal hoCode As Object) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT * FROM ER_DISCHARGE_SUMMARY WHERE PT_NO = @p0 AND VISIT_NO = @p1 AND DO_CODE = @p2 ORDER BY ODC_SLNO DESC LIMIT 1", sPatientNo, visitno, sDoctor)
         End Function
 
         Public Function LoadNurseProcedure(ByVal e As String, ByVal value2 As String, ByVal value3 As Integer) As DataTable

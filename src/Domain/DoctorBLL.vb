@@ -137,16 +137,22 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT LT_CODE, LT_DESC, DP_CODE FROM LASER_TREATMENT WHERE 1 = 1 " & objcriteria & " ORDER BY LT_DESC")
         End Function
 
+        ''' <summary>
+        ''' The laser hair removal assessment of the consultation opnKey, or (opnKey empty) the latest of the doctor's
+        ''' visit visitno of the patient, with its OPN_KEY.
+        ''' </summary>
         Public Function GetLaserTreatmentDetails(ByVal sDoctor As String, ByVal sPatientNo As String, ByVal visitno As String, ByVal hoCode As Object, ByVal opnKey As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT L.* FROM LASER_HAIR_REMOVAL L WHERE L.PT_NO = @p0 AND " & LaserKeyCondition(opnKey) & " ORDER BY L.LHRT_DATE DESC, L.LHR_SLNO DESC LIMIT 1", sPatientNo, sDoctor, visitno, Val(opnKey))
         End Function
 
+        ''' <summary>The medicines asked about at the laser assessment of the consultation opnKey (or of the doctor's latest for the visit): OPN_KEY, MED_DESC, MED_TAKEN.</summary>
         Public Function GetMedicineTaken(ByVal sDoctor As String, ByVal sPatientNo As String, ByVal visitno As String, ByVal hoCode As Object, ByVal opnKey As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT M.OPN_KEY, M.MED_DESC, M.MED_TAKEN FROM LASER_MEDICINE_TAKEN M WHERE M.OPN_KEY = (" & LaserKeySql(opnKey) & ") ORDER BY M.LMT_SLNO", sPatientNo, sDoctor, visitno, Val(opnKey))
         End Function
 
+        ''' <summary>The doctor's consultation (OPN_KEY) of the patient's visit, the latest first.</summary>
         Public Function GetOpnKey(ByVal doCode As String, ByVal ptno As String, ByVal visitno As String, ByVal hoCode As Object) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT OPN_KEY FROM OPCONSULT WHERE DO_CODE = @p0 AND PT_NO = @p1 AND VISIT_NO = @p2 ORDER BY OPN_KEY DESC", doCode, ptno, visitno)
         End Function
 
         ''' <summary>The laser side effects (LASER_SIDEEFFECT) that the given conditions ("AND ..." on its columns) choose.</summary>
@@ -154,8 +160,22 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT LS_CODE, LS_DESC, DP_CODE FROM LASER_SIDEEFFECT WHERE 1 = 1 " & objcriteria & " ORDER BY LS_DESC")
         End Function
 
+        ''' <summary>
+        ''' The laser sessions of the consultation opnKey (or of the doctor's latest laser assessment for the visit):
+        ''' OPN_KEY, Slno, TrDate (dd/MM/yyyy), Fluence, PulseWidth, Treatmentarea, SideEffect, Remark.
+        ''' </summary>
         Public Function GetTreatmentDetails(ByVal sDoctor As String, ByVal sPatientNo As String, ByVal visitno As String, ByVal hoCode As Object, ByVal opnKey As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT T.OPN_KEY, ROW_NUMBER() OVER (ORDER BY T.TRDATE, T.LTD_SLNO) AS Slno, TO_CHAR(T.TRDATE, 'DD/MM/YYYY') AS TrDate, T.FLUENCE AS Fluence, T.PULSEWIDTH AS PulseWidth, A.LT_DESC AS Treatmentarea, S.LS_DESC AS SideEffect, T.REMARK AS Remark FROM LASER_TREATMENT_DETAIL T LEFT JOIN LASER_TREATMENT A ON A.LT_CODE = T.LT_CODE LEFT JOIN LASER_SIDEEFFECT S ON S.LS_CODE = T.LS_CODE WHERE T.OPN_KEY = (" & LaserKeySql(opnKey) & ") ORDER BY T.TRDATE, T.LTD_SLNO", sPatientNo, sDoctor, visitno, Val(opnKey))
+        End Function
+
+        ' The laser assessment of the consultation (@p3) when opnKey is given, else the doctor's (@p1) for the visit (@p2); patient @p0.
+        Private Shared Function LaserKeyCondition(ByVal opnKey As String) As String
+            If Val(opnKey) > 0 Then Return "L.OPN_KEY = @p3"
+            Return "L.DO_CODE = @p1 AND L.VISIT_NO = @p2"
+        End Function
+
+        Private Shared Function LaserKeySql(ByVal opnKey As String) As String
+            Return "SELECT L.OPN_KEY FROM LASER_HAIR_REMOVAL L WHERE L.PT_NO = @p0 AND " & LaserKeyCondition(opnKey) & " ORDER BY L.LHRT_DATE DESC, L.LHR_SLNO DESC LIMIT 1"
         End Function
 
         Public Function GetUserDefaultDoctor(ByVal userCode As Object) As DataTable

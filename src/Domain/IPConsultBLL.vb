@@ -2,8 +2,12 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class IPConsultBLL
 
+        ''' <summary>
+        ''' The doctors' visits of the admission iP_NO, the latest first: VSD_DATE, OPN_KEY, DO_CODE, DOC_NAME, PT_NO,
+        ''' VSC_SLNO (the IP number), AdmitDate and MHC_DESC (its hospital).
+        ''' </summary>
         Public Function EMR_IPAdmitList(ByVal iP_NO As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As Integer) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT C.VSD_DATE, C.OPN_KEY, C.DO_CODE, D.DOC_NAME, A.PT_NO, A.IP_NO AS VSC_SLNO, A.IPD_DATE AS AdmitDate, H.MHC_NAME AS MHC_DESC FROM IPADMISS A JOIN IP_CONSULT C ON C.IP_NO = A.IP_NO LEFT JOIN DOCTOR D ON D.DO_CODE = C.DO_CODE LEFT JOIN MULTI_HOSPITAL H ON H.MH_CODE = A.IPC_MHCODE WHERE A.IP_NO = @p0 ORDER BY C.VSD_DATE DESC, C.OPN_KEY DESC", iP_NO)
         End Function
 
         Public Function GetFoodCategory(ByVal sWord As String) As DataTable

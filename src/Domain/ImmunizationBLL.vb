@@ -2,8 +2,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class ImmunizationBLL
 
+        ''' <summary>The standard remarks (imm_remarks) of the vaccination of the immunization immnSlno that contain sWord.</summary>
         Public Function GetImmnRemarks(ByVal immnSlno As String, ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT R.IMM_REMARKS AS imm_remarks FROM IMMUNIZATION_REMARK R JOIN IMMUNIZATION I ON I.VACCINATION = R.VACCINATION WHERE I.IMMN_SLNO = @p0 AND UPPER(R.IMM_REMARKS) LIKE @p1 ORDER BY R.IMM_REMARKS", immnSlno, "%" & UCase(If(sWord, "")) & "%")
         End Function
 
         ''' <summary>

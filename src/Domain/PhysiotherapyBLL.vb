@@ -42,10 +42,14 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable(sql & " ORDER BY P.PDC_DESC", values.ToArray())
         End Function
 
-        ''' <summary>The physiotherapy request with its requesting doctor.</summary>
+        ''' <summary>
+        ''' The physiotherapy request with its patient (Pt_No, SAC_ALIAS, PTC_PTNAME, PTN_YEARAGE/MONTHAGE/DAYAGE, SEX) and
+        ''' requesting doctor (DO_CODE, DOC_NAME): VSC_SLNO, Phy_StartDate, Phy_EndDate, TREATMENT.
+        ''' </summary>
         Public Function Physiotherapy(ByVal physioCode As String) As DataTable
-            Return DataHelper.GetTable("SELECT P.PHYSIOCODE, P.PT_NO, P.DO_CODE, D.DOC_NAME, P.VSC_SLNO, P.PHY_STARTDATE AS Phy_StartDate, P.PHY_ENDDATE AS Phy_EndDate, P.TREATMENT " &
-                "FROM PHYSIOTHERAPY P LEFT JOIN DOCTOR D ON D.DO_CODE = P.DO_CODE WHERE P.PHYSIOCODE = @p0", physioCode)
+            Return DataHelper.GetTable("SELECT P.PHYSIOCODE, P.PT_NO, P.DO_CODE, D.DOC_NAME, P.VSC_SLNO, P.PHY_STARTDATE AS Phy_StartDate, P.PHY_ENDDATE AS Phy_EndDate, P.TREATMENT, " &
+                "S.SAC_ALIAS, T.PTC_PTNAME, T.PTN_YEARAGE, T.PTN_MONTHAGE, T.PTN_DAYAGE, DECODE(T.PTC_SEX, 'M', 'Male', 'F', 'Female', T.PTC_SEX) AS SEX " &
+                "FROM PHYSIOTHERAPY P LEFT JOIN DOCTOR D ON D.DO_CODE = P.DO_CODE LEFT JOIN PATIENT T ON T.PT_NO = P.PT_NO LEFT JOIN SALUTATION S ON S.SA_CODE = T.SA_CODE WHERE P.PHYSIOCODE = @p0", physioCode)
         End Function
 
         ''' <summary>
@@ -62,8 +66,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The results of the request's sessions (PHY_RESULTDATE, sessioncode, SESSIONDESC, PDC_DESC, SRESULT, ADVICE) by day and session.</summary>
         Public Function PhysioTherapyResult(ByVal physioCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT R.PHY_RESULTDATE, R.SESSIONCODE AS sessioncode, R.SESSIONDESC, P.PDC_DESC, R.SRESULT, R.ADVICE FROM PHYSIO_RESULT R LEFT JOIN PROCEDURES P ON P.PD_CODE = R.PD_CODE WHERE R.PHYSIOCODE = @p0 ORDER BY R.PHY_RESULTDATE, R.SESSIONCODE, R.PR_SLNO", physioCode)
         End Function
 
     End Class
