@@ -201,6 +201,36 @@ Public Class AppointmentActionTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CopyInSessionModeTakesAFreeTokenOfTheSession()
+        Book(94821, "B-D1", "2030-07-30", "09:00", "", "BIBIN TOKEN")
+        Book(94822, "B-D1", "2030-08-01", "09:00", "", "BOBY HOLDER")
+        app.Sql("UPDATE APPOINTMENT SET APBK_SESSIONCODE = 'B-CS1', APBK_APPTOKEN = 3 WHERE APBK_SLNO = 94822")
+        app.Sql("UPDATE APPOINTMENT SET APBK_APPROXTIME = '09:10 AM' WHERE APBK_SLNO = 94821")
+        Using client = SignIn()
+            Dim sQuery As String = Q("AppSerial", "94821", "AppLhCode", "B-H1", "Doctor", "B-D1", "Date", "01/08/2030", "Time", "11:20", "Schedule", "", "Session", "B-CS1", "ApproxTime", "11:20 AM")
+            Assert.Equal("Cannot copy appointment. The slot is already booked.", app.Ask(client, "CopyAppointment", sQuery & "&Token=3&CopyMode=C"))
+            Assert.Equal("1", app.Ask(client, "CopyAppointment", sQuery & "&Token=4&CopyMode=C"))
+            Assert.Equal(1, app.Sql("UPDATE APPOINTMENT SET APBK_SLNO = 94823 WHERE APBK_DOCTORCODE = 'B-D1' AND APBK_APPDATE = '2030-08-01' AND APBK_SESSIONCODE = 'B-CS1' AND APBK_APPTOKEN = 4 AND APBK_APPROXTIME = '11:20 AM' AND APBK_APPMODE = 3"))
+            Assert.Contains("<h1 class='tPatientName'>BIBIN TOKEN</h1>", Info(client, 94823))
+            ' A move in session mode frees the token it leaves.
+            Assert.Equal("1", app.Ask(client, "CopyAppointment", Q("AppSerial", "94823", "AppLhCode", "B-H1", "Doctor", "B-D1", "Date", "01/08/2030", "Time", "11:40", "Schedule", "", "Session", "B-CS1", "ApproxTime", "11:40 AM") & "&Token=5&CopyMode=X"))
+            Assert.Equal("1", app.Ask(client, "CopyAppointment", sQuery & "&Token=4&CopyMode=C"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AppointmentDoctorsLeavesOutDoctorsNotGivingAppointments()
+        app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, DOC_NOTINAPPOIMENT) VALUES ('B-D5', 'BRINDA NOAPP', 'Y'), ('B-D6', 'BRINDA OTHERCLINIC', 'N'), ('B-D7', 'BRINDA SHOWN', 'N')")
+        app.Sql("INSERT INTO VW_DOCTOR (DO_CODE, MH_CODE) VALUES ('B-D5', 'B-H1'), ('B-D6', 'B-H9'), ('B-D7', 'B-H1')")
+        Using client = SignIn()
+            Dim answer As String = app.Ask(client, "AppointmentDoctors", "sWord=brinda")
+            Assert.Contains("InsertDoctor('BRINDA SHOWN','B-D7');", answer)
+            Assert.DoesNotContain("B-D5", answer)
+            Assert.DoesNotContain("B-D6", answer)
+        End Using
+    End Sub
+
     Private Sub BookRadiology(ByVal nSlno As Integer, ByVal sFrom As String, ByVal sTo As String, ByVal sName As String)
         app.Sql("INSERT INTO RADIOLOGY_BOOKING (RB_SLNO, EQ_CODE, PT_NO, PTC_PTNAME, PTC_SEX, DO_CODE, RBD_FROMTIME, RBD_TOTIME, PTC_REMARKS, RBD_ENTDATE, US_CODE) " &
                 "VALUES (@p0, 'B-EQ2', '', @p1, 'Male', 'B-D1', @p2, @p3, 'Knee X-ray', '2030-05-01 08:00', 'B-U1')", nSlno, sName, sFrom, sTo)
