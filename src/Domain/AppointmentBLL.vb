@@ -86,8 +86,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return oValueAppointment
         End Function
 
+        ''' <summary>The agents whose name contains the word.</summary>
         Public Function GetAgentName(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT AG_CODE, AGC_NAME FROM AGENT WHERE UPPER(AGC_NAME) LIKE '%' || UPPER(NVL(@p0, '')) || '%' ORDER BY AGC_NAME", sWord)
         End Function
 
         ''' <summary>
@@ -247,8 +248,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return CInt(value)
         End Function
 
+        ''' <summary>The sources of information containing the word, as IS_CODE and IS_DESC.</summary>
         Public Function GetSourceOfInformation(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT SORCEINFOCODE AS IS_CODE, SORCEINFORMATION AS IS_DESC FROM SOURCE_INFORMATION WHERE UPPER(SORCEINFORMATION) LIKE '%' || UPPER(NVL(@p0, '')) || '%' ORDER BY SORCEINFORMATION", sWord)
         End Function
 
         ''' <summary>The bookings of APPOINTMENT that meet the criteria (fields: AppointmentDto's properties or the columns).</summary>

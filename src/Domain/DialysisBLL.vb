@@ -9,8 +9,14 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "FROM DIALYSIS_BOOKING WHERE DB_SLNO = @p0", bkslno))
         End Function
 
+        ''' <summary>
+        ''' The patient's diagnoses (IP, OP and discharge, PDC_TYPE): those of the admission ipNo and
+        ''' those of no admission; all of them when ipNo is empty. Newest first.
+        ''' </summary>
         Public Shared Function GetDiagnosis(ByVal ptNo As String, ByVal ipNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT D.DOC_NAME AS DOCNAME, P.PDC_DIAGNOSIS AS DIAGNOSIS, P.ICD_CODE, P.PDN_STATUS AS STATUS, P.PDD_DATE AS DiagDate, P.PDC_TYPE AS ""Type"" " &
+                "FROM PATIENT_DIAGNOSIS P LEFT JOIN DOCTOR D ON D.DO_CODE = P.DO_CODE " &
+                "WHERE P.PT_NO = @p0 AND (NVL(@p1, '') = '' OR P.IP_NO IS NULL OR P.IP_NO = @p1) ORDER BY P.PDD_DATE DESC", ptNo, ipNo)
         End Function
 
         ''' <summary>The dialysis visit dV_SLNO (DIALYSIS_VISIT) with its doctor; sFilter, when given, is a further condition on it.</summary>

@@ -22,8 +22,9 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "AND (@p0 = '' OR SP_CODE = @p0) AND UPPER(DOC_NAME) LIKE @p1 ORDER BY DOC_NAME", SqlText.Str(spcode), SqlText.LikeWord(sFilter))
         End Function
 
+        ''' <summary>The specialities of a department (all when dpcode is empty) whose name contains the filter.</summary>
         Public Function EMR_GetSpeciality(ByVal dpcode As String, ByVal sFilter As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT SP_CODE, SPC_DESC FROM SPECIALITY WHERE (NVL(@p0, '') = '' OR DP_CODE = @p0) AND UPPER(SPC_DESC) LIKE '%' || UPPER(NVL(@p1, '')) || '%' ORDER BY SPC_DESC", dpcode, sFilter)
         End Function
 
         ''' <summary>All departments whose name holds the filter, by name.</summary>
@@ -41,8 +42,9 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " WHERE S.DP_CODE = D.DP_CODE AND A.DOC_STATUS = 'Y' AND V.MH_CODE = @p1) ORDER BY D.DPC_DESC", "%" & sFilter & "%", mhCode)
         End Function
 
+        ''' <summary>The active doctors of the speciality of the given doctor whose name contains the word.</summary>
         Public Function GetAllDoctorsfromSpeciality(ByVal doCode As String, ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT D.DO_CODE, D.DOC_NAME FROM DOCTOR D WHERE D.SP_CODE = (SELECT S.SP_CODE FROM DOCTOR S WHERE S.DO_CODE = @p0) AND NVL(D.DOC_STATUS, 'Y') = 'Y' AND UPPER(D.DOC_NAME) LIKE '%' || UPPER(NVL(@p1, '')) || '%' ORDER BY D.DOC_NAME", doCode, sWord)
         End Function
 
         ''' <summary>
@@ -124,12 +126,16 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT SIG FROM DOCTOR_SIGNATURE WHERE DO_CODE = @p0 AND DSC_TYPE = 'I'", SqlText.Str(docode))
         End Function
 
+        ''' <summary>The doctor's speciality code; "" when the doctor is unknown.</summary>
         Public Function GetDoctorSpeciality(ByVal doCode As String) As String
-            Throw New NotImplementedException()
+            Dim value As Object = DataHelper.GetScalar("SELECT SP_CODE FROM DOCTOR WHERE DO_CODE = @p0", doCode)
+            If value Is Nothing OrElse IsDBNull(value) Then Return ""
+            Return value.ToString()
         End Function
 
+        ''' <summary>The house surgeons whose name contains the word.</summary>
         Public Function GetHouseSurgeons(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT HS_CODE, HSC_DESC FROM HOUSE_SURGEON WHERE UPPER(HSC_DESC) LIKE '%' || UPPER(NVL(@p0, '')) || '%' ORDER BY HSC_DESC", sWord)
         End Function
 
         ''' <summary>The laser treatment areas (LASER_TREATMENT) that the given conditions (" AND ..." on its columns) choose.</summary>

@@ -26,8 +26,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>Drops the template; True when there was one.</summary>
         Public Function DeleteTemplate(ByVal sTemplateSlno As String) As Object
-            Throw New NotImplementedException()
+            Return DataHelper.Execute("DELETE FROM TEMPLATE_MASTER WHERE TMN_SLNO = @p0", sTemplateSlno) > 0
         End Function
 
         Public Function GetDictionaryWords(ByVal value1 As Object, ByVal value2 As Integer) As DataTable
@@ -46,8 +47,16 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The templates of the sections (sectionCode: one code, or codes as a quoted list without its
+        ''' outer quotes, "A','B") for the doctor (their own and those of no doctor) whose text or keyword
+        ''' contains the word.
+        ''' </summary>
         Public Function GetTemplates(ByVal sectionCode As String, ByVal sWord As String, ByVal value3 As String, ByVal doCode As String, ByVal value5 As Boolean) As DataTable
-            Throw New NotImplementedException()
+            Dim sections As String = Convert.ToString(sectionCode).Replace("','", ",").Replace("''", "'")
+            Return DataHelper.GetTable("SELECT TMN_SLNO, TMC_TYPE, TMC_KEYWORD, TMC_DESC FROM TEMPLATE_MASTER WHERE FIND_IN_SET(TMC_TYPE, @p0) > 0 " &
+                "AND (DO_CODE IS NULL OR DO_CODE = '' OR DO_CODE = @p1) AND (UPPER(TMC_DESC) LIKE '%' || UPPER(NVL(@p2, '')) || '%' OR UPPER(TMC_KEYWORD) LIKE '%' || UPPER(NVL(@p2, '')) || '%') " &
+                "ORDER BY TMC_KEYWORD, TMC_DESC", sections, doCode, sWord)
         End Function
 
         Public Function GetTemplatesByType(ByVal templateType As String, ByVal sWord As String) As Object
@@ -58,8 +67,15 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' Saves a template of a type (value1) with its text (value2) and keyword (value4): a new one when
+        ''' sTmpSlno is empty, else the template of that number.
+        ''' </summary>
         Public Function SaveTemplate(ByVal value1 As Object, ByVal value2 As Object, ByVal sTmpSlno As String, ByVal value4 As Object) As Boolean
-            Throw New NotImplementedException()
+            If String.IsNullOrEmpty(sTmpSlno) Then
+                Return DataHelper.Execute("INSERT INTO TEMPLATE_MASTER (TMC_TYPE, TMC_DESC, TMC_KEYWORD) VALUES (@p0, @p1, @p2)", value1, value2, value4) > 0
+            End If
+            Return DataHelper.Execute("UPDATE TEMPLATE_MASTER SET TMC_TYPE = @p0, TMC_DESC = @p1, TMC_KEYWORD = @p2 WHERE TMN_SLNO = @p3", value1, value2, value4, sTmpSlno) > 0
         End Function
 
     End Class

@@ -7,8 +7,13 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT DP_CODE, DPC_DESC FROM DEPARTMENT WHERE UPPER(DPC_DESC) LIKE @p0 ORDER BY DPC_DESC", SqlText.LikeWord(sFilter))
         End Function
 
+        ''' <summary>
+        ''' The employees of a module (value1, e.g. "HK"; all when empty) and department (value2; all when
+        ''' empty) that the condition value3 (given SQL on EMPLOYEE, starting with "and") keeps, as
+        ''' EMPCODE and EMPNAME.
+        ''' </summary>
         Public Function GetEmployee(ByVal value1 As String, ByVal value2 As String, ByVal value3 As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT EM_CODE AS EMPCODE, EMC_NAME AS EMPNAME FROM EMPLOYEE WHERE (NVL(@p0, '') = '' OR EMC_MODULE = @p0) AND (NVL(@p1, '') = '' OR DP_CODE = @p1) " & value3 & " ORDER BY EMC_NAME", value1, value2)
         End Function
 
         ''' <summary>

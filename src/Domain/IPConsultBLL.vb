@@ -10,8 +10,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT C.VSD_DATE, C.OPN_KEY, C.DO_CODE, D.DOC_NAME, A.PT_NO, A.IP_NO AS VSC_SLNO, A.IPD_DATE AS AdmitDate, H.MHC_NAME AS MHC_DESC FROM IPADMISS A JOIN IP_CONSULT C ON C.IP_NO = A.IP_NO LEFT JOIN DOCTOR D ON D.DO_CODE = C.DO_CODE LEFT JOIN MULTI_HOSPITAL H ON H.MH_CODE = A.IPC_MHCODE WHERE A.IP_NO = @p0 ORDER BY C.VSD_DATE DESC, C.OPN_KEY DESC", iP_NO)
         End Function
 
+        ''' <summary>The food categories whose name contains the word.</summary>
         Public Function GetFoodCategory(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT FC_CODE, FCC_DESC FROM FOOD_CATEGORY WHERE UPPER(FCC_DESC) LIKE '%' || UPPER(NVL(@p0, '')) || '%' ORDER BY FCC_DESC", sWord)
         End Function
 
         Public Function GetIPConsultation(ByVal ipNo As String, ByVal pt_no As String, ByVal doCode As String) As IPConsultDto

@@ -6,8 +6,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The procedures of the test group pdcode.</summary>
         Public Function GetTestGroupProcedures(ByVal pdcode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT P.PD_CODE, P.PDC_DESC FROM TEST_GROUP_DETAIL T JOIN PROCEDURES P ON P.PD_CODE = T.PD_CODE WHERE T.TG_PDCODE = @p0 ORDER BY P.PDC_DESC", pdcode)
         End Function
 
         ''' <summary>

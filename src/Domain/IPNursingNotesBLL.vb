@@ -15,8 +15,13 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT MN_SLNO, IP_NO, MGNS_DATE AS MgNs_Date, MGNS_NOTE AS MgNs_Note FROM MIGRATED_IP_NURSING_NOTES WHERE IP_NO = @p0 AND (@p1 IS NULL OR MGNS_DATE >= @p1) ORDER BY MGNS_DATE, MN_SLNO", ip_no, If(dtFrom Is Nothing OrElse IsDBNull(dtFrom), Nothing, dtFrom))
         End Function
 
+        ''' <summary>
+        ''' The templates of a type (value1), of the department dmCode when it is given and of the dynamic
+        ''' template dtnSlNo when it is above 0. TempType 1 is a one-line template; TempDesc is its full text.
+        ''' </summary>
         Public Function LoadTemplate(ByVal value1 As String, ByVal dmCode As String, ByVal dtnSlNo As Integer) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT TMN_SLNO, TMC_DESC, NVL(TMC_TEMPTYPE, '1') AS TempType, NVL(TMC_TEMPDESC, TMC_DESC) AS TempDesc FROM TEMPLATE_MASTER " &
+                "WHERE TMC_TYPE = @p0 AND (NVL(@p1, '') = '' OR DP_CODE = @p1) AND (@p2 <= 0 OR DTN_SLNO = @p2) ORDER BY TMN_SLNO", value1, dmCode, dtnSlNo)
         End Function
 
     End Class

@@ -2,8 +2,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class IPVerbalOrderBLL
 
+        ''' <summary>How many of the doctor's verbal orders wait for approval.</summary>
         Public Function Get_VerbalOrderCount(ByVal doCode As String) As Integer
-            Throw New NotImplementedException()
+            Return CInt(DataHelper.GetScalar("SELECT COUNT(*) FROM VERBAL_ORDER WHERE DO_CODE = @p0 AND NVL(VOC_APPROVED, 'N') = 'N'", doCode))
         End Function
 
         ''' <summary>Active doctors whose name holds the word, the doctor doCode first.</summary>

@@ -18,8 +18,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable(sql & " ORDER BY T.DTC_DESC", values.ToArray())
         End Function
 
+        ''' <summary>The diet groups whose name or alias contains the search.</summary>
         Public Function GetDietGroupList(ByVal searchval As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT DG_CODE, DGC_DESC, DGC_ALIAS FROM DIET_GROUP WHERE UPPER(DGC_DESC) LIKE '%' || UPPER(NVL(@p0, '')) || '%' OR UPPER(DGC_ALIAS) LIKE '%' || UPPER(NVL(@p0, '')) || '%' ORDER BY DGC_DESC", searchval)
         End Function
 
         ''' <summary>The diet types (served at the supply time csCode, when given) whose name or alias holds searchval.</summary>

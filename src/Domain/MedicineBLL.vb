@@ -51,8 +51,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT MEDCATCODE, MEDCATDESC FROM MED_CATEGORY WHERE UPPER(MEDCATDESC) LIKE @p0 ORDER BY MEDCATDESC", "%" & sWord & "%")
         End Function
 
+        ''' <summary>The medicine groups whose name contains the word.</summary>
         Public Function GetMedGroup(ByVal value1 As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT MEDGRPCODE, MEDGRPESC FROM MED_GROUP WHERE UPPER(MEDGRPESC) LIKE '%' || UPPER(NVL(@p0, '')) || '%' ORDER BY MEDGRPESC", value1)
         End Function
 
         Public Function GetMedicineItems(ByVal doCode As String, ByVal bFavourite As Boolean, ByVal consultType As String, ByVal genericCode As String, ByVal sWord As String, ByVal pharmacyCode As String, ByVal value7 As String, ByVal anyWhereSearch As Object, ByVal value9 As Integer, ByVal enableAllergyDisp As Boolean, ByVal pt_No As String, ByVal showStoreStock As Boolean, ByVal cbHideNonSaleable As Boolean, ByVal value14 As Boolean, ByVal accessFrom As String, ByVal schemeCode As String, ByVal insured As Object, ByVal showPharmacywisemedicine As Boolean, ByVal oraConn As String, ByVal showAllPharmacyStockInPresc As String, ByVal value21 As String) As DataTable

@@ -16,8 +16,10 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT FM_CODE, FMC_DESC FROM FREQUENCY WHERE UPPER(FMC_DESC) LIKE @p0 ORDER BY FMC_DESC", "%" & If(sWord, "").ToUpper() & "%")
         End Function
 
+        ''' <summary>The users (of the user group value2 when given) whose login or real name contains the word; Realname falls back to the login name.</summary>
         Public Function GetUsers(ByVal sWord As String, ByVal value2 As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT US_CODE, USC_NAME, NVL(USC_REALNAME, USC_NAME) AS Realname FROM USERS " &
+                "WHERE (UPPER(USC_NAME) LIKE '%' || UPPER(NVL(@p0, '')) || '%' OR UPPER(USC_REALNAME) LIKE '%' || UPPER(NVL(@p0, '')) || '%') AND (NVL(@p1, '') = '' OR UG_CODE = @p1) ORDER BY USC_NAME", sWord, value2)
         End Function
 
     End Class

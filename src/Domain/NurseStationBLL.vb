@@ -30,8 +30,11 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return value.ToString().Trim()
         End Function
 
+        ''' <summary>The users with rights in the nursing station (USER_RIGHTS of module NS) whose name contains the filter.</summary>
         Public Function GetNSWebUserRightList(ByVal sFilter As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT U.US_CODE AS UserCode, NVL(U.USC_REALNAME, U.USC_NAME) AS UsrName, U.USC_NAME AS loginUsrName FROM USERS U " &
+                "WHERE EXISTS (SELECT 1 FROM USER_RIGHTS R WHERE R.USER_CODE = U.US_CODE AND R.MODULE_CODE = 'NS') " &
+                "AND (UPPER(NVL(U.USC_REALNAME, U.USC_NAME)) LIKE '%' || UPPER(NVL(@p0, '')) || '%' OR UPPER(U.USC_NAME) LIKE '%' || UPPER(NVL(@p0, '')) || '%') ORDER BY 2", sFilter)
         End Function
 
         ''' <summary>The nurse station parameters of the outlet (NURSE_PARAM); all off when it has none.</summary>

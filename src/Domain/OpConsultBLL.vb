@@ -2,8 +2,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class OpConsultBLL
 
+        ''' <summary>Drops the claim form file fileid (its file name) of the visit; True when there was one.</summary>
         Public Function DeleteInsClaimForm(ByVal ptno As String, ByVal visitNo As String, ByVal fileid As String) As Boolean
-            Throw New NotImplementedException()
+            Return DataHelper.Execute("DELETE FROM INS_CLAIM_FORM WHERE PT_NO = @p0 AND VISIT_NO = @p1 AND FILENAME = @p2", ptno, visitNo, fileid) > 0
         End Function
 
         ''' <summary>
@@ -102,8 +103,9 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "WHERE UPPER(ADMHIST_NAME) LIKE @p0 ORDER BY ADMHIST_NAME", "%" & (sWord & "").ToUpper() & "%")
         End Function
 
+        ''' <summary>The insurance claim form files of the visit, in the order they were uploaded.</summary>
         Public Function GetInsClaimFormList(ByVal patientNo As String, ByVal visitNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT FILENAME, PDD_DATE FROM INS_CLAIM_FORM WHERE PT_NO = @p0 AND VISIT_NO = @p1 ORDER BY PDD_DATE, FILENAME", patientNo, visitNo)
         End Function
 
         ''' <summary>The doctor's consultation of the patient's visit (OpnKey, OtherDiagnosis); OpnKey stays empty when there is none.</summary>

@@ -40,8 +40,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The surgeries of a department (all when dp_Code is empty) that strFilter (given SQL on SURGERY, starting with "and") keeps.</summary>
         Public Function GetSurProceduresByDpCode(ByVal dp_Code As String, ByVal strFilter As String, ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT SR_CODE, SRC_DESC FROM SURGERY WHERE (NVL(@p0, '') = '' OR DP_CODE = @p0) " & strFilter & " ORDER BY SRC_DESC", dp_Code)
         End Function
 
         Public Function GetWoundClosureMaster(ByVal strWhere As String) As DataTable

@@ -8,12 +8,14 @@ Namespace Cylaza.Mediware.CAS.Domain
                 SqlText.Str(value2), SqlText.LikeWord(sWord))
         End Function
 
+        ''' <summary>The patient types whose name contains the filter.</summary>
         Public Function LoadPatientype(ByVal sFilter As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT PT_CODE, PTC_DESC FROM PATIENT_TYPE WHERE UPPER(PTC_DESC) LIKE '%' || UPPER(NVL(@p0, '')) || '%' ORDER BY PTC_DESC", sFilter)
         End Function
 
+        ''' <summary>The room categories whose name contains the filter.</summary>
         Public Function LoadRoomCat(ByVal sFilter As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT RC_CODE, RCC_DESC FROM ROOM_CATEGORY WHERE UPPER(RCC_DESC) LIKE '%' || UPPER(NVL(@p0, '')) || '%' ORDER BY RCC_DESC", sFilter)
         End Function
 
     End Class

@@ -2,8 +2,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class PatientBLL
 
+        ''' <summary>The assessment/plan entries of an admission, of one type when ednType is given, oldest first.</summary>
         Public Function GetAssesmentPlan(ByVal ipNo As String, ByVal ednType As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT EDN_SLNO, ICC_DATA, EDC_DESC, ICD_ENTDATE FROM IP_ASSESSMENT_PLAN WHERE IP_NO = @p0 AND (NVL(@p1, '') = '' OR EDN_TYPE = @p1) ORDER BY ICD_ENTDATE, EDN_SLNO", ipNo, ednType)
         End Function
 
         ''' <summary>The remarks that doctors wrote on the patient (DOC_PATIENT_REMARKS), newest first; docode, when given, keeps that doctor's.</summary>
@@ -12,13 +13,21 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "WHERE R.PT_NO = @p0 AND (@p1 = '' OR R.DO_CODE = @p1) ORDER BY R.DRD_DATE DESC", ptNo, If(docode, ""))
         End Function
 
-        ''' <summary>The patient ptNo (PATIENT).</summary>
+        ''' <summary>The patient ptNo (PATIENT), the photo also as PatientPhoto.</summary>
         Public Function GetPatientById(ByVal ptNo As String, Optional ByVal value2 As String = "", Optional ByVal visitNo As String = "", Optional ByVal value4 As String = "", Optional ByVal value5 As String = "") As DataTable
-            Return DataHelper.GetTable("SELECT P.* FROM PATIENT P WHERE P.PT_NO = @p0", ptNo)
+            Return DataHelper.GetTable("SELECT P.*, P.PTC_PHOTO AS PatientPhoto FROM PATIENT P WHERE P.PT_NO = @p0", ptNo)
         End Function
 
+        ''' <summary>
+        ''' One page (20 cards, indexNo counting from 1) of the patients that the filter (given SQL on
+        ''' PATIENT A) finds, by name.
+        ''' </summary>
         Public Function GetPatientCardListDt(ByVal sFilter1 As String, ByVal indexNo As Integer) As DataTable
-            Throw New NotImplementedException()
+            Const PageSize As Integer = 20
+            If indexNo < 1 Then indexNo = 1
+            Return DataHelper.GetTable("SELECT A.PT_NO AS PtNo, A.PTC_PTNAME AS PtFullName, A.PTC_PHOTO AS PtPhoto, TO_CHAR(A.PTD_DOB, 'DD/MM/YYYY') AS ptdob, A.PTC_SEX AS PtGender, A.PTN_YEARAGE AS PtAge, " &
+                "A.PTC_MOBILE AS PtMobile, A.PTC_EMAIL AS PtEmail, A.PTC_ADD1 AS PtAddress1, A.PTC_ADD2 AS PtAddress2, A.PTC_ADD3 AS PtAddress3, A.PTC_ADD4 AS PtAddress4 " &
+                "FROM PATIENT A WHERE (" & sFilter1 & ") ORDER BY A.PTC_PTNAME, A.PT_NO LIMIT " & PageSize & " OFFSET " & ((indexNo - 1) * PageSize))
         End Function
 
         Public Function GetPatientExternalAdmit(ByVal visitNo As String, ByVal docCode As String) As DataTable

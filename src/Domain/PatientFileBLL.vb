@@ -6,16 +6,19 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Sub
 
+        ''' <summary>The HTTP base (SFC_HTTPPATH) under which the patient's scanned files are served.</summary>
         Public Function GetScannedFilePath(ByVal patientNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT SFC_HTTPPATH FROM SCANNED_FILE_PATH WHERE PT_NO = @p0", patientNo)
         End Function
 
+        ''' <summary>The patient's files of one category (PHY_FILE), oldest first.</summary>
         Public Function Loadfile(ByVal pT_NO As String, ByVal hidphyslno As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT PFILEID, FILENAME, FTPFILENAME, FILESIZE, FILETYPE, DOCDATE, DESCRIPTION, EDITDATE FROM PATIENT_FILE WHERE PT_NO = @p0 AND PHY_SLNO = @p1 ORDER BY PFILEID", pT_NO, hidphyslno)
         End Function
 
+        ''' <summary>The patient's nursing-station case sheets: the files of folder NS_IPCaseSheet.</summary>
         Public Function LoadNSCaseSheet(ByVal pT_NO As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT PFILEID, FILENAME, FTPFILENAME, FILESIZE, FILETYPE, DOCDATE, DESCRIPTION, EDITDATE FROM PATIENT_FILE WHERE PT_NO = @p0 AND PFC_FOLDER = 'NS_IPCaseSheet' ORDER BY PFILEID", pT_NO)
         End Function
 
     End Class

@@ -6,8 +6,11 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The folder of a file category: its folder name when value2 is "Y", else its description; "" when there is none.</summary>
         Public Function GetPhyFolderName(ByVal hidphyslno As Object, ByVal value2 As String) As String
-            Throw New NotImplementedException()
+            Dim value As Object = DataHelper.GetScalar("SELECT CASE WHEN @p1 = 'Y' THEN PHC_FOLDERNAME ELSE PHC_DESC END FROM PHY_FILE WHERE PHY_SLNO = @p0", Convert.ToString(hidphyslno), value2)
+            If value Is Nothing OrElse IsDBNull(value) Then Return ""
+            Return value.ToString()
         End Function
 
     End Class

@@ -2,8 +2,14 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class PhysiotherapyScheduleBLL
 
+        ''' <summary>
+        ''' The active physiotherapy procedures (PROCEDURES with PDC_PHYSIO Y) whose name contains the word:
+        ''' those of the department of the doctor and those of no department.
+        ''' </summary>
         Public Function Loadproceduresip(ByVal doCode As String, ByVal word As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT P.PD_CODE, P.PDC_DESC FROM PROCEDURES P WHERE NVL(P.PDC_PHYSIO, 'N') = 'Y' AND NVL(P.PDC_STATUS, 'Y') = 'Y' " &
+                "AND (P.DP_CODE IS NULL OR P.DP_CODE IN (SELECT S.DP_CODE FROM DOCTOR D JOIN SPECIALITY S ON S.SP_CODE = D.SP_CODE WHERE D.DO_CODE = @p0)) " &
+                "AND UPPER(P.PDC_DESC) LIKE '%' || UPPER(NVL(@p1, '')) || '%' ORDER BY P.PDC_DESC", doCode, word)
         End Function
 
         Public Function Loadsessionlist(ByVal sWord As String) As DataTable

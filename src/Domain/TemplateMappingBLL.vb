@@ -17,8 +17,16 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable(sql & " ORDER BY TTC_DESC", values.ToArray())
         End Function
 
+        ''' <summary>
+        ''' The templates of a type for the doctor (their own and those of no doctor): single templates
+        ''' (TTYPE T, GROUPID their number) and template groups (TTYPE G, GROUPID the group, FULLDESC the
+        ''' texts of its templates, one a line).
+        ''' </summary>
         Public Function LoadTemplate(ByVal value1 As String, ByVal docode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT 'T' AS TTYPE, T.TMN_SLNO AS GROUPID, T.TMC_DESC AS DESCRIPTION, NVL(T.TMC_TEMPDESC, T.TMC_DESC) AS FULLDESC FROM TEMPLATE_MASTER T " &
+                "WHERE T.TMC_TYPE = @p0 AND T.TG_SLNO IS NULL AND (T.DO_CODE IS NULL OR T.DO_CODE = @p1) " &
+                "UNION ALL SELECT 'G', G.TG_SLNO, G.TGC_DESC, (SELECT GROUP_CONCAT(NVL(M.TMC_TEMPDESC, M.TMC_DESC) ORDER BY M.TMN_SLNO SEPARATOR '\n') FROM TEMPLATE_MASTER M WHERE M.TG_SLNO = G.TG_SLNO) " &
+                "FROM TEMPLATE_GROUP G WHERE G.TMC_TYPE = @p0 AND (G.DO_CODE IS NULL OR G.DO_CODE = @p1) ORDER BY 1 DESC, 3", value1, docode)
         End Function
 
     End Class

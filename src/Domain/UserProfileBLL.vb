@@ -20,8 +20,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return rights
         End Function
 
+        ''' <summary>Stamps now as the last ping of the user's sign-in to the module; True when the user is signed in there.</summary>
         Public Function UpdateLastPingTime(ByVal moduleCode As String, ByVal userCode As String) As Object
-            Throw New NotImplementedException()
+            Return DataHelper.Execute("UPDATE USER_LOGIN SET ULD_LASTPING = SYSDATE WHERE US_CODE = @p0 AND ULC_MODULE = @p1", userCode, moduleCode) > 0
         End Function
 
     End Class
