@@ -103,7 +103,7 @@ Public Class ClinicalFileTemplateTests
     <Fact>
     Public Sub PendingTasksCountWhatWaitsForTheDoctor()
         app.Sql("INSERT INTO MEDICINE_APPROVAL (DO_CODE, MAC_STATUS) VALUES ('I-D5', 'P'), ('I-D5', 'P'), ('I-D5', 'A')")
-        app.Sql("INSERT INTO LAB_RESULT (BMC_SLNO, PT_NO, DO_CODE, BMC_DOCVIEWED) VALUES ('I-B1', 'I-P2', 'I-D5', 'N'), ('I-B1', 'I-P2', 'I-D5', 'N'), ('I-B2', 'I-P2', 'I-D5', 'N'), ('I-B3', 'I-P2', 'I-D5', 'Y')")
+        app.Sql("INSERT INTO LAB_RESULT (BMC_SLNO, BMC_CNT, PT_NO, DO_CODE, BMD_DATE, PD_CODE, BMC_DOCVIEWED) VALUES ('I-B1', 1, 'I-P2', 'I-D5', '2026-01-01', 'I-L1', 'N'), ('I-B1', 2, 'I-P2', 'I-D5', '2026-01-01', 'I-L2', 'N'), ('I-B2', 1, 'I-P2', 'I-D5', '2026-01-01', 'I-L1', 'N'), ('I-B3', 1, 'I-P2', 'I-D5', '2026-01-01', 'I-L1', 'Y')")
         app.Sql("INSERT INTO VERBAL_ORDER (DO_CODE, VOC_APPROVED) VALUES ('I-D5', 'N'), ('I-D5', 'Y')")
         app.Sql("INSERT INTO DRUG_SCHEDULE (DO_CODE, DSD_DATE, DSC_MARKED) VALUES ('I-D5', '2026-01-01', 'N'), ('I-D6', '2026-01-01', 'N'), ('I-D5', '2099-01-01', 'N')")
         Using c = Client()

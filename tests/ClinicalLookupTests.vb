@@ -26,7 +26,7 @@ Public Class ClinicalLookupTests
             app.Sql("INSERT INTO AGENT (AG_CODE, AGC_NAME) VALUES ('I-A1', 'Itravel Agent Max')")
             app.Sql("INSERT INTO REF_DOCTOR (RD_CODE, RDC_NAME, RDC_STATUS) VALUES ('I-R1', 'DR IOUTSIDE REF', 'Y'), ('I-R2', 'DR IOUTSIDE OLD', 'N')")
             app.Sql("INSERT INTO SURGERY (SR_CODE, SRC_DESC, DP_CODE) VALUES ('I-SR1', 'IBYPASS GRAFT', 'I-DP1'), ('I-SR2', 'IBYPASS OTHER', 'I-DP2')")
-            app.Sql("INSERT INTO ITEM_MASTER (IT_CODE, ITC_DESC, MC_CODE, MF_CODE, CM_CODE) VALUES ('I-K1', 'IDRESSING KIT', NULL, NULL, NULL), ('I-K2', 'ISUTURE KIT', NULL, NULL, NULL), ('I-IT1', 'IPARA 500 TAB', 'I-MC1', 'I-MF1', 'I-CM1')")
+            app.Sql("INSERT INTO ITEM_MASTER (IT_CODE, ITC_DESC, MC_CODE, MF_CODE, CM_CODE, ITC_CSSDKIT, ITC_STERILE) VALUES ('I-K1', 'IDRESSING KIT', NULL, NULL, NULL, 'Y', 'N'), ('I-K2', 'ISUTURE KIT', NULL, NULL, NULL, 'Y', 'Y'), ('I-IT1', 'IPARA 500 TAB', 'I-MC1', 'I-MF1', 'I-CM1', 'N', 'N')")
             app.Sql("INSERT INTO MED_PRODUCTION (IT_CODE, OU_CODE, PMC_BATCHNO, PMD_EXPDATE, PMN_QTY, PMC_STERILE) VALUES ('I-K1', 'I-O1', 'IB-100', '2031-05-06', 4, 'N'), ('I-K1', 'I-O1', 'IB-200', '2031-06-06', 0, 'N'), ('I-K2', 'I-O1', 'IB-300', '2031-06-06', 2, 'Y')")
             app.Sql("INSERT INTO REASON (RS_CODE, RSC_DESC, RSC_TYPE) VALUES ('I-RS1', 'Ichart lost in transit', 'M'), ('I-RS2', 'Ichart lost other', 'A')")
             app.Sql("INSERT INTO HOUSE_SURGEON (HS_CODE, HSC_DESC) VALUES ('I-HS1', 'DR IHOUSE JUNIOR')")
@@ -35,8 +35,8 @@ Public Class ClinicalLookupTests
             app.Sql("INSERT INTO FOOD_CATEGORY (FC_CODE, FCC_DESC) VALUES ('I-FC1', 'Isoft Food')")
             app.Sql("INSERT INTO MED_CATEGORY (MEDCATCODE, MEDCATDESC, MCC_ALIAS) VALUES ('I-MC1', 'ITABLETS', 'ITAB')")
             app.Sql("INSERT INTO MANUFACTURER (MF_CODE, MFC_DESC) VALUES ('I-MF1', 'Iacme Pharma')")
-            app.Sql("INSERT INTO COMPOSITION (CM_CODE, CMC_DESC) VALUES ('I-CM1', 'Iparacetamol 500mg')")
-            app.Sql("INSERT INTO GENERIC (GE_CODE, GEC_DESC, CM_CODE) VALUES ('I-GE1', 'Iparacetamol', 'I-CM1')")
+            app.Sql("INSERT INTO GENERIC (CM_CODE, CMC_DESC) VALUES ('I-CM1', 'Iparacetamol 500mg')")
+            app.Sql("INSERT INTO GENERIC_ENTRY (GE_CODE, GEC_DESC, CM_CODE) VALUES ('I-GE1', 'Iparacetamol', 'I-CM1')")
             app.Sql("INSERT INTO SUPPLIER (SU_CODE, SUC_NAME) VALUES ('I-SU1', 'Imedi Supplies')")
             app.Sql("INSERT INTO ITEM_SUPPLIER (IT_CODE, SU_CODE) VALUES ('I-IT1', 'I-SU1')")
             app.Sql("INSERT INTO ITEM_BATCH_STOCK (OU_CODE, IT_CODE, ITC_BATCHNO, ITN_QTY) VALUES ('I-ST1', 'I-IT1', 'X1', 10)")
@@ -44,11 +44,12 @@ Public Class ClinicalLookupTests
             app.Sql("INSERT INTO RADIOLOGY_TYPE (PRC_CODE, PRC_DESC) VALUES ('I-RT1', 'IXRAY')")
             app.Sql("INSERT INTO RADIOLOGY_EXAM (PE_CODE, PEC_DESC, PEC_ALIAS, PEC_STATUS, PEC_ALLOWDUPLICATE, PRC_CODE) VALUES ('I-PE1', 'Ichest X-ray', 'ICXR', 'A', 'N', 'I-RT1')")
             app.Sql("INSERT INTO ORGAN (PO_CODE, POC_DESC, POC_ACTIVE) VALUES ('I-PO1', 'Ilungs', 'Y'), ('I-PO2', 'Ilungs old', 'N')")
-            app.Sql("INSERT INTO PROCEDURES (PD_CODE, PDC_DESC, PDC_ALIAS, PDC_MODULE, DC_CODE, PE_CODE, PO_CODE, DP_CODE, PDC_ACTIVE) VALUES " &
+            app.Sql("INSERT INTO PROCEDURES (PD_CODE, PDC_DESC, PDC_ALIAS, PDC_MODULE, PDC_DENTALCAT, PE_CODE, PO_CODE, DP_CODE, PDC_STATUS) VALUES " &
                     "('I-PD1', 'ICHEST PA VIEW', NULL, 'RAD', NULL, 'I-PE1', 'I-PO1', NULL, 'Y'), ('I-T1', 'IUPPER LEFT MOLAR', 'IULM', 'DEN', 'I-DC1', NULL, NULL, NULL, 'Y'), " &
-                    "('I-T2', 'IUPPER OLD MOLAR', 'IUOM', 'DEN', 'I-DC1', NULL, NULL, NULL, 'N'), ('I-PH1', 'ISHORT WAVE THERAPY', NULL, 'PHY', NULL, NULL, NULL, 'I-DP1', 'Y'), " &
-                    "('I-PH2', 'IULTRA SOUND THERAPY', NULL, 'PHY', NULL, NULL, NULL, 'I-DP2', 'Y'), ('I-TG', 'ILIPID PROFILE', NULL, NULL, NULL, NULL, NULL, NULL, 'Y'), " &
+                    "('I-T2', 'IUPPER OLD MOLAR', 'IUOM', 'DEN', 'I-DC1', NULL, NULL, NULL, 'N'), ('I-PH1', 'ISHORT WAVE THERAPY', NULL, NULL, NULL, NULL, NULL, 'I-DP1', 'Y'), " &
+                    "('I-PH2', 'IULTRA SOUND THERAPY', NULL, NULL, NULL, NULL, NULL, 'I-DP2', 'Y'), ('I-TG', 'ILIPID PROFILE', NULL, NULL, NULL, NULL, NULL, NULL, 'Y'), " &
                     "('I-TG1', 'IHDL', NULL, NULL, NULL, NULL, NULL, NULL, 'Y'), ('I-TG2', 'ILDL', NULL, NULL, NULL, NULL, NULL, NULL, 'Y')")
+            app.Sql("UPDATE PROCEDURES SET PDC_PHYSIO = 'Y' WHERE PD_CODE IN ('I-PH1', 'I-PH2')")
             app.Sql("INSERT INTO TEST_GROUP_DETAIL (TG_PDCODE, PD_CODE) VALUES ('I-TG', 'I-TG2'), ('I-TG', 'I-TG1')")
             app.Sql("INSERT INTO DISCHARGE_TEMPLATE (DTN_NO, DTC_NAME, DTC_STATUS, DP_CODE) VALUES (9901, 'Icardiac Discharge', 'Y', 'I-DP1'), (9902, 'Icardiac Old', 'N', 'I-DP1')")
             app.Sql("INSERT INTO MED_GROUP (MEDGRPCODE, MEDGRPESC) VALUES ('I-MG1', 'IANTIBIOTICS')")
