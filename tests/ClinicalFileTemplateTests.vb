@@ -15,8 +15,8 @@ Public Class ClinicalFileTemplateTests
         app = fixture
         SyncLock GetType(ClinicalFileTemplateTests)
             If seeded Then Return
-            app.Sql("INSERT INTO PATIENT (PT_NO, PTC_PTNAME, PTC_SEX, PTD_DOB, PTN_YEARAGE, PTN_MONTHAGE, PTC_MOBILE, PTC_EMAIL, PTC_ADD1, PTC_ADD2, PTTYPE) " &
-                    "VALUES ('I-P2', 'ZORRO IALPHA', 'M', '1980-05-04', 46, 2, '5550001', 'zorro@example.org', 'Street 1', 'Town', 'VI')")
+            app.Sql("INSERT INTO PATIENT (PT_NO, PTC_PTNAME, PTC_SEX, PTD_DOB, PTN_YEARAGE, PTN_MONTHAGE, PTN_DAYAGE, PTC_MOBILE, PTC_EMAIL, PTC_ADD1, PTC_ADD2, PTTYPE) " &
+                    "VALUES ('I-P2', 'ZORRO IALPHA', 'M', '1980-05-04', 46, 2, 0, '5550001', 'zorro@example.org', 'Street 1', 'Town', 'VI')")
             app.Sql("INSERT INTO SPECIALITY (SP_CODE, SPC_DESC, DP_CODE) VALUES ('I-SP5', 'IPHYSIO', 'I-DP5')")
             app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, SP_CODE) VALUES ('I-D5', 'DR IPENDING', 'P'), ('I-D6', 'DR ISETHO', 'I-SP5')")
             seeded = True
