@@ -132,8 +132,26 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return String.Join(",", (If(sCodes, "")).Split(","c).Select(Function(c) c.Trim()))
         End Function
 
+        ''' <summary>
+        ''' The doctor's appointments from frDt to toDt at the hospital with their patient (age, gender,
+        ''' nationality, phones, infections), session and the state of the visit made against them.
+        ''' </summary>
         Public Function GetAppointmentDetails(ByVal hoCode As Object, ByVal doCode As String, ByVal frDt As Date, ByVal toDt As Date) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT A.APBK_SLNO, A.APBK_DOCTORCODE, A.APBK_APPDATE, A.APBK_APPFROM AS ApBk_AppFrom, A.APBK_APPFROM AS AppointmentTime," &
+                " A.APBK_APPTOKEN AS ApBk_AppToken, NVL(A.APN_SERIALNO, A.APBK_APPTOKEN) AS SERIALNO, A.APBK_PTNO AS ApBk_PtNo, A.APBK_PTNAME AS ApBk_PtName," &
+                " A.APBK_PTMOBILE AS ApBk_PtMobile, A.APBK_APPREMARKS AS ApBk_AppRemarks, A.APBK_APPCANCEL AS ApBk_AppCancel, A.APBK_APPCONFIRM," &
+                " A.APBK_APPARRIVALMARK, A.ADC_TELECONSULT, C.CSC_DESC AS Session, NVL(V.VSC_STATUS, 'P') AS VSC_STATUS," &
+                " NVL(V.VSC_RESULTREADY, 'N') AS VSC_RESULTREADY, NVL(V.VSC_RECONSULT, 'N') AS VSC_RECONSULT," &
+                " TIMESTAMPDIFF(YEAR, P.PTD_DOB, SYSDATE) AS YEARAGE, MOD(TIMESTAMPDIFF(MONTH, P.PTD_DOB, SYSDATE), 12) AS MONTHAGE," &
+                " DATEDIFF(SYSDATE, DATE_ADD(P.PTD_DOB, INTERVAL TIMESTAMPDIFF(MONTH, P.PTD_DOB, SYSDATE) MONTH)) AS DAYAGE, P.PTC_SEX AS SEX," &
+                " N.NCC_NATION AS Nationality, P.PTC_LOPHONE AS ptc_lophone, P.PTTYPE AS pttype," &
+                " (SELECT MIN(ID.DSC_TYPE) FROM PATIENT_INFECTION PI JOIN INFECTIOUS_DISEASE ID ON ID.DS_CODE = PI.DS_CODE" &
+                " WHERE PI.PT_NO = P.PT_NO AND PI.PTD_RELEASEDATE IS NULL) AS InfectStatus" &
+                " FROM APPOINTMENT A LEFT JOIN PATIENT P ON P.PT_NO = A.APBK_PTNO LEFT JOIN NATIONALITY N ON N.NC_CODE = P.NC_CODE" &
+                " LEFT JOIN CLINIC_SESSION C ON C.CS_CODE = A.APBK_SESSIONCODE" &
+                " LEFT JOIN VISIT V ON V.APBK_SLNO = A.APBK_SLNO AND V.VS_MHCODE = A.APBK_LOCALHOSPITALCODE" &
+                " WHERE A.APBK_LOCALHOSPITALCODE = @p0 AND A.APBK_DOCTORCODE = @p1 AND A.APBK_APPDATE >= @p2 AND A.APBK_APPDATE < @p3" &
+                " ORDER BY A.APBK_APPFROM, A.APBK_APPTOKEN", CStr(hoCode), doCode, frDt.Date, toDt.Date.AddDays(1))
         End Function
 
         ''' <summary>The appointments and direct visits of the doctors from fromDate to toDate at the hospital.</summary>

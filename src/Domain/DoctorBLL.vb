@@ -2,8 +2,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class DoctorBLL
 
+        ''' <summary>Whether the doctor works in casualty (DOC_CASUALTY Y).</summary>
         Public Function CheckCasualtyDoctor(ByVal doCode As String) As Boolean
-            Throw New NotImplementedException()
+            Return CInt(DataHelper.GetScalar("SELECT COUNT(*) FROM DOCTOR WHERE DO_CODE = @p0 AND DOC_CASUALTY = 'Y'", doCode)) > 0
         End Function
 
         ''' <summary>
@@ -184,8 +185,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return "SELECT L.OPN_KEY FROM LASER_HAIR_REMOVAL L WHERE L.PT_NO = @p0 AND " & LaserKeyCondition(opnKey) & " ORDER BY L.LHRT_DATE DESC, L.LHR_SLNO DESC LIMIT 1"
         End Function
 
+        ''' <summary>The doctor the user works for by default (DO_CODE of the user's row).</summary>
         Public Function GetUserDefaultDoctor(ByVal userCode As Object) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT DO_CODE FROM USERS WHERE US_CODE = @p0", CStr(userCode))
         End Function
 
         ''' <summary>The active doctors the user works for (USER_DOCTOR), in the hospital when one is given, whose name holds the word.</summary>

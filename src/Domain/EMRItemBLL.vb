@@ -31,8 +31,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.Execute("DELETE FROM TEMPLATE_MASTER WHERE TMN_SLNO = @p0", sTemplateSlno) > 0
         End Function
 
-        Public Function GetDictionaryWords(ByVal value1 As Object, ByVal value2 As Integer) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>The words of the medical dictionary that begin with the word, at most nMax of them.</summary>
+        Public Function GetDictionaryWords(ByVal sWord As Object, ByVal nMax As Integer) As DataTable
+            Return DataHelper.GetTable("SELECT MDC_WORD FROM MEDICAL_DICTIONARY WHERE MDC_WORD LIKE @p0 ORDER BY MDC_WORD LIMIT " & nMax, CStr(sWord) & "%")
         End Function
 
         Public Function GetEmrItems(ByVal emrType As Object, ByVal doCode As String, ByVal sFilter As String, ByVal value4 As String) As DataTable
@@ -59,8 +60,10 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "ORDER BY TMC_KEYWORD, TMC_DESC", sections, doCode, sWord)
         End Function
 
-        Public Function GetTemplatesByType(ByVal templateType As String, ByVal sWord As String) As Object
-            Throw New NotImplementedException()
+        ''' <summary>The text templates of the type whose keyword begins with the word, by keyword.</summary>
+        Public Function GetTemplatesByType(ByVal templateType As String, ByVal sWord As String) As DataTable
+            Return DataHelper.GetTable("SELECT TMC_KEYWORD, TMC_DESC FROM TEMPLATE_MASTER WHERE TMC_TYPE = @p0 AND TMC_KEYWORD LIKE @p1 ORDER BY TMC_KEYWORD",
+                                       templateType, If(sWord, "") & "%")
         End Function
 
         Public Function SaveItemOrder(ByVal doCode As String, ByVal eMRItems As EMRItemDto) As String

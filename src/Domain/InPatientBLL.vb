@@ -33,9 +33,44 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Function GetEMRInPatientList(ByVal doCode As String, ByVal dtToDate As Date, ByVal value3 As String, ByVal refSearch As String, ByVal dichargeHours As Object, ByVal value6 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>
+        ''' The doctor's in-patients admitted by dtToDate that are still in or were discharged within the
+        ''' last dichargeHours hours, in the nursing station nsCode when one is given; refSearch "REF"
+        ''' adds those referred to the doctor (CV_SLNO) and those the doctor transferred to another (TR_SLNO).
+        ''' </summary>
+        Public Function GetEMRInPatientList(ByVal doCode As String, ByVal dtToDate As Date, ByVal nsCode As String, ByVal refSearch As String, ByVal dichargeHours As Object, ByVal value6 As String) As DataTable
+            Return DataHelper.GetTable(InPatientSelect &
+                " LEFT JOIN IP_REFERENCE CV ON CV.IP_NO = I.IP_NO AND CV.REF_DOCODE = @p0" &
+                " LEFT JOIN IP_TRANSFER TR ON TR.IP_NO = I.IP_NO AND TR.FROM_DOCODE = @p0" &
+                " WHERE (NVL(I.IPC_STATUS, 'N') = 'N' OR I.IPD_DISC >= @p1) AND I.IPD_DATE <= @p2 AND (@p3 = '' OR B.NS_CODE = @p3)" &
+                " AND (I.DO_CODE = @p0 OR (@p4 = 'REF' AND (CV.CV_SLNO IS NOT NULL OR TR.TR_SLNO IS NOT NULL)))" &
+                " ORDER BY I.IPD_DATE",
+                doCode, Date.Now.AddHours(-Val(dichargeHours & "")), dtToDate, If(nsCode, ""), If(refSearch, ""))
         End Function
+
+        ''' <summary>
+        ''' The in-patient rows the lists read (IPADMISS I with patient, doctor, current bed B and its
+        ''' nursing station, scheme, diagnoses, theatre bookings and the doctor's (@p0) rounds today);
+        ''' the query adds its IP_REFERENCE CV and IP_TRANSFER TR joins and its conditions.
+        ''' </summary>
+        Friend Const InPatientSelect As String = "SELECT I.IP_NO, I.PT_NO, I.DO_CODE AS DoCode, D.DOC_NAME AS Doc_Name, I.IPD_DATE, I.IPD_DISC," &
+            " CASE WHEN NVL(I.IPC_STATUS, 'N') = 'N' THEN NULL ELSE I.IPC_STATUS END AS ipc_status, I.INS_SLNO, I.SCHEMECODE AS SC_CODE, SC.SCHEMENAME AS SchemeName," &
+            " NVL(I.IPC_DISCHARGEREQ, 'N') AS IPC_DICREQSTATUS, NVL(I.IPC_DISSUMSTATUS, 'N') AS Dissumstatus, B.BDC_NO, NVL(NS.NSC_DESC, '') AS Nurstation," &
+            " (SELECT GROUP_CONCAT(PD.PDC_DIAGNOSIS ORDER BY PD.PDN_STATUS SEPARATOR ', ') FROM PATIENT_DIAGNOSIS PD WHERE PD.IP_NO = I.IP_NO) AS DIAGNOSIS," &
+            " I.IPC_ADMITDIAGNOSIS AS OTHDIAGNOSIS, CV.CV_SLNO, CV.CVC_CLOSE AS cvc_close, TR.TR_SLNO," &
+            " CASE WHEN EXISTS (SELECT 1 FROM THEATRE_BOOKING T WHERE T.IP_NO = I.IP_NO AND NVL(T.TB_CANCEL, 'N') = 'N' AND T.TBD_DATE > SYSDATE) THEN 'PREOP'" &
+            " WHEN EXISTS (SELECT 1 FROM THEATRE_BOOKING T WHERE T.IP_NO = I.IP_NO AND NVL(T.TB_CANCEL, 'N') = 'N') THEN 'POSTOP' END AS OprStatus," &
+            " (SELECT COUNT(*) FROM IP_ROUNDS RD WHERE RD.IP_NO = I.IP_NO AND RD.DO_CODE = @p0 AND RD.IRD_DATE >= CURDATE()) AS RoundsCnt," &
+            " TIMESTAMPDIFF(YEAR, P.PTD_DOB, SYSDATE) AS PTN_YEARAGE, MOD(TIMESTAMPDIFF(MONTH, P.PTD_DOB, SYSDATE), 12) AS PTN_MONTHAGE," &
+            " DATEDIFF(SYSDATE, DATE_ADD(P.PTD_DOB, INTERVAL TIMESTAMPDIFF(MONTH, P.PTD_DOB, SYSDATE) MONTH)) AS PTN_DAYAGE, N.NCC_NATION AS PTC_NATIONALITY," &
+            " P.PTC_PTNAME AS PTNAME, P.PTC_PHOTO AS PATIENTPHOTO, NVL(S.SAC_ALIAS, '') AS sac_alias, NVL(P.PTC_SEX, '') AS PTC_SEX, P.PTTYPE AS pttype," &
+            " CASE WHEN EXISTS (SELECT 1 FROM PATIENT_FILE PF WHERE PF.PT_NO = P.PT_NO) THEN 'Y' ELSE 'N' END AS PTC_SCANNED," &
+            " NVL(I.IPC_INFECTSTATUS, (SELECT MIN(ID.DSC_TYPE) FROM PATIENT_INFECTION PI JOIN INFECTIOUS_DISEASE ID ON ID.DS_CODE = PI.DS_CODE" &
+            " WHERE PI.PT_NO = P.PT_NO AND PI.PTD_RELEASEDATE IS NULL)) AS InfectStatus" &
+            " FROM IPADMISS I JOIN PATIENT P ON P.PT_NO = I.PT_NO" & OutPatientBLL.PatientJoins &
+            " LEFT JOIN DOCTOR D ON D.DO_CODE = I.DO_CODE LEFT JOIN SCHEME SC ON SC.SCHEMECODE = I.SCHEMECODE" &
+            " LEFT JOIN RMALL R ON R.IP_NO = I.IP_NO AND R.RMD_RELESEDATE IS NULL AND NVL(R.RMC_OCCUPBY, 'P') = 'P'" &
+            " LEFT JOIN BED B ON B.BD_CODE = R.BD_CODE LEFT JOIN NURSING_STATION NS ON NS.NS_CODE = B.NS_CODE"
 
         ''' <summary>
         ''' The admissions on the beds of the outlet's nursing stations (of nSCode alone when it is given),
