@@ -59,7 +59,7 @@ Partial Class AjaxRequest
             End If
             If Not Request("ctrlId") = "" Then
                 For Each dr As DataRow In _DT.Rows
-                    _Output.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertSession('" & dr("PSC_DESC").ToString.Replace("'", "\'") & "','" & JsArg(Request("ctrlId")) & "','" & dr("PSN_SLNO") & "');"">" & GenFunction.HighlightWord(dr("DocName").ToString(), sWord, "") & "</a></li>")
+                    _Output.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertSession('" & dr("PSC_DESC").ToString.Replace("'", "\'") & "','" & JsArg(Request("ctrlId")) & "','" & dr("PSN_SLNO") & "');"">" & GenFunction.HighlightWord(dr("PSC_DESC").ToString(), sWord, "") & "</a></li>")
                 Next
             Else
                 For Each dr As DataRow In _DT.Rows

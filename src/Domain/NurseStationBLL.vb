@@ -17,8 +17,15 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return value.ToString()
         End Function
 
+        ''' <summary>
+        ''' The anaesthesia types (TblFrom "Y": ANAESTHESIA_TYPE, AN_CODE/ANC_DESC) or the anaesthesia
+        ''' list (ANAESTHESIA_SERVICE, AS_CODE/AS_DESC) that the given conditions (" AND ...") keep.
+        ''' </summary>
         Public Function GetAnaesthasia(ByVal strWhere As String, ByVal tblFrom As String) As DataTable
-            Throw New NotImplementedException()
+            If tblFrom = "Y" Then
+                Return DataHelper.GetTable("SELECT AN_CODE, ANC_DESC FROM ANAESTHESIA_TYPE WHERE 1 = 1 " & strWhere & " ORDER BY ANC_DESC")
+            End If
+            Return DataHelper.GetTable("SELECT AS_CODE, AS_DESC FROM ANAESTHESIA_SERVICE WHERE 1 = 1 " & strWhere & " ORDER BY AS_DESC")
         End Function
 
         ''' <summary>IPC_PASSISSUE of the in-patient parameters of the signed-in hospital: "Y" when check-out needs a gate pass.</summary>

@@ -12,8 +12,9 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "AND UPPER(P.PDC_DESC) LIKE '%' || UPPER(NVL(@p1, '')) || '%' ORDER BY P.PDC_DESC", doCode, word)
         End Function
 
+        ''' <summary>The physiotherapy sessions whose name holds the word, by name.</summary>
         Public Function Loadsessionlist(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT PSN_SLNO, PSC_DESC FROM PHYSIO_SESSION WHERE PSC_DESC LIKE @p0 ORDER BY PSC_DESC", "%" & sWord & "%")
         End Function
 
     End Class

@@ -14,8 +14,9 @@ Namespace Cylaza.Mediware.CAS.Domain
                 If(String.IsNullOrWhiteSpace(searchStr), "", " WHERE " & searchStr) & " ORDER BY DCC_DESC")
         End Function
 
+        ''' <summary>The equipment of the hospital whose name holds the word, by name.</summary>
         Public Function GetEquipmentlist(ByVal sWord As String, ByVal hoCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT EQ_CODE, EQ_NAME FROM EQUIPMENT WHERE EQ_NAME LIKE @p0 AND MH_CODE = @p1 ORDER BY EQ_NAME", "%" & sWord & "%", hoCode)
         End Function
 
         ''' <summary>Equipment procedures whose name or alias holds the word, insured when the scheme scode covers them.</summary>
