@@ -2,8 +2,16 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class DiagnosisBLL
 
-        Public Function CheckIfProcMappedToICD(ByVal lstICDCode As List(Of String), ByVal value2 As Object, ByVal value3 As Boolean) As Boolean
-            Throw New NotImplementedException()
+        ''' <summary>Whether the procedure is mapped (ICD_PROCEDURE) to one of the diagnoses.</summary>
+        Public Function CheckIfProcMappedToICD(ByVal lstICDCode As List(Of String), ByVal pdCode As Object, ByVal value3 As Boolean) As Boolean
+            If lstICDCode Is Nothing OrElse lstICDCode.Count = 0 Then Return False
+            Dim values As New List(Of Object) From {pdCode}
+            Dim names As New List(Of String)
+            For Each sCode As String In lstICDCode
+                values.Add(sCode)
+                names.Add("@p" & (values.Count - 1))
+            Next
+            Return CInt(DataHelper.GetScalar("SELECT COUNT(*) FROM ICD_PROCEDURE WHERE PD_CODE = @p0 AND IC_CODE IN (" & String.Join(",", names) & ")", values.ToArray())) > 0
         End Function
 
         Public Function GetItems(ByVal doCode As String, ByVal bFavourite As Boolean, ByVal sFilter As String, ByVal sFilter2 As String, ByVal value5 As Integer, ByVal ptNo As String, ByVal visitNo As String, ByVal oPIP As String, ByVal value9 As String, ByVal entryMode As String) As DataTable

@@ -15,8 +15,15 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT FC_CODE, FCC_DESC FROM FOOD_CATEGORY WHERE UPPER(FCC_DESC) LIKE '%' || UPPER(NVL(@p0, '')) || '%' ORDER BY FCC_DESC", sWord)
         End Function
 
+        ''' <summary>The doctor's latest consultation of the admission (IP_CONSULT): its key and date.</summary>
         Public Function GetIPConsultation(ByVal ipNo As String, ByVal pt_no As String, ByVal doCode As String) As IPConsultDto
-            Throw New NotImplementedException()
+            Dim dto As New IPConsultDto
+            Dim dt As DataTable = DataHelper.GetTable("SELECT OPN_KEY, VSD_DATE FROM IP_CONSULT WHERE IP_NO = @p0 AND PT_NO = @p1 AND DO_CODE = @p2 ORDER BY VSD_DATE DESC LIMIT 1", ipNo, pt_no, doCode)
+            If dt.Rows.Count > 0 Then
+                dto.OpnKey = dt.Rows(0)("OPN_KEY")
+                If Not IsDBNull(dt.Rows(0)("VSD_DATE")) Then dto.VisitDate = CDate(dt.Rows(0)("VSD_DATE"))
+            End If
+            Return dto
         End Function
 
     End Class

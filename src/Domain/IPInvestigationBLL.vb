@@ -2,8 +2,19 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class IPInvestigationBLL
 
+        ''' <summary>
+        ''' The procedures of the order template with its name (COC_DESC): the rate of the
+        ''' template's hospital (pdn_rate) and, where the scheme covers the procedure, the scheme's
+        ''' rate (SchemeRate, also oprate, the rate to show).
+        ''' </summary>
         Public Function GettemplateProcedures(ByVal templateCode As String, ByVal doCode As String, ByVal schemeCode As String, ByVal rcCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT O.COC_DESC, P.PD_CODE, P.PDC_DESC AS Description, R.PDN_RATE AS pdn_rate," &
+                " CASE WHEN SP.PD_CODE IS NULL THEN NULL ELSE NVL(SP.SPN_RATE, R.PDN_RATE) END AS SchemeRate," &
+                " CASE WHEN SP.PD_CODE IS NULL THEN NULL ELSE NVL(SP.SPN_RATE, R.PDN_RATE) END AS oprate" &
+                " FROM ORDER_TEMPLATE O JOIN ORDER_TEMPLATE_ITEM T ON T.CO_CODE = O.CO_CODE JOIN PROCEDURES P ON P.PD_CODE = T.PD_CODE" &
+                " LEFT JOIN PROCEDURE_RATE R ON R.PD_CODE = P.PD_CODE AND R.MH_CODE = O.MH_CODE" &
+                " LEFT JOIN SCHEME_PROCEDURE SP ON SP.PD_CODE = P.PD_CODE AND SP.SCHEMECODE = @p1" &
+                " WHERE O.CO_CODE = @p0 ORDER BY P.PDC_DESC", templateCode, schemeCode)
         End Function
 
         ''' <summary>The procedures of the test group pdcode.</summary>

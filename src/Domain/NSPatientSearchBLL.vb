@@ -7,8 +7,10 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT SA_CODE AS salcode, SAC_ALIAS AS Salname FROM SALUTATION WHERE SAC_ALIAS LIKE @p0 ORDER BY SAN_ORDER, SAC_ALIAS", "%" & sWord & "%")
         End Function
 
+        ''' <summary>The patient's last visit: its doctor (LASTVISITDOCTOR) and date (dd/mm/yyyy).</summary>
         Public Function GetVisitDoctorName(ByVal pt_no As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT A.DOC_NAME AS LASTVISITDOCTOR, TO_CHAR(V.VSD_DATE, 'DD/MM/YYYY') AS VSD_DATE FROM VISIT V LEFT JOIN DOCTOR A ON A.DO_CODE = V.DO_CODE" &
+                " WHERE V.PT_NO = @p0 ORDER BY V.VSD_DATE DESC, V.VS_SLNO DESC LIMIT 1", pt_no)
         End Function
 
     End Class

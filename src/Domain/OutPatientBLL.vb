@@ -29,8 +29,13 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' <summary>The joins that PatientColumns needs after PATIENT P.</summary>
         Friend Const PatientJoins As String = " LEFT JOIN SALUTATION S ON S.SA_CODE = P.SA_CODE LEFT JOIN NATIONALITY N ON N.NC_CODE = P.NC_CODE "
 
-        Public Function GetEmpanelledPatientProgressNotes(ByVal pTNo As String, ByVal eacSlno As String, ByVal docCode As String, ByVal value4 As Integer) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>
+        ''' The progress notes of the patient's empanelled admission by the doctor, oldest first;
+        ''' nMax, when above 0, keeps the first nMax of them.
+        ''' </summary>
+        Public Function GetEmpanelledPatientProgressNotes(ByVal pTNo As String, ByVal eacSlno As String, ByVal docCode As String, ByVal nMax As Integer) As DataTable
+            Return DataHelper.GetTable("SELECT ED_SLNO, EDD_DATE, EDC_NOTES FROM EMPANELLED_PROGRESS_NOTES WHERE PT_NO = @p0 AND EAC_SLNO = @p1" &
+                If(String.IsNullOrEmpty(docCode), "", " AND DO_CODE = @p2") & " ORDER BY EDD_DATE, ED_SLNO" & If(nMax > 0, " LIMIT " & nMax, ""), pTNo, eacSlno, docCode)
         End Function
 
         ''' <summary>The doctor's visits from fromDt to toDt that ask for an external admission (VSC_EXTADMN R) not yet made.</summary>

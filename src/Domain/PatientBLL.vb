@@ -30,12 +30,21 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "FROM PATIENT A WHERE (" & sFilter1 & ") ORDER BY A.PTC_PTNAME, A.PT_NO LIMIT " & PageSize & " OFFSET " & ((indexNo - 1) * PageSize))
         End Function
 
+        ''' <summary>
+        ''' The external admission request of the visit by the doctor (VSC_EXTADMN R referred, A
+        ''' admitted, D discharged; none when never asked or cancelled), with the referral doctor,
+        ''' his department and hospital.
+        ''' </summary>
         Public Function GetPatientExternalAdmit(ByVal visitNo As String, ByVal docCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT R.RDC_NAME AS DOC_NAME, R.RDC_DEPARTMENT AS DPC_DESC, H.RHC_DESC, V.VSD_EXTADMREQDATE, V.VSC_EXTREFDOCODE, V.VSC_EXTADMN" &
+                " FROM VISIT V LEFT JOIN REF_DOCTOR R ON R.RD_CODE = V.VSC_EXTREFDOCODE LEFT JOIN REF_HOSPITAL H ON H.RH_CODE = R.RH_CODE" &
+                " WHERE V.VS_SLNO = @p0 AND V.DO_CODE = @p1 AND V.VSC_EXTADMN IS NOT NULL AND V.VSC_EXTADMN <> 'C'", visitNo, docCode)
         End Function
 
-        Public Function GetPatientRelations(ByVal sPatiantno As String, ByVal value2 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>The records merged with (related to) the patient, with their names; sCancel "N" keeps the ones not cancelled.</summary>
+        Public Function GetPatientRelations(ByVal sPatiantno As String, ByVal sCancel As String) As DataTable
+            Return DataHelper.GetTable("SELECT R.PTC_SUBPTNO, P.PTC_PTNAME, R.PTC_RELATION FROM PATIENT_RELATION R LEFT JOIN PATIENT P ON P.PT_NO = R.PTC_SUBPTNO" &
+                " WHERE R.PT_NO = @p0 AND R.PRC_CANCEL = @p1 ORDER BY R.PTC_SUBPTNO", sPatiantno, sCancel)
         End Function
 
         ''' <summary>The expected discharge date (IPD_PREDISDATE) of the patient's in-patient stay visitNo.</summary>
@@ -43,12 +52,15 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT IP_NO, IPD_PREDISDATE FROM IPADMISS WHERE PT_NO = @p0 AND IP_NO = @p1", ptNo, visitNo)
         End Function
 
+        ''' <summary>Cancels the external admission request of the visit by the doctor (VSC_EXTADMN C).</summary>
         Public Sub PatientExternalAdmitCancel(ByVal visitNo As String, ByVal docCode As String)
-            Throw New NotImplementedException()
+            DataHelper.Execute("UPDATE VISIT SET VSC_EXTADMN = 'C' WHERE VS_SLNO = @p0 AND DO_CODE = @p1", visitNo, docCode)
         End Sub
 
-        Public Sub RemoveFlagPatientInfoAccess(ByVal userCode As Object, ByVal hoCode As Object, ByVal value3 As String)
-            Throw New NotImplementedException()
+        ''' <summary>Releases the user's hold on patients at the hospital (on the one patient when one is given).</summary>
+        Public Sub RemoveFlagPatientInfoAccess(ByVal userCode As Object, ByVal hoCode As Object, ByVal ptNo As String)
+            DataHelper.Execute("DELETE FROM PATIENT_INFO_ACCESS WHERE US_CODE = @p0 AND MH_CODE = @p1" &
+                If(String.IsNullOrEmpty(ptNo), "", " AND PT_NO = @p2"), userCode, hoCode, ptNo)
         End Sub
 
     End Class

@@ -6,8 +6,25 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The count of the medicine a prescription needs: the daily quantity of the dosage
+        ''' frequency (DOSAGE_FREQUENCY.DSN_QTY) times the dosage times the days of the period
+        ''' (period type 1/D days, 2/W weeks of 7, 3/H hours of a 24th day, 4/M months of 30, 5/Y
+        ''' years of 365 days).
+        ''' </summary>
         Public Function GetTotalMedCount(ByVal nFreqCode As Integer, ByVal nDosage As Double, ByVal sUnitCode As String, ByVal nPeriod As Double, ByVal speriodType As String, ByVal sItemCode As String, ByVal sGenCode As String) As Object
-            Throw New NotImplementedException()
+            Dim daily As Object = DataHelper.GetScalar("SELECT DSN_QTY FROM DOSAGE_FREQUENCY WHERE DS_CODE = @p0", nFreqCode.ToString())
+            If daily Is Nothing OrElse IsDBNull(daily) Then Return 0.0
+            Dim days As Double
+            Select Case (speriodType & "").Trim().ToUpper()
+                Case "1", "D", "DAYS" : days = nPeriod
+                Case "2", "W", "WEEKS" : days = nPeriod * 7
+                Case "3", "H", "HOURS" : days = nPeriod / 24
+                Case "4", "M", "MONTHS" : days = nPeriod * 30
+                Case "5", "Y", "YEARS" : days = nPeriod * 365
+                Case Else : days = nPeriod
+            End Select
+            Return CDbl(daily) * nDosage * days
         End Function
 
         ''' <summary>The infusions given in the emergency room for the consultation nOpnKey, in the order they were entered.</summary>
