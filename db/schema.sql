@@ -50,7 +50,8 @@ CREATE TABLE ALLERGY (
   MEDICINEITEM VARCHAR(250),
   OTHERALLERGY TEXT,
   REMARKS TEXT,
-  ALG_DATE DATETIME
+  ALG_DATE DATETIME,
+  CM_CODE VARCHAR(100)
 );
 
 -- Anaesthesia airways (OperationNotesBLL.GetAnasthesiaAirwayMast).
@@ -1326,7 +1327,9 @@ CREATE TABLE LAB_RESULT (
   DOCTORVIEWREMARKS TEXT,
   PATIENTINFORMREMARKS TEXT,
   BMC_DOCVIEWED CHAR(1) DEFAULT 'N',
-  PRIMARY KEY (BMC_SLNO, BMC_CNT)
+  PRIMARY KEY (BMC_SLNO, BMC_CNT),
+  MH_CODE VARCHAR(100),
+  TSC_OUTSIDE CHAR(1) NOT NULL DEFAULT 'N'
 );
 
 -- The tests whose results a doctor sees in the right panel (LabResultBLL.SelecteLabResulsforRightPanel).
@@ -2220,7 +2223,8 @@ CREATE TABLE PHYSIO_PROCEDURE (
   PD_CODE VARCHAR(100) NOT NULL,
   PSN_NO INT,
   PPD_DATE DATETIME,
-  PHY_REMARKS VARCHAR(4000)
+  PHY_REMARKS VARCHAR(4000),
+  PPD_RESULTDATE DATETIME
 );
 
 -- Results of the physiotherapy sessions of a request (PhysiotherapyBLL.PhysioTherapyResult): procedure, note and advice by day and session.

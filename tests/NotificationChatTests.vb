@@ -74,36 +74,47 @@ Public Class NotificationChatTests
     End Sub
 
     <Fact>
+    Public Sub DrugInteractionWarnsOfThePatientsDrugAllergies()
+        app.Sql("INSERT INTO DRUGDB_MAPPING (DM_TYPE, DM_ITEMCODE, DM_EXTERNAL, DRUGDBCODE) VALUES ('generic', 'L-G5', 'N', 'DB-AMOX')")
+        app.Sql("INSERT INTO PATIENT (PT_NO, PTC_SEX, PTN_YEARAGE, PTN_MONTHAGE, PTN_DAYAGE) VALUES ('L-P5', 'F', 40, 0, 0), ('L-P6', 'M', 30, 0, 0)")
+        app.Sql("INSERT INTO ALLERGY (PT_NO, ALLERGYTYPE, CM_CODE) VALUES ('L-P5', 'D', 'L-G5')")
+        Using client = app.SignedInClient("L-U1", "LH")
+            Dim request As String = "{""druginteractionRequest"":{""genericCodes"":[""L-G5""],""patientProfile"":{""patientId"":""{0}"",""encounterType"":""IP""}}}"
+            Assert.Contains("Amoxicillin\u003c/td\u003e\u003ctd\u003eAllergy", app.PageMethod(client, "GetDrugInteraction", request.Replace("{0}", "L-P5")))
+            Assert.Contains("No interactions found.", app.PageMethod(client, "GetDrugInteraction", request.Replace("{0}", "L-P6")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DrugDatabaseMethodsTellWhenItIsNotConfigured()
         Dim config As String = Path.Combine(app.Root, "Web.config")
         Dim original As String = File.ReadAllText(config)
+        Dim info As Func(Of HttpClient, String) = Function(c) app.PageMethod(c, "GetDrugInfo", "{""druginfoRequest"":{""requestType"":""medicine"",""requestId"":""L-M1""}}")
         Try
             File.WriteAllText(config, original.Replace("<add key=""DrugDatabase.AuthID"" value=""local"" />", "<add key=""DrugDatabase.AuthID"" value="""" />"))
-            Dim info As String = ""
-            For i As Integer = 1 To 60
-                Using client = app.SignedInClient("L-U1", "LH")
-                    info = app.PageMethod(client, "GetDrugInfo", "{""druginfoRequest"":{""requestType"":""medicine"",""requestId"":""L-M1""}}")
-                    If info.Contains("Drug database not configured") Then
-                        Assert.Contains("Drug database not configured", app.PageMethod(client, "GetDrugInteraction", "{""druginteractionRequest"":{""genericCodes"":[""L-G1""]}}"))
-                        Exit For
-                    End If
-                End Using
-                Threading.Thread.Sleep(500)
-            Next
-            Assert.Contains("Drug database not configured", info)
+            Assert.Contains("Drug database not configured", AskUntil(info, Function(a) a.Contains("not configured")))
+            Assert.Contains("Drug database not configured", AskUntil(Function(c) app.PageMethod(c, "GetDrugInteraction", "{""druginteractionRequest"":{""genericCodes"":[""L-G1""]}}"), Function(a) a.Contains("not configured")))
         Finally
             File.WriteAllText(config, original)
-            For i As Integer = 1 To 60
-                Threading.Thread.Sleep(500)
-                Try
-                    Using client = app.SignedInClient("L-U1", "LH")
-                        If Not app.PageMethod(client, "GetDrugInfo", "{""druginfoRequest"":{""requestType"":""medicine"",""requestId"":""L-M0""}}").Contains("not configured") Then Exit For
-                    End Using
-                Catch
-                End Try
-            Next
+            AskUntil(info, Function(a) a.Contains("""d"":") AndAlso Not a.Contains("not configured"))
         End Try
     End Sub
+
+    ''' <summary>Asks, signed in anew each time, until the answer is done or a minute has passed (the application restarts when its Web.config changes).</summary>
+    Private Function AskUntil(ByVal ask As Func(Of HttpClient, String), ByVal done As Func(Of String, Boolean)) As String
+        Dim answer As String = ""
+        For i As Integer = 1 To 120
+            Try
+                Using client = app.SignedInClient("L-U1", "LH")
+                    answer = ask(client)
+                End Using
+                If done(answer) Then Exit For
+            Catch
+            End Try
+            Threading.Thread.Sleep(500)
+        Next
+        Return answer
+    End Function
 
     <Theory>
     <InlineData("INSERT INTO SALUTATION (SA_CODE, SAC_ALIAS, SAN_ORDER) VALUES ('L-S1', 'LDR.', 1)", "OP_RPSalutation", "searchval=ldr&orderby=Rank", "InsertSalutation('LDR.','L-S1');")>
@@ -134,6 +145,7 @@ Public Class NotificationChatTests
     <InlineData("INSERT INTO CSSD_RECALL (IT_CODE, PMC_BATCHNO, RKC_REQFROM, RKC_STATUS) VALUES ('L-K1', 'B1', 'TH', 'P')", "LT3", "TH_GetNotifications", "MhCode=LT3&ShowRecalledKits=Y", "LT3", "MhCode=LT3&ShowRecalledKits=N", "DivRecallKitsNew", 1)>
     <InlineData("INSERT INTO THEATRE_BOOKING (TB_SLNO, MH_CODE, TBD_DATE, TBD_ENDDATE, TBC_APPROVED) VALUES (9101, 'LT4', NOW() + INTERVAL 1 DAY, NOW() + INTERVAL 26 HOUR, 'Y'), (9102, 'LT4', NOW() + INTERVAL 25 HOUR, NOW() + INTERVAL 27 HOUR, 'Y'), (9103, 'LT4', NOW() + INTERVAL 30 HOUR, NOW() + INTERVAL 31 HOUR, 'Y'); " &
         "INSERT INTO THEATRE_RESOURCE (TB_SLNO, TBC_TYPE, DO_CODE) VALUES (9101, 'SR', 'L-D7'), (9102, 'SR', 'L-D7'), (9103, 'SR', 'L-D7')", "LT4", "TH_GetNotifications", "MhCode=LT4&ShowResourceOverlapping=Y", "LT4", "MhCode=LT4&ShowResourceOverlapping=N", "DivResourceOverlapping1", 2)>
+    <InlineData("INSERT INTO LAB_RESULT (BMC_SLNO, BMC_CNT, PT_NO, BMD_DATE, PD_CODE, MH_CODE, TSC_ABNORMAL, TSC_PANIC) VALUES ('L-S1', 1, 'L-P1', NOW(), 'L-PD1', 'LR1', 'Y', 'N'), ('L-S1', 2, 'L-P1', NOW(), 'L-PD2', 'LR1', 'Y', 'Y')", "LR1", "LR_GetNotifications", "", "LR9", "", "DivAbnormalAlerts", 2)>
     <InlineData("", "LP1", "PA_GetNotifications", "From=PA&VsdDate=01/01/2026", "LP1", "From=OP&VsdDate=01/01/2026", "PendingVerbalApproval", 0)>
     <InlineData("", "LP1", "DL_GetNotifications", "From=DL&VsdDate=01/01/2026", "LP1", "From=OP&VsdDate=01/01/2026", "DialysisRequestView1", 0)>
     Public Sub NotificationCardShowsItsCount(ByVal rows As String, ByVal hoCode As String, ByVal reqType As String, ByVal shownQuery As String, ByVal hiddenHoCode As String, ByVal hiddenQuery As String, ByVal cardId As String, ByVal count As Integer)

@@ -2,8 +2,10 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class AllergiesBLL
 
+        ''' <summary>The drug database's codes (CODE) of the generics that the patient is allergic to.</summary>
         Public Function GetDrugAllergy(ByVal patientId As Object) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT M.DRUGDBCODE AS CODE FROM ALLERGY A JOIN DRUGDB_MAPPING M ON M.DM_TYPE = 'generic' AND M.DM_EXTERNAL = 'N' AND M.DM_ITEMCODE = A.CM_CODE " &
+                "WHERE A.PT_NO = @p0 AND A.ALLERGYTYPE = 'D' ORDER BY A.ALG_SLNO", patientId)
         End Function
 
         ''' <summary>

@@ -11,12 +11,26 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT PG_CODE, PGC_DESC FROM PROCEDURE_GROUP WHERE (NVL(@p0, '') = '' OR PGC_TYPE = @p0) AND UPPER(PGC_DESC) LIKE '%' || UPPER(NVL(@p1, '')) || '%' ORDER BY PGC_DESC", value1, sWord)
         End Function
 
-        Public Function GetOutsideProcedure(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String, ByVal fromOPDate As Object, ByVal toOPDate As Date, ByVal value7 As Integer, ByVal nSCode As String, ByVal value9 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>
+        ''' The results of tests done outside (TSC_OUTSIDE Y) dated from fromDate to toDate, of the
+        ''' doctor when doCode is given and of the patients in the nursing station nSCode when given.
+        ''' </summary>
+        Public Function GetOutsideProcedure(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal value7 As Integer, ByVal nSCode As String, ByVal callFrom As String) As DataTable
+            Return DataHelper.GetTable("SELECT L.PD_CODE, L.PT_NO, L.BMC_SLNO, L.BMD_DATE FROM LAB_RESULT L WHERE L.TSC_OUTSIDE = 'Y' AND L.BMD_DATE >= @p0 AND L.BMD_DATE < @p1 AND (@p2 = '' OR L.DO_CODE = @p2) " &
+                "AND (@p3 = '' OR L.PT_NO IN (SELECT R.PT_NO FROM RMALL R JOIN BED B ON B.BD_CODE = R.BD_CODE WHERE B.NS_CODE = @p3 AND R.RMD_RELESEDATE IS NULL)) ORDER BY L.BMD_DATE",
+                fromDate.Date, toDate.Date.AddDays(1), doCode & "", nSCode & "")
         End Function
 
-        Public Function GetResultAlerts(ByVal doCode As String, ByVal value2 As String, ByVal pt_no As String, ByVal ns_Code As String, ByVal ouCode As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>
+        ''' The results not viewed yet by the doctor (of all doctors when doCode is empty), of the
+        ''' patient ptNo when given and of the patients in the nursing station nsCode when given:
+        ''' one row with the abnormal and panic result lines and the results (samples) ready.
+        ''' </summary>
+        Public Function GetResultAlerts(ByVal doCode As String, ByVal callFrom As String, ByVal pt_no As String, ByVal ns_Code As String, ByVal ouCode As String) As DataTable
+            Return DataHelper.GetTable("SELECT NVL(SUM(CASE WHEN TSC_ABNORMAL = 'Y' THEN 1 ELSE 0 END), 0) AS ABNORMAL, NVL(SUM(CASE WHEN TSC_PANIC = 'Y' THEN 1 ELSE 0 END), 0) AS PANIC, " &
+                "COUNT(DISTINCT BMC_SLNO) AS RESULT FROM LAB_RESULT L WHERE NVL(L.BMC_DOCVIEWED, 'N') = 'N' AND (@p0 = '' OR L.DO_CODE = @p0) AND (@p1 = '' OR L.PT_NO = @p1) " &
+                "AND (@p2 = '' OR L.PT_NO IN (SELECT R.PT_NO FROM RMALL R JOIN BED B ON B.BD_CODE = R.BD_CODE WHERE B.NS_CODE = @p2 AND R.RMD_RELESEDATE IS NULL))",
+                doCode & "", pt_no & "", ns_Code & "")
         End Function
 
         ''' <summary>How many lab reports (BMC_SLNO) of the doctor's patients are ready and not yet viewed by the doctor;

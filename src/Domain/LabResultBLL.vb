@@ -34,8 +34,10 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT * FROM LAB_HISTOPATHOLOGY WHERE BMC_SLNO = @p0", bmcSlno)
         End Function
 
+        ''' <summary>The hospital's abnormal and panic results that no doctor has viewed yet (ABNORMALCOUNT, PANICCOUNT).</summary>
         Public Function getLabResultAlertCount(ByVal hoCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT SUM(CASE WHEN TSC_ABNORMAL = 'Y' THEN 1 ELSE 0 END) AS ABNORMALCOUNT, SUM(CASE WHEN TSC_PANIC = 'Y' THEN 1 ELSE 0 END) AS PANICCOUNT " &
+                "FROM LAB_RESULT WHERE MH_CODE = @p0 AND NVL(BMC_DOCVIEWED, 'N') = 'N'", hoCode)
         End Function
 
         ''' <summary>

@@ -62,8 +62,14 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " ORDER BY A.DOC_NAME", "%" & sWord & "%", sUsercode)
         End Function
 
-        Public Function PhysiotherapyPendingList(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String, ByVal value5 As String, ByVal value6 As String, ByVal value7 As Object, ByVal today As Date, ByVal value9 As String) As Object
-            Throw New NotImplementedException()
+        ''' <summary>
+        ''' The physiotherapy procedures of the doctor's requests dated from fromDate to toDate that
+        ''' have no result yet; duplicate is N on the first row of each patient.
+        ''' </summary>
+        Public Function PhysiotherapyPendingList(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String, ByVal value5 As String, ByVal value6 As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal value9 As String) As DataTable
+            Return DataHelper.GetTable("SELECT P.PHYSIOCODE, P.PT_NO, PP.PD_CODE, PP.PPD_DATE, CASE WHEN ROW_NUMBER() OVER (PARTITION BY P.PT_NO ORDER BY PP.PPD_DATE, PP.PSN_NO) = 1 THEN 'N' ELSE 'Y' END AS DUPLICATE " &
+                "FROM PHYSIOTHERAPY P JOIN PHYSIO_PROCEDURE PP ON PP.PHYSIOCODE = P.PHYSIOCODE WHERE P.DO_CODE = @p0 AND PP.PPD_RESULTDATE IS NULL AND PP.PPD_DATE >= @p1 AND PP.PPD_DATE < @p2 ORDER BY P.PT_NO, PP.PPD_DATE",
+                doCode, fromDate.Date, toDate.Date.AddDays(1))
         End Function
 
         ''' <summary>The results of the request's sessions (PHY_RESULTDATE, sessioncode, SESSIONDESC, PDC_DESC, SRESULT, ADVICE) by day and session.</summary>

@@ -103,8 +103,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT MDC_SCREEN, MDC_FIELD FROM MANDATORY_FIELD WHERE MDC_MODULE = @p0", SqlText.Str(value1))
         End Function
 
+        ''' <summary>The doctors that the user works for in the hospital (DO_CODE).</summary>
         Public Function GetMarkedDoctors(ByVal userCode As Object, ByVal hoCode As Object, ByVal value3 As String, ByVal value4 As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT DO_CODE FROM USER_DOCTOR WHERE US_CODE = @p0 AND MH_CODE = @p1 ORDER BY DO_CODE", userCode, hoCode)
         End Function
 
         ''' <summary>
