@@ -111,6 +111,7 @@ Partial Public Class AjaxRequest
                 ' count serves as both the SI# shown in each row and the test for an empty table
                 ' below.
                 count = count + 1
+                htmlstr.AppendLine("<tr>")
                 htmlstr.AppendLine("<td>" & count & "</td>")
                 htmlstr.AppendLine("<td style='white-space:normal'>" & HtmlText(dr("DOCNAME")) & "</td>")
                 htmlstr.AppendLine("<td style='white-space:normal'>" & HtmlText(dr("DIAGNOSIS")) & "</td>")

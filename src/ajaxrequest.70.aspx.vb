@@ -82,7 +82,7 @@ Partial Public Class AjaxRequest
             End If
 
             For Each dr As DataRow In DtTable.Rows
-                sResult.AppendLine("<li><a href=""javascript:InsertDiscardReason('" & dr("RSC_DESC") & "','" & dr("RS_CODE") & "');"">" & GenFunction.HighlightWord(dr("RSC_DESC").ToString(), dr("RSC_DESC"), "") & "</a></li>")
+                sResult.AppendLine("<li><a href=""javascript:InsertDiscardReason('" & dr("RSC_DESC") & "','" & dr("RS_CODE") & "');"">" & GenFunction.HighlightWord(dr("RSC_DESC").ToString(), sWord, "") & "</a></li>")
             Next
             If DtTable.Rows.Count > Nothing Then
                 sResult.AppendLine("</Ul>")

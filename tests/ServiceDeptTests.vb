@@ -67,7 +67,7 @@ Public Class ServiceDeptLookupTests
     <InlineData("NS-GetSurgeryType", "Word=ktmajor", "INSERT INTO SURGERY_TYPE (ST_CODE,STC_DESC) VALUES ('KT-ST1','KTMAJOR')", "InsertSurgeryType('KTMAJOR','KT-ST1')", "")>
     <InlineData("NS-GetSurgeryName", "SurType=KT-ST2&Word=ktappend&DoCode=KT-D4", "INSERT INTO SURGERY_TYPE (ST_CODE,STC_DESC) VALUES ('KT-ST2','KTMINOR');INSERT INTO SURGERY (SR_CODE,SRC_DESC,SRC_ALIAS,SRN_HOURS,SRC_ECLAIMCODE,ST_CODE,MH_CODE) VALUES ('KT-SR1','KTAPPENDECTOMY','KTAPP',2,'EC1','KT-ST2',NULL),('KT-SR2','KTAPPENDIX DRAIN','KTAD',1,NULL,'KT-ST2',NULL);INSERT INTO SURGERY_DOCTOR (SR_CODE,DO_CODE) VALUES ('KT-SR1','KT-D4')", "InsertSurgeryName('KTAPPENDECTOMY','KT-SR1','2.00','EC1','KT-ST2','KTMINOR','KTAPP','')", "KT-SR2")>
     <InlineData("NS-GetDoctorsList", "DocType=A&Word=ktanaes&Txid=t3", "INSERT INTO SPECIALITY (SP_CODE,SPC_DESC,SPC_TYPE) VALUES ('KT-SP2','ANAESTHESIA','A');INSERT INTO DOCTOR (DO_CODE,DOC_NAME,SP_CODE) VALUES ('KT-D5','KTANAES BOSE','KT-SP2'),('KT-D6','KTANAES ELSEWHERE','KT-SP2');INSERT INTO VW_DOCTOR (DO_CODE,MH_CODE) VALUES ('KT-D5','KT-H1')", "InsertAnaesDoctor('KTANAES BOSE','KT-D5','t3')", "KT-D6")>
-    <InlineData("BB_GetDiscardReason", "Word=kthemo", "INSERT INTO REASON (RS_CODE,RSC_DESC,RSC_COLOR,RSC_TYPE) VALUES ('KT-RS3','KTHEMOLYSED',NULL,'D')", "InsertDiscardReason('KTHEMOLYSED','KT-RS3')", "")>
+    <InlineData("BB_GetDiscardReason", "Word=kthemo", "INSERT INTO REASON (RS_CODE,RSC_DESC,RSC_COLOR,RSC_TYPE) VALUES ('KT-RS3','KTHEMOLYSED',NULL,'D')", "InsertDiscardReason('KTHEMOLYSED','KT-RS3');""><span style='color:red'>KTHEMO</span>LYSED</a>", "")>
     <InlineData("EMR-GetHeadofDepartment", "SpCode=KT-SP3&Word=kthead", "INSERT INTO DOCTOR (DO_CODE,DOC_NAME,SP_CODE,DOC_MOBILE,DOC_EMAIL,DOC_QUAL,DOC_REGNO,DOC_HOD) VALUES ('KT-D7','KTHEAD RAO','KT-SP3','999','rao@h','MD','R7','Y'),('KT-D8','KTHEAD NOT','KT-SP3',NULL,NULL,NULL,NULL,'N')", "InsertHeadOfDepartment('KT-D7','KTHEAD RAO','999','rao@h','MD','R7')", "KT-D8")>
     <InlineData("CSSD-GetProducts", "Filter=ktkit&senderName=s5", "INSERT INTO ITEM_MASTER (IT_CODE,ITC_DESC,ITC_CSSDKIT,ITC_STERILE) VALUES ('KT-KIT1','KTKIT DRESSING','Y','N'),('KT-KIT2','KTKIT STERILE','Y','Y')", "InsertCSSDproducts('KT-KIT1','KTKIT DRESSING','s5')", "KT-KIT2")>
     <InlineData("CSSD-Staff", "Filter=ktcssd&senderName=s6", "INSERT INTO EMPLOYEE (EM_CODE,EMC_NAME,EMC_CSSDSTAFF) VALUES ('KT-EM6','KTCSSD RAJ','Y'),('KT-EM7','KTCSSD NOT','N')", "InsertProcessedByDate('KT-EM6','KTCSSD RAJ','s6')", "KT-EM7")>
@@ -287,7 +287,7 @@ Public Class ServiceDeptRuleTests
         End If
         Using client = app.SignedInClient("KT-U1", "KT-H1", "KT-D1")
             Dim answer As String = app.Ask(client, "NS-GetDiagnosisList", "PtNo=KT-P60&IpNo=" & ipNo)
-            Assert.Contains("<td style='white-space:normal'>KTDOC DIAG</td>" & vbLf & "<td style='white-space:normal'>" & expected & "</td>", answer)
+            Assert.Contains("<tr>" & vbLf & "<td>1</td>" & vbLf & "<td style='white-space:normal'>KTDOC DIAG</td>" & vbLf & "<td style='white-space:normal'>" & expected & "</td>", answer)
             Assert.DoesNotContain(absent, answer)
             If ipNo <> "" Then
                 Assert.Contains("<td style='white-space:normal'>Primary</td>" & vbLf & "<td style='white-space:normal'>02/03/2026</td>", answer)
