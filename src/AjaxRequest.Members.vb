@@ -141,13 +141,98 @@ Partial Public Class AjaxRequest
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Writes the doctor's eye examination summary of the patient's visit (of all the patient's
+    ''' visits, each under its date, when Type is "ALL"): visual acuity, refraction and intra-ocular
+    ''' pressure of each eye and the remarks, each section only when it holds a value.
+    ''' </summary>
     Private Sub EMR_EyeExamSummary(ByVal pt_no As String, ByVal DoCode As String, ByVal VisitNo As String, ByVal Type As String)
-        Throw New NotImplementedException()
+        Dim sb As New System.Text.StringBuilder
+        Try
+            Dim dt As DataTable = New EyeExamBLL().GetEyeExam(pt_no, VisitNo, DoCode, Type)
+            If dt.Rows.Count = 0 Then
+                Response.Write("<div id='divNoData'>There is no Eye Examination Summary available.</div>")
+                Exit Sub
+            End If
+            sb.AppendLine("<table style='width:100%;margin-top:2%;'>")
+            For Each dr As DataRow In dt.Rows
+                If Type = "ALL" Then sb.AppendLine("<tr><td><div class='SubText'>" & GenFunction.GetDateString(dr("EED_DATE"), "dd/MM/yyyy") & "</div></td></tr>")
+                sb.AppendLine("<tr><td><div class='TSDashBoard ThirtyPerW LGBorder LGShadow W98'>")
+                sb.AppendLine("<h4>Eye Examination <img src='../img/maximize16.png' border='0' class='DocMaximize FLR' title='Maximize View'></h4>")
+                sb.AppendLine("<div class='DashContent' style='margin-bottom: 0px;'>")
+                sb.AppendLine("<table class='TableData  TableDataHover' style='width:100%;margin-top:2%;'>")
+                sb.Append(EyeSection(dr, "Visual Acuity", {"Unaided", "VA_UNAIDED", "With Glasses", "VA_GLASSES", "Pin Hole", "VA_PINHOLE", "Near Vision", "NEAR"}))
+                sb.Append(EyeSection(dr, "Refraction", {"Sphere", "SPH", "Cylinder", "CYL", "Axis", "AXIS", "Add", "ADD", "Best Corrected VA", "BCVA"}))
+                sb.Append(EyeSection(dr, "Intra Ocular Pressure", {"IOP (mm Hg)", "IOP"}))
+                If Not IsDBNull(dr("EEC_REMARKS")) Then
+                    sb.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Remarks</td><td colspan='2' style='word-wrap:break-word;white-space:normal;vertical-align:top;'>" & HttpUtility.HtmlEncode(dr("EEC_REMARKS").ToString()) & "</td></tr>")
+                End If
+                sb.AppendLine("</table></div></div></td></tr>")
+            Next
+            sb.AppendLine("</table>")
+            Response.Write(sb.ToString())
+        Catch ex As Exception
+            Dim oGenFunction As New GenFunction()
+            oGenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            Response.Write("Failed to load EMR_EyeExamSummary .")
+        End Try
     End Sub
 
+    ''' <summary>
+    ''' Writes the doctor's eye examination findings of the patient's visit: the anterior and the
+    ''' posterior segment of each eye, the diagnosis and the advice, each only when it holds a value.
+    ''' </summary>
     Private Sub EMR_EyeExaminSummary(ByVal pt_no As String, ByVal DoCode As String, ByVal VisitNo As String)
-        Throw New NotImplementedException()
+        Dim sb As New System.Text.StringBuilder
+        Try
+            Dim dt As DataTable = New EyeExamBLL().GetEyeExamination(pt_no, VisitNo, DoCode)
+            If dt.Rows.Count = 0 Then
+                Response.Write("<div id='divNoData'>There is no Eye Examination Findings available.</div>")
+                Exit Sub
+            End If
+            sb.AppendLine("<table style='width:100%;margin-top:2%;'>")
+            For Each dr As DataRow In dt.Rows
+                sb.AppendLine("<tr><td><div class='TSDashBoard ThirtyPerW LGBorder LGShadow W98'>")
+                sb.AppendLine("<h4>Eye Examination Findings <img src='../img/maximize16.png' border='0' class='DocMaximize FLR' title='Maximize View'></h4>")
+                sb.AppendLine("<div class='DashContent' style='margin-bottom: 0px;'>")
+                sb.AppendLine("<table class='TableData  TableDataHover' style='width:100%;margin-top:2%;'>")
+                sb.Append(EyeSection(dr, "Anterior Segment", {"Lids", "LIDS", "Conjunctiva", "CONJUNCTIVA", "Cornea", "CORNEA", "Anterior Chamber", "AC", "Iris", "IRIS", "Pupil", "PUPIL", "Lens", "LENS"}))
+                sb.Append(EyeSection(dr, "Posterior Segment", {"Vitreous", "VITREOUS", "Optic Disc", "DISC", "Macula", "MACULA", "Vessels", "VESSELS", "Retina", "RETINA"}))
+                If Not IsDBNull(dr("EXC_DIAGNOSIS")) Then
+                    sb.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Diagnosis</td><td colspan='2' style='word-wrap:break-word;white-space:normal;vertical-align:top;'>" & HttpUtility.HtmlEncode(dr("EXC_DIAGNOSIS").ToString()) & "</td></tr>")
+                End If
+                If Not IsDBNull(dr("EXC_ADVICE")) Then
+                    sb.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Advice</td><td colspan='2' style='word-wrap:break-word;white-space:normal;vertical-align:top;'>" & HttpUtility.HtmlEncode(dr("EXC_ADVICE").ToString()) & "</td></tr>")
+                End If
+                sb.AppendLine("</table></div></div></td></tr>")
+            Next
+            sb.AppendLine("</table>")
+            Response.Write(sb.ToString())
+        Catch ex As Exception
+            Dim oGenFunction As New GenFunction()
+            oGenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            Response.Write("Failed to load EMR_EyeExaminSummary .")
+        End Try
     End Sub
+
+    ''' <summary>
+    ''' A section of an eye summary: its heading, a Right Eye / Left Eye header and a row for each
+    ''' item (label, column suffix pairs; the columns are RE_ and LE_ with the suffix) that has a
+    ''' value in either eye; nothing when no item has one.
+    ''' </summary>
+    Private Function EyeSection(ByVal dr As DataRow, ByVal sTitle As String, ByVal items As String()) As String
+        Dim rows As New System.Text.StringBuilder
+        For i As Integer = 0 To items.Length - 2 Step 2
+            Dim oRight As Object = dr("RE_" & items(i + 1))
+            Dim oLeft As Object = dr("LE_" & items(i + 1))
+            If Not IsDBNull(oRight) OrElse Not IsDBNull(oLeft) Then
+                rows.AppendLine("<tr><td style='width:25%;'>" & items(i) & "</td><td>" & HttpUtility.HtmlEncode(oRight.ToString()) & "</td><td>" & HttpUtility.HtmlEncode(oLeft.ToString()) & "</td></tr>")
+            End If
+        Next
+        If rows.Length = 0 Then Return ""
+        Return "<tr><td colspan='3'><div style='color: rgb(36, 36, 240); font-size: larger;font-weight: bold;'>" & sTitle & "</div></td></tr>" & vbCrLf &
+            "<tr><td></td><td><b>Right Eye</b></td><td><b>Left Eye</b></td></tr>" & vbCrLf & rows.ToString()
+    End Function
 
     Private Sub GetProcedureTemplates(ByVal DoCode As String, ByVal ShowAll As Boolean)
         Throw New NotImplementedException()

@@ -114,7 +114,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Dim dt As DataTable = DataHelper.GetTable("SELECT OPN_KEY, OPC_OTHERDIAGNOSIS FROM OPCONSULT WHERE VISIT_NO = @p0 AND PT_NO = @p1 AND DO_CODE = @p2 ORDER BY OPN_KEY DESC LIMIT 1", visitNo, ptNo, doCode)
             If dt.Rows.Count > 0 Then
                 dto.OpnKey = CStr(dt.Rows(0)("OPN_KEY"))
-                If Not IsDBNull(dt.Rows(0)("OPC_OTHERDIAGNOSIS")) Then dto.OtherDiagnosis = CStr(dt.Rows(0)("OPC_OTHERDIAGNOSIS"))
+                dto.OtherDiagnosis = If(IsDBNull(dt.Rows(0)("OPC_OTHERDIAGNOSIS")), "", CStr(dt.Rows(0)("OPC_OTHERDIAGNOSIS")))
             End If
             Return dto
         End Function
