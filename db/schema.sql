@@ -3002,6 +3002,17 @@ CREATE TABLE SALUTATION (
   SAN_ORDER INT
 );
 
+-- Samples that the lab rejected, by the outlet and nursing station that sent them.
+CREATE TABLE SAMPLE_REJECTION (
+  SJ_SLNO INT AUTO_INCREMENT PRIMARY KEY,
+  PT_NO VARCHAR(100),
+  BMC_SLNO VARCHAR(100),
+  OU_CODE VARCHAR(100),
+  NS_CODE VARCHAR(100),
+  SJD_DATE DATETIME,
+  SJC_REASON VARCHAR(4000)
+);
+
 -- The HTTP base under which a patient's scanned files are served.
 CREATE TABLE SCANNED_FILE_PATH (
   PT_NO VARCHAR(100) NOT NULL PRIMARY KEY,
@@ -3157,7 +3168,7 @@ CREATE TABLE TEMPLATE_GROUP (
   DO_CODE VARCHAR(100)
 );
 
--- Text templates by type (EMR sections, discharge, other advice...), of a doctor or of all (DO_CODE null), a department, a dynamic template (DTN_SLNO) or a group (TG_SLNO).
+-- Text templates by type (EMR sections, discharge, other advice...), of a doctor or of all (DO_CODE null), a department, a dynamic template (DTN_SLNO) or a group (TG_SLNO); TMC_STATUS goes with a complaint or examination template.
 CREATE TABLE TEMPLATE_MASTER (
   TMN_SLNO INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   TMC_TYPE VARCHAR(100) NOT NULL,
@@ -3168,7 +3179,8 @@ CREATE TABLE TEMPLATE_MASTER (
   DO_CODE VARCHAR(100),
   DP_CODE VARCHAR(100),
   DTN_SLNO INT,
-  TG_SLNO INT
+  TG_SLNO INT,
+  TMC_STATUS VARCHAR(10)
 );
 
 -- EMR template types, by the screen that asks (TTC_CALLFROM) and kind (TTC_TYPE).

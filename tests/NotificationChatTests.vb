@@ -175,6 +175,100 @@ Public Class NotificationChatTests
         End Using
     End Sub
 
+    ''' <summary>The regex of a notification card with its count.</summary>
+    Private Shared Function Card(ByVal cardId As String, ByVal count As Integer) As String
+        Return "<div id ='" & cardId & "' class='NotificationCard'[^>]* data-count='" & count & "'"
+    End Function
+
+    <Fact>
+    Public Sub EmrNotificationsOfTheOutPatientDesk()
+        app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, DOC_SURGEON, DOC_PHYSIO) VALUES ('L-D2', 'L Doctor', 'Y', 'Y')")
+        app.Sql("INSERT INTO LAB_RESULT (BMC_SLNO, BMC_CNT, PT_NO, DO_CODE, BMD_DATE, PD_CODE, TSC_ABNORMAL, TSC_PANIC, TSC_OUTSIDE) VALUES " &
+                "('L-S2', 1, 'L-P2', 'L-D2', NOW(), 'L-PD1', 'Y', 'Y', 'N'), ('L-S2', 2, 'L-P2', 'L-D2', NOW(), 'L-PD2', 'Y', 'N', 'N'), ('L-S3', 1, 'L-P3', 'L-D2', NOW(), 'L-PD3', 'N', 'N', 'Y')")
+        app.Sql("INSERT INTO PHYSIOTHERAPY (PHYSIOCODE, PT_NO, DO_CODE) VALUES ('L-PH1', 'L-P2', 'L-D2')")
+        app.Sql("INSERT INTO PHYSIO_PROCEDURE (PHYSIOCODE, PD_CODE, PSN_NO, PPD_DATE) VALUES ('L-PH1', 'L-PD4', 1, NOW()), ('L-PH1', 'L-PD5', 2, NOW())")
+        app.Sql("INSERT INTO THEATRE_BOOKING (TB_SLNO, MH_CODE, TBD_DATE, TBD_ENDDATE, TBC_APPROVED) VALUES (9201, 'LH', NOW(), NOW(), 'Y')")
+        app.Sql("INSERT INTO THEATRE_RESOURCE (TB_SLNO, TBC_TYPE, DO_CODE, TRC_APPROVED) VALUES (9201, 'SR', 'L-D2', 'N')")
+        app.Sql("INSERT INTO BROUGHT_DRUG (PT_NO, DO_CODE, BDC_MODULE, BDC_APPROVED) VALUES ('L-P2', 'L-D2', 'WE', 'N'), ('L-P3', 'L-D2', 'WE', 'Y')")
+        app.Sql("INSERT INTO INSURANCE_QUERY (PT_NO, DO_CODE, IQC_STATUS) VALUES ('L-P2', 'L-D2', 'P')")
+        app.Sql("INSERT INTO MEDICINE_APPROVAL (DO_CODE, PT_NO, MAC_STATUS) VALUES ('L-D2', 'L-P2', 'P'), ('L-D2', 'L-P3', 'P')")
+        Using client = app.SignedInClient("L-U1", "LH", "L-D2")
+            Dim answer As String = app.Ask(client, "EMR_GetNotifications", "docode=L-D2&From=OP&Consultation=Y&VsdDate=" & Date.Today.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
+            Assert.Matches(Card("DivEMRAbnormal", 2), answer)
+            Assert.Matches(Card("DivEMRPanic", 1), answer)
+            Assert.Matches(Card("InvestigationResultView", 2), answer)
+            Assert.Matches(Card("PhysioResultView", 1), answer)
+            Assert.Matches(Card("DivEMROutside", 1), answer)
+            Assert.Matches(Card("DivEMRSurgery", 1), answer)
+            Assert.Matches(Card("DivEMRDrugList", 1), answer)
+            Assert.Matches(Card("InsQuery", 1), answer)
+            Assert.Matches(Card("PendingMedicineApproval", 2), answer)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EmrNotificationsOfTheInPatientDeskWithReferencePatients()
+        app.Sql("INSERT INTO VERBAL_ORDER (DO_CODE, PT_NO, VOC_APPROVED) VALUES ('L-D3', 'L-P4', 'N'), ('L-D3', 'L-P4', 'Y')")
+        app.Sql("INSERT INTO DRUG_SCHEDULE (DO_CODE, PT_NO, DSD_DATE, DSC_MARKED) VALUES ('L-D3', 'L-P4', NOW() - INTERVAL 1 HOUR, 'N'), ('L-D3', 'L-P4', NOW() - INTERVAL 2 HOUR, 'N')")
+        app.Sql("INSERT INTO USER_DOCTOR (US_CODE, DO_CODE, MH_CODE) VALUES ('L-U6', 'L-D3', 'LH')")
+        app.Sql("INSERT INTO PATIENT (PT_NO, PTC_PTNAME) VALUES ('L-P4', 'L Referred')")
+        app.Sql("INSERT INTO IPADMISS (IP_NO, PT_NO, DO_CODE, IPD_DATE, IPC_STATUS, IPC_MHCODE) VALUES ('L-IP1', 'L-P4', 'L-D4', NOW(), 'N', 'LH')")
+        app.Sql("INSERT INTO IP_REFERENCE (CV_SLNO, IP_NO, DO_CODE, REF_DOCODE, CVD_DATE, CVC_CLOSE) VALUES (9301, 'L-IP1', 'L-D4', 'L-D3', NOW(), 'N')")
+        Using client = app.SignedInClient("L-U6", "LH", "L-D3")
+            Dim answer As String = app.Ask(client, "EMR_GetNotifications", "docode=L-D3&From=IP&VsdDate=01/01/2026")
+            Assert.Matches(Card("PendingVerbalApproval", 1), answer)
+            Assert.Matches(Card("DrugScheduleStatus", 2), answer)
+            Assert.Matches(Card("InvestigationResultView", 0), answer)
+            Assert.Matches(Card("ReferenceList", 1), answer)
+            Assert.DoesNotContain("PhysioResultView", answer)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EmrNotificationsOfTheNurseStationAndTheOutPatientCounter()
+        app.Sql("INSERT INTO NURSE_PARAM (OU_CODE, ENABLENOTIFICATION, ENABLESAMPLEREJECTNOTIFY) VALUES ('L-OU1', 'Y', 'Y')")
+        app.Sql("INSERT INTO MED_REQUISITION (IP_NO, PT_NO, MQD_DATE, MQC_STATUS) VALUES ('L-IP2', 'L-P5', NOW(), 'P'), ('L-IP2', 'L-P5', NOW() - INTERVAL 5 DAY, 'P')")
+        app.Sql("INSERT INTO SHIFT_REQUEST (IP_NO, MH_CODE, OU_CODE, SRD_DATE, SRC_STATUS) VALUES ('L-IP2', 'LN', 'L-OU1', NOW(), 'P'), ('L-IP3', 'LN', 'L-OU1', NOW(), 'Y'), ('L-IP4', 'LN', 'L-OU1', NOW(), 'Y')")
+        app.Sql("INSERT INTO SAMPLE_REJECTION (PT_NO, OU_CODE, NS_CODE, SJD_DATE) VALUES ('L-P5', 'L-OU1', 'L-NS1', NOW())")
+        app.Sql("INSERT INTO CSSD_RECALL (IT_CODE, PMC_BATCHNO, RKC_REQFROM, RKC_STATUS) VALUES ('L-K2', 'B2', 'NS', 'P')")
+        app.Sql("INSERT INTO OP_STOP_CONSULT_REQUEST (MH_CODE, DO_CODE, SCD_DATE, SCC_STATUS) VALUES ('LN', 'L-D5', NOW(), 'P')")
+        Using client = app.SignedInClient("L-U1", "LN", "L-D5")
+            Dim answer As String = app.Ask(client, "EMR_GetNotifications", "docode=L-D5&From=NS&NSCode=L-NS1&OuCode=L-OU1&VsdDate=01/01/2026")
+            Assert.Matches(Card("DivNSPendMedReq", 1), answer)
+            Assert.Matches("id ='PendingShiftRequestView' class='NotificationCard' title='Requested Shift Request'[^>]* data-count='1'", answer)
+            Assert.Matches("id ='PendingShiftRequestView' class='NotificationCard' title='Arrived Shift Request'[^>]* data-count='2'", answer)
+            Assert.Matches(Card("SampleRejectedStatus", 1), answer)
+            Assert.Matches(Card("InvestigationResultView", 0), answer)
+            Assert.Matches(Card("DivRecallKits", 1), answer)
+            Assert.Matches(Card("DivOPStopConsult", 1), app.Ask(client, "EMR_GetNotifications", "docode=L-D5&From=OUTPAT&VsdDate=01/01/2026"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ComplaintAndExaminationTemplatesOfTheDoctorAndTheirTypes()
+        app.Sql("INSERT INTO TEMPLATE_MASTER (TMC_TYPE, TMC_DESC, TMC_KEYWORD, TMC_STATUS, DO_CODE) VALUES ('L-CO', 'L cough for days', 'LCGH', 'A', NULL), ('L-EX', 'L chest clear', 'LCHS', 'N', 'L-D6'), ('L-EX', 'L chest of another', 'LCHO', 'N', 'L-D7'), ('L-OT', 'L chest other type', 'LCOT', 'N', NULL)")
+        Using client = app.SignedInClient("L-U1", "LH", "L-D6")
+            Dim answer As String = app.Ask(client, "EMR-CompaintExamTemplate", "Word=L c&Type=L-CO,L-EX&DoCode=L-D6&From=OP")
+            Assert.Contains("InsertEMRTemplate('L cough for days','LCGH','A');", answer)
+            Assert.Contains("InsertEMRTemplate('L chest clear','LCHS','N');", answer)
+            Assert.DoesNotContain("another", answer)
+            Assert.DoesNotContain("other type", answer)
+            Assert.Equal("", app.Ask(client, "EMR-CompaintExamTemplate", "Word=zzq&Type=L-CO&DoCode=L-D6&From=OP"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MedicalDictionaryAndEmrTemplatePageMethodsAnswerTheirWords()
+        app.Sql("INSERT INTO MEDICAL_DICTIONARY (MDC_WORD) VALUES ('lmyalgia'), ('lmyopia'), ('lnausea')")
+        app.Sql("INSERT INTO TEMPLATE_MASTER (TMC_TYPE, TMC_DESC, TMC_KEYWORD) VALUES ('L-PM', 'L knee swelling', 'LKNEE')")
+        Using client = app.SignedInClient("L-U1", "LH", "L-D6")
+            Dim words As String = app.PageMethod(client, "MedicalDictionary", "{""paramData"":{""word"":""lmy""}}")
+            Assert.Equal("{""d"":[{""id"":""1"",""name"":""lmyalgia"",""title"":""lmyalgia"",""description"":""""},{""id"":""2"",""name"":""lmyopia"",""title"":""lmyopia"",""description"":""""}]}", words)
+            Dim templates As String = app.PageMethod(client, "GetEMRTemplate", "{""paramData"":{""Type"":""L-PM"",""word"":""#knee"",""From"":""OP"",""DoCode"":""L-D6""}}")
+            Assert.Equal("{""d"":[{""id"":""1"",""name"":""L knee swelling"",""title"":""LKNEE"",""description"":""""}]}", templates)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ModuleSessionCheckComparesTheCounterAndTheUser()
         Using client = app.SignedInClient("L-U1", "LH")

@@ -40,8 +40,15 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
-        Public Function GetEmrTemplate(ByVal sWord As String, ByVal value2 As String, ByVal sFrom As String, ByVal docode As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>
+        ''' The complaint and examination templates of the types (one code, or codes as a quoted list
+        ''' without its outer quotes, "A','B") for the doctor (their own and those of no doctor) whose
+        ''' text or keyword contains the word.
+        ''' </summary>
+        Public Function GetEmrTemplate(ByVal sWord As String, ByVal types As String, ByVal sFrom As String, ByVal docode As String) As DataTable
+            Return DataHelper.GetTable("SELECT TMC_DESC AS TMC_MAINDESC, TMC_KEYWORD, TMC_STATUS FROM TEMPLATE_MASTER WHERE FIND_IN_SET(TMC_TYPE, @p0) > 0 " &
+                "AND (DO_CODE IS NULL OR DO_CODE = '' OR DO_CODE = @p1) AND (UPPER(TMC_DESC) LIKE '%' || UPPER(NVL(@p2, '')) || '%' OR UPPER(TMC_KEYWORD) LIKE '%' || UPPER(NVL(@p2, '')) || '%') " &
+                "ORDER BY TMC_KEYWORD, TMC_DESC", Convert.ToString(types).Replace("','", ","), docode, sWord)
         End Function
 
         Public Function GetRefDoctors(ByVal word As String, ByVal value2 As String, ByVal value3 As String) As DataTable

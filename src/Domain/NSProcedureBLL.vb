@@ -2,8 +2,13 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class NSProcedureBLL
 
-        Public Function GetItems(ByVal value1 As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As Object, ByVal today As Date, ByVal value6 As String, ByVal value7 As String, ByVal value8 As Integer, ByVal querySample As String, ByVal ouCode As String, ByVal ns_Code As String, ByVal value12 As String) As DataTable
-            Throw New NotImplementedException()
+        ''' <summary>
+        ''' The samples of the outlet ouCode (and of the nursing station ns_Code when given) that the
+        ''' lab rejected from fromDate to toDate (whole days): the query SampleCount.
+        ''' </summary>
+        Public Function GetItems(ByVal value1 As String, ByVal value2 As String, ByVal value3 As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal value6 As String, ByVal value7 As String, ByVal value8 As Integer, ByVal querySample As String, ByVal ouCode As String, ByVal ns_Code As String, ByVal value12 As String) As DataTable
+            Return DataHelper.GetTable("SELECT SJ_SLNO, PT_NO, BMC_SLNO, SJD_DATE, SJC_REASON FROM SAMPLE_REJECTION WHERE OU_CODE = @p0 AND (@p1 = '' OR NS_CODE = @p1) AND SJD_DATE >= @p2 AND SJD_DATE < @p3 ORDER BY SJ_SLNO",
+                ouCode, ns_Code & "", fromDate.Date, toDate.Date.AddDays(1))
         End Function
 
         ''' <summary>The nursing stations (NURSING_STATION) whose name holds sWord.</summary>
