@@ -125,6 +125,26 @@ Public Class DoctorDeskTests
     End Sub
 
     <Fact>
+    Public Sub DietaryCallLeavesOutTheAppointmentCountsAndActions()
+        Dim desk As String = AskDesk("EMR-Op-App", "Screen=Op")
+        Assert.Contains("Today's Appointments", desk)
+        Assert.Contains("id='imgBeingSeen'", desk)
+        Dim dietary As String = AskDesk("EMR-Op-App", "Screen=Op&CallFrom=Dietary")
+        Assert.Contains("Mr. RAVI KUMAR", dietary)
+        Assert.DoesNotContain("Today's Appointments", dietary)
+        Assert.DoesNotContain("id='imgBeingSeen'", dietary)
+        Assert.Matches("<div class='SummaryCount'>4</div>\s*<div class='SummaryNote'><b class='DocName'>Total Out-Patients</b></div>", dietary)
+    End Sub
+
+    <Fact>
+    Public Sub ReferenceListShowsThePatientsReferredToTheDoctor()
+        Dim answer As String = AskDesk("EMR-Op-App", "Screen=Ip&RefList=Y")
+        Assert.Contains("data-visitno='A5-IP3' data-ptno='A5-P3'", answer)
+        Assert.Contains(">Reference</Div>", answer)
+        Assert.DoesNotContain("A5-P1", answer)
+    End Sub
+
+    <Fact>
     Public Sub CareDeskEmergencyAndObservationLists()
         Dim er As String = AskDesk("CDGetCaredeskPatients", "Doccode=A5-D1&Screen=Op&UserCode=A5-U1&PageCode=ERLIST&TriageCat=A5T")
         Assert.Contains("Mr. MOHAN LAL", er)
