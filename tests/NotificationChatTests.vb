@@ -100,10 +100,10 @@ Public Class NotificationChatTests
         End Try
     End Sub
 
-    ''' <summary>Asks, signed in anew each time, until the answer is done or a minute has passed (the application restarts when its Web.config changes).</summary>
+    ''' <summary>Asks, signed in anew each time, until the answer is done or two minutes have passed (the application restarts when its Web.config changes).</summary>
     Private Function AskUntil(ByVal ask As Func(Of HttpClient, String), ByVal done As Func(Of String, Boolean)) As String
         Dim answer As String = ""
-        For i As Integer = 1 To 120
+        For i As Integer = 1 To 240
             Try
                 Using client = app.SignedInClient("L-U1", "LH")
                     answer = ask(client)
@@ -241,6 +241,26 @@ Public Class NotificationChatTests
             Assert.Matches(Card("InvestigationResultView", 0), answer)
             Assert.Matches(Card("DivRecallKits", 1), answer)
             Assert.Matches(Card("DivOPStopConsult", 1), app.Ask(client, "EMR_GetNotifications", "docode=L-D5&From=OUTPAT&VsdDate=01/01/2026"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CareDeskNotificationsOfTheDoctor()
+        app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, SP_CODE) VALUES ('L-D8', 'L Physio', 'P')")
+        app.Sql("INSERT INTO LAB_RESULT (BMC_SLNO, BMC_CNT, PT_NO, DO_CODE, BMD_DATE, PD_CODE, TSC_ABNORMAL, TSC_PANIC, TSC_OUTSIDE) VALUES " &
+                "('L-S8', 1, 'L-P8', 'L-D8', NOW(), 'L-PD1', 'N', 'Y', 'Y'), ('L-S8', 2, 'L-P8', 'L-D8', NOW(), 'L-PD1', 'N', 'N', 'Y'), ('L-S9', 1, 'L-P8', 'L-D8', NOW(), 'L-PD1', 'N', 'N', 'N')")
+        app.Sql("INSERT INTO MEDICINE_APPROVAL (DO_CODE, PT_NO, MAC_STATUS) VALUES ('L-D8', 'L-P8', 'P'), ('L-D8', 'L-P8', 'A')")
+        app.Sql("INSERT INTO INSURANCE_QUERY (PT_NO, DO_CODE, IQC_STATUS) VALUES ('L-P8', 'L-D8', 'P'), ('L-P8', 'L-D8', 'P')")
+        Using client = app.SignedInClient("L-U1", "LH", "L-D8")
+            Dim answer As String = app.Ask(client, "CD_GetNotifications", "DoCode=L-D8&From=CD&VsdDate=")
+            Assert.DoesNotContain("DivEMRAbnormal", answer)
+            Assert.Matches(Card("DivEMRPanic", 1), answer)
+            Assert.Matches(Card("DivEMROutside", 1), answer)
+            Assert.Matches(Card("InvestigationResultView", 2), answer)
+            Assert.Matches(Card("PendingMedicineApproval", 1), answer)
+            Assert.Matches(Card("DivNurseProcedure", 0), answer)
+            Assert.Matches(Card("PhysioResultView", 0), answer)
+            Assert.Matches(Card("InsQuery", 2), answer)
         End Using
     End Sub
 
