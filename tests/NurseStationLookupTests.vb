@@ -88,6 +88,27 @@ Public Class NurseStationLookupTests
     End Sub
 
     <Fact>
+    Public Sub BedAllocationForAVipFollowsTheHospitalsMultipleOccupancy()
+        app.Sql("INSERT INTO NURSING_STATION (NS_CODE, NSC_DESC, OU_CODE) VALUES ('J-NSV', 'J Vip Ward', 'J-OUV')")
+        app.Sql("INSERT INTO ROOM_TYPE (RT_CODE, RTC_DESC, RC_CODE) VALUES ('J-RTV', 'J Royal', 'J-RCV')")
+        app.Sql("INSERT INTO BED (BD_CODE, BDC_NO, RT_CODE, NS_CODE, BDC_OCCUP, BDC_SHAREDBED) VALUES ('J-BV1', 'JV01', 'J-RTV', 'J-NSV', 'O', 'Y'), ('J-BV2', 'JV02', 'J-RTV', 'J-NSV', 'A', 'N')")
+        app.Sql("INSERT INTO RMALL (BD_CODE, IP_NO, PT_NO, RMC_OCCUPBY) VALUES ('J-BV1', 'J-IPV0', 'J-PV0', 'P')")
+        app.Sql("INSERT INTO PATIENT (PT_NO, PTC_PTNAME, PTTYPE) VALUES ('J-PV1', 'J Vip', 'VI')")
+        app.Sql("INSERT INTO IP_PARAMETERS (MH_CODE, IPC_BED) VALUES ('J-HV', 'Y'), ('J-HN', 'N')")
+        Dim query As String = "Seach_Data=JV0&callfrom=BEDALLOC&ptno=J-PV1&AllBed=&NsCode=J-NSV"
+        Using client = app.SignedInClient(hoCode:="J-HV")
+            Dim answer As String = app.Ask(client, "NS-BedTypeSearch", query)
+            Assert.Contains("<td data-bedcode='J-BV1' data-sharedbed='Y' data-multioccup='Y' data-roomcategory='J-RCV' data-roomtype='J-RTV' data-ShareZero='Y'", answer)
+            Assert.Contains("<b class='SharedBed' style='float:left;'>S</b><img src='../img/Admit.png' style='float:left;right: 48px;' title='Occupied Bed'></img> </td></tr>", answer)
+        End Using
+        Using client = app.SignedInClient(hoCode:="J-HN")
+            Dim answer As String = app.Ask(client, "NS-BedTypeSearch", query)
+            Assert.Contains("<td data-bedcode='J-BV2' data-sharedbed='N' data-multioccup='N'", answer)
+            Assert.DoesNotContain("J-BV1", answer)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub BedReleaseByStanderBedsListsTheBystandersBeds()
         app.Sql("INSERT INTO NURSING_STATION (NS_CODE, NSC_DESC, OU_CODE) VALUES ('J-NS8', 'J Rose Ward', 'J-OU5')")
         app.Sql("INSERT INTO ROOM_TYPE (RT_CODE, RTC_DESC, RTC_ALIAS, RC_CODE) VALUES ('J-RT8', 'J Twin Room', 'J TWIN', 'J-RC8')")

@@ -95,6 +95,24 @@ Public Class NurseStationTests
     End Sub
 
     <Fact>
+    Public Sub CheckOutWaitsForTheGatePassWhereTheHospitalAsksForIt()
+        Doctor()
+        Ward("J-GP")
+        app.Sql("INSERT INTO NURSE_PARAM (OU_CODE, DISCHARGEDPATIENTS) VALUES ('J-GP-OU', 'Y')")
+        app.Sql("INSERT INTO IP_PARAMETERS (MH_CODE, IPC_PASSISSUE) VALUES ('J-GPH', 'Y')")
+        Bed("J-GP", "J-GP-B1", "O")
+        Bed("J-GP", "J-GP-B2", "O")
+        Admit("J-GP-IP1", "J-GP-P1", "J Pass", "J-GP-B1", curStatus:="DBC")
+        Admit("J-GP-IP2", "J-GP-P2", "J Nopass", "J-GP-B2", curStatus:="DBC")
+        app.Sql("INSERT INTO DISCHARGE_BILL (DMC_SLNO, IP_NO, DMD_DATE, DMN_PASSISSUE) VALUES ('J-GP-DM1', 'J-GP-IP1', NOW(), 1), ('J-GP-DM2', 'J-GP-IP2', NOW(), 0)")
+        Using client = app.SignedInClient(hoCode:="J-GPH")
+            Dim rows As String() = app.Ask(client, "NS-PatientList", "Ou_Code=J-GP-OU").Split(New String() {"<tr style='cursor:default'"}, StringSplitOptions.None)
+            Assert.Contains("title='Check Out'", rows.Single(Function(r) r.Contains("J Pass")))
+            Assert.DoesNotContain("title='Check Out'", rows.Single(Function(r) r.Contains("J Nopass")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub BedStatusTellsEachStateApart()
         Doctor()
         Ward("J-BS")
