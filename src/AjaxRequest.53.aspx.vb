@@ -49,6 +49,14 @@ Partial Class AjaxRequest
             Response.Write("Ajax Request GetPrescTemplates " & ex.Message)
         End Try
     End Sub
+    ''' <summary>Investigation templates (kind I) of the hospital: the doctor's, or every doctor's with ShowAll.</summary>
+    Private Sub GetProcedureTemplates(ByVal DoCode As String, ByVal ShowAll As Boolean)
+        GetPrescTemplates("I", Session("HoCode"), IIf(ShowAll, "", DoCode), "")
+    End Sub
+    ''' <summary>Special care templates (kind S) of the hospital: the doctor's, or every doctor's with ShowAll.</summary>
+    Private Sub GetSpecialcareTemplates(ByVal DoCode As String, ByVal ShowAll As Boolean)
+        GetPrescTemplates("S", Session("HoCode"), IIf(ShowAll, "", DoCode), "")
+    End Sub
     Private Sub EMR_GetPrescriptionTemplate(ByVal Type As String, ByVal DoCode As String)
         Dim objTable As DataTable
 

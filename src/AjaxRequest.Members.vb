@@ -234,20 +234,4 @@ Partial Public Class AjaxRequest
             "<tr><td></td><td><b>Right Eye</b></td><td><b>Left Eye</b></td></tr>" & vbCrLf & rows.ToString()
     End Function
 
-    Private Sub GetProcedureTemplates(ByVal DoCode As String, ByVal ShowAll As Boolean)
-        Throw New NotImplementedException()
-    End Sub
-
-    Private Sub GetSpecialcareTemplates(ByVal DoCode As String, ByVal ShowAll As Boolean)
-        Throw New NotImplementedException()
-    End Sub
-
-    Private Sub EMR_AllergyGetExternalMedicineList(ByVal Word As String, ByVal TextObj As String, ByVal DoCode As String)
-        Throw New NotImplementedException()
-    End Sub
-
-    Private Sub GetTemplateMedicines(ByVal TempCode As String, ByVal DoCode As String, ByVal sWord As String, ByVal Mode As String, ByVal GenericCode As String, ByVal PharmacyCode As String, ByVal ConsultType As String, ByVal OraConn As String)
-        Throw New NotImplementedException()
-    End Sub
-
 End Class

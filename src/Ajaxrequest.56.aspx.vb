@@ -67,7 +67,7 @@ Partial Class AjaxRequest
             End If
 
             If dt.Rows.Count > 0 Then
-                dt = dt.DefaultView.ToTable(True, "MEDICINENAME,")
+                dt = dt.DefaultView.ToTable(True)
                 sb.AppendLine("<Ul>")
             Else
                 sb.AppendLine("<Ul>")

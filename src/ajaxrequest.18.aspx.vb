@@ -270,6 +270,27 @@ Partial Public Class AjaxRequest
 
     End Sub
 
+    ''' <summary>
+    ''' The external medicines (generics when the box is the generic one) whose name holds the word,
+    ''' for the allergy boxes; each item calls InsertWord as EMR_Allergy's do.
+    ''' </summary>
+    Private Sub EMR_AllergyGetExternalMedicineList(ByVal Word As String, ByVal TextObj As String, ByVal DoCode As String)
+        Dim sMode As String = IIf(TextObj.EndsWith("Generic"), "GENERIC", "BRAND")
+        Dim dt As DataTable = New MedicineBLL().GetExternalMedicineItems(sMode, DoCode, False, "O", Word.ToUpper(), True, False, "", "", "")
+        Dim sbItems As New StringBuilder
+        sbItems.AppendLine("<Ul>")
+        For Each dr As DataRow In dt.Rows
+            If sMode = "GENERIC" Then
+                sbItems.AppendLine("<li><a href=""javascript:InsertWord('" & ToScriptArgument(dr("GenericName")) & "','" & Server.UrlEncode(dr("EMC_GEN_CODE").ToString()) & "','','','" & ToScriptArgument(TextObj) & "');"">" & GenFunction.HighlightWord(HttpUtility.HtmlEncode(dr("GenericName").ToString()), Word, "") & "</a></li>")
+            Else
+                sbItems.AppendLine("<li><a href=""javascript:InsertWord('" & ToScriptArgument(dr("GenericName")) & "','" & Server.UrlEncode(dr("EMC_GEN_CODE").ToString()) & "','" & ToScriptArgument(dr("ItemName")) & "','" & Server.UrlEncode(dr("ItemCode").ToString()) & "','" & ToScriptArgument(TextObj) & "');"">" & GenFunction.HighlightWord(HttpUtility.HtmlEncode(dr("ItemName").ToString()), Word, "") & "</a></li>")
+            End If
+        Next
+        If dt.Rows.Count = 0 Then sbItems.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
+        sbItems.AppendLine("</Ul>")
+        Response.Write(sbItems.ToString())
+    End Sub
+
     Private Sub EMR_LoadRefHospitals(ByVal Word As String)
         Dim oGF As New GenFunction
         Dim oEMRItemBLL As New EMRItemBLL
@@ -277,7 +298,7 @@ Partial Public Class AjaxRequest
         Dim sbItems As New StringBuilder
         Dim sItemName As String = ""
         Try
-
+            dt = oEMRItemBLL.GetRefHospitals(Word)
             If dt.Rows.Count > 0 Then sbItems.AppendLine("<Ul>")
             For Each dr As DataRow In dt.Rows
                 sItemName = HttpUtility.HtmlEncode(dr("RHC_DESC").ToString())

@@ -670,7 +670,7 @@ Partial Class AjaxRequest
                 Case "EMR_GetPendingInvestigation"
                     EMR_GetPendingInvestigation(Request("ptno"), Request("docode"), Request("OPIP"), Request("Status"))
                 Case "EMR_GetTemplateMedicines"
-                    GetTemplateMedicines(Request("TempCode"), Request("DoCode"), Request("sWord"), Request("Mode"), Request("GenericCode"), Request("PharmacyCode"), Request("ConsultType"), Request("OraConn"))
+                    GetTemplateMedicinesAll(Request("TempCode"), Request("DoCode"), Request("sWord"), Request("Mode"), Request("GenericCode"), Request("PharmacyCode"), Request("ConsultType"))
                 Case "EMR_GETLoadLabResult"
                     LoadLabResult(Request("FDate"), Request("TDate"))
                 Case "EMR_GetFavouriteProcResult"

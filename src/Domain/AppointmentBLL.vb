@@ -175,7 +175,11 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetCancelledAppointment(ByVal apBkSlNo As String) As DataTable
-            Throw New NotImplementedException()
+            ' A cancelled booking with who booked and cancelled it and when.
+            Return DataHelper.GetTable("SELECT A.APBK_PTNO AS ApBk_PtNo, A.APBK_PTNAME AS ApBk_PtName, C.USC_NAME AS CreatedUser, E.USC_NAME AS EditedUser, X.USC_NAME AS CancelledUser, " &
+                "TO_CHAR(A.APBK_APPCREATEDON, 'DD/MM/YYYY HH12:MI AM') AS ApBk_AppCreatedOn, TO_CHAR(A.APBK_CANCELLEDDATE, 'DD/MM/YYYY HH12:MI AM') AS ApBk_CancelledDate, A.APBK_APPCANCELREMARK AS ApBk_AppCancelRemark " &
+                "FROM APPOINTMENT A LEFT JOIN USERS C ON C.US_CODE = A.APBK_USERCODE LEFT JOIN USERS E ON E.US_CODE = A.APBK_EDITUSERCODE LEFT JOIN USERS X ON X.US_CODE = A.APBK_CANCELLEDBY " &
+                "WHERE A.APBK_SLNO = @p0 AND A.APBK_APPCANCEL = 'Y'", apBkSlNo & "")
         End Function
 
         ''' <summary>

@@ -11,7 +11,8 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetAyurvedaTechnicians(ByVal sword As String) As DataTable
-            Throw New NotImplementedException()
+            ' Employees marked as ayurveda technicians whose name holds the word.
+            Return DataHelper.GetTable("SELECT EM_CODE, EMC_NAME FROM EMPLOYEE WHERE EMC_AVTECH = 'Y' AND UPPER(EMC_NAME) LIKE CONCAT('%', UPPER(@p0), '%') ORDER BY EMC_NAME", sword & "")
         End Function
 
         ''' <summary>

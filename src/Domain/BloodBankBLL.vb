@@ -25,10 +25,11 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT SUPPLIERCODE, SUPPLIERNAME, ADDRESS, CONTACTNO FROM BB_BAG_SUPPLIER WHERE UPPER(SUPPLIERNAME) LIKE @p0 ORDER BY SUPPLIERNAME", SqlText.LikeWord(sWord))
         End Function
 
-        ''' <summary>Blood bags of the hospital issued to the patient (to any patient when ptno is empty) whose number holds the word.</summary>
+        ''' <summary>Blood bags of the hospital issued to the patient (to any patient when ptno is empty) whose number holds the word, with the donor, the patient's name and the request.</summary>
         Public Function GetBagNumberListForReactionNotes(ByVal sWord As String, ByVal ptno As String, ByVal hoCode As String) As DataTable
-            Return DataHelper.GetTable("SELECT BCSD_FINALBAGNO, BC_CODE, PT_NO, IP_NO FROM BB_COMPONENT_STOCK WHERE MH_CODE = @p0 AND PT_NO IS NOT NULL " &
-                "AND (@p1 = '' OR PT_NO = @p1) AND UPPER(BCSD_FINALBAGNO) LIKE @p2 ORDER BY BCSD_FINALBAGNO", If(hoCode, ""), If(ptno, ""), "%" & If(sWord, "").ToUpper() & "%")
+            Return DataHelper.GetTable("SELECT S.BCSD_FINALBAGNO, S.BC_CODE, S.PT_NO, S.IP_NO, S.BCSD_BLOODVOLUME, S.BBBD_DONORID, D.DNC_NAME, S.PT_NO AS BR_PATIENTID, P.PTC_PTNAME, " &
+                "S.BCSD_ASSIGNEDREQ AS BR_CODE, S.IP_NO AS BR_IPNO FROM BB_COMPONENT_STOCK S LEFT JOIN BB_DONOR D ON D.DNC_CODE = S.BBBD_DONORID LEFT JOIN PATIENT P ON P.PT_NO = S.PT_NO " &
+                "WHERE S.MH_CODE = @p0 AND S.PT_NO IS NOT NULL AND (@p1 = '' OR S.PT_NO = @p1) AND UPPER(S.BCSD_FINALBAGNO) LIKE @p2 ORDER BY S.BCSD_FINALBAGNO", If(hoCode, ""), If(ptno, ""), "%" & If(sWord, "").ToUpper() & "%")
         End Function
 
         ''' <summary>
@@ -44,7 +45,8 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetBagTypes(ByVal sWord As String, ByVal hoCode As String) As DataTable
-            Throw New NotImplementedException()
+            ' Blood bag types of the hospital whose name holds the word.
+            Return DataHelper.GetTable("SELECT BT_CODE, BTC_NAME FROM BB_BAG_TYPE WHERE MH_CODE = @p1 AND UPPER(BTC_NAME) LIKE CONCAT('%', UPPER(@p0), '%') ORDER BY BTC_NAME", sWord & "", hoCode & "")
         End Function
 
         ''' <summary>The lab technicians marked for the blood bank whose name holds sWord.</summary>

@@ -31,7 +31,9 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function LoadNurseProcedure(ByVal e As String, ByVal value2 As String, ByVal value3 As Integer) As DataTable
-            Throw New NotImplementedException()
+            ' Nursing procedures (PDC_NURSEPROC Y) that the given condition (" and PDC_DESC like ...")
+            ' keeps, at most value3.
+            Return DataHelper.GetTable("SELECT PD_CODE, PDC_DESC FROM PROCEDURES WHERE PDC_NURSEPROC = 'Y' " & e & " ORDER BY PDC_DESC LIMIT " & value3)
         End Function
 
     End Class

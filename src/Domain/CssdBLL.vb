@@ -27,11 +27,16 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetCssdKitsForIssue(ByVal value1 As String, ByVal outletCode As Object) As DataTable
-            Throw New NotImplementedException()
+            ' CSSD kits whose name holds the word; with an outlet, only those it has in stock.
+            Return DataHelper.GetTable("SELECT I.IT_CODE, I.ITC_DESC, I.ITN_ORIGINALMRP FROM ITEM_MASTER I WHERE I.ITC_CSSDKIT = 'Y' AND UPPER(I.ITC_DESC) LIKE CONCAT('%', UPPER(@p0), '%') " &
+                "AND (NVL(@p1, '') = '' OR EXISTS (SELECT 1 FROM ITEM_BATCH_STOCK S WHERE S.IT_CODE = I.IT_CODE AND S.OU_CODE = @p1 AND S.ITN_QTY > 0)) ORDER BY I.ITC_DESC", value1 & "", Convert.ToString(outletCode))
         End Function
 
         Public Function GetKitforOutlets(ByVal outlet As String, ByVal hoCode As String, ByVal word As String) As DataTable
-            Throw New NotImplementedException()
+            ' Batches of CSSD kits of the outlet (of the hospital) whose kit name holds the word.
+            Return DataHelper.GetTable("SELECT I.IT_CODE, I.ITC_DESC, S.ITC_BATCHNO, S.ITN_QTY, S.ITC_DOCNO, S.ITD_DOCDT, S.ITC_DOCTYPE, S.ITC_SLNO, S.OU_CODE " &
+                "FROM ITEM_BATCH_STOCK S JOIN ITEM_MASTER I ON I.IT_CODE = S.IT_CODE JOIN OUTLET O ON O.OU_CODE = S.OU_CODE " &
+                "WHERE I.ITC_CSSDKIT = 'Y' AND S.OU_CODE = @p0 AND O.MH_CODE = @p1 AND UPPER(I.ITC_DESC) LIKE CONCAT('%', UPPER(@p2), '%') ORDER BY I.ITC_DESC, S.ITC_BATCHNO", outlet & "", hoCode & "", word & "")
         End Function
 
         ''' <summary>The machines of the kind value1 (C: CSSD) whose name holds sFilter, with their schedule times.</summary>
@@ -41,7 +46,8 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetOutlets(ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            ' Outlets whose name holds the word, with whether they keep stock (OUC_STOCK Y).
+            Return DataHelper.GetTable("SELECT OU_CODE, OUC_DESC, NVL(OUC_STOCK, 'N') AS OUC_STOCK FROM OUTLET WHERE UPPER(OUC_DESC) LIKE CONCAT('%', UPPER(@p0), '%') ORDER BY OUC_DESC", sWord & "")
         End Function
 
         ''' <summary>The kits that the CSSD recalled from the requester reqFrom (NS, TH) and that are not returned yet.</summary>

@@ -3,7 +3,9 @@ Namespace Cylaza.Mediware.CAS.Domain
     Public Class DepartmentIssueBLL
 
         Public Function GeCSSDBatchDetailsForMedicine(ByVal medCode As String, ByVal ouCode As String) As DataTable
-            Throw New NotImplementedException()
+            ' Batches of the item in the outlet with their stock and expiry.
+            Return DataHelper.GetTable("SELECT ITC_BATCHNO, ITD_EXPDATE, ITC_DOCNO, ITD_DOCDT, ITC_DOCTYPE, ITN_QTY, ITC_SLNO, STC_BATCHNO, ITD_EXPDATE AS STD_EXPIRYDATE " &
+                "FROM ITEM_BATCH_STOCK WHERE IT_CODE = @p0 AND OU_CODE = @p1", medCode & "", ouCode & "")
         End Function
 
         ''' <summary>

@@ -15,7 +15,14 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetItems(ByVal doCode As String, ByVal bFavourite As Boolean, ByVal sFilter As String, ByVal sFilter2 As String, ByVal value5 As Integer, ByVal ptNo As String, ByVal visitNo As String, ByVal oPIP As String, ByVal value9 As String, ByVal entryMode As String) As DataTable
-            Throw New NotImplementedException()
+            ' Diagnoses whose description (sFilter) or code (sFilter2) holds the text, at most value5;
+            ' bFavourite: only the doctor's favourites.
+            Dim sSql As String = "SELECT D.IC_CODE, D.ICC_DESC, D.ICC_VERSION, D.IT_CODE, NVL(D.ICC_EXCLUDED, 'N') AS IcdExcluded FROM ICD D " &
+                "WHERE UPPER(D.ICC_DESC) LIKE CONCAT('%', UPPER(@p0), '%') AND UPPER(D.IC_CODE) LIKE CONCAT(UPPER(@p1), '%')"
+            If bFavourite Then sSql &= " AND EXISTS (SELECT 1 FROM ICD_FAV F WHERE F.DO_CODE = @p2 AND F.IC_CODE = D.IC_CODE AND F.ICC_VERSION = NVL(D.ICC_VERSION, ''))"
+            sSql &= " ORDER BY D.ICC_DESC"
+            If value5 > 0 Then sSql &= " LIMIT " & value5
+            Return DataHelper.GetTable(sSql, sFilter & "", sFilter2 & "", doCode & "")
         End Function
 
         ''' <summary>
@@ -28,7 +35,12 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function SaveFavourite(ByVal lstFav_Diag As List(Of Cylaza.Mediware.CAS.Core.DiagnosisDto)) As Boolean
-            Throw New NotImplementedException()
+            ' Adds (Favourite) or removes each diagnosis from the doctor's favourites.
+            For Each oDiag As Cylaza.Mediware.CAS.Core.DiagnosisDto In lstFav_Diag
+                DataHelper.Execute("DELETE FROM ICD_FAV WHERE DO_CODE = @p0 AND IC_CODE = @p1 AND ICC_VERSION = @p2", oDiag.Do_Code, oDiag.ICD_Code, oDiag.ICD_Version)
+                If oDiag.Favourite Then DataHelper.Execute("INSERT INTO ICD_FAV (DO_CODE, IC_CODE, ICC_VERSION) VALUES (@p0, @p1, @p2)", oDiag.Do_Code, oDiag.ICD_Code, oDiag.ICD_Version)
+            Next
+            Return True
         End Function
 
     End Class

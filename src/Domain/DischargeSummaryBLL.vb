@@ -3,7 +3,7 @@ Namespace Cylaza.Mediware.CAS.Domain
     Public Class DischargeSummaryBLL
 
         Public Sub DeletePatientFile(ByVal fileid As String)
-            Throw New NotImplementedException()
+            DataHelper.Execute("DELETE FROM DISCHARGE_SUMMARY_FILE WHERE DSF_SLNO = @p0", fileid & "")
         End Sub
 
         ''' <summary>The departments (of the hospital mhCode when given) whose name contains the filter.</summary>

@@ -89,7 +89,15 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetDeptWiseAvailDoctorsRefReq(ByVal sFilter As String, ByVal mhCode As String, ByVal refReqdate As Date) As DataTable
-            Throw New NotImplementedException()
+            ' As GetDeptWiseAvailDoctors, of the hospital, with whether the day is a leave day (DOCLEAVE)
+            ' or a non-consulting day (VW_DOCTOR.DOC_NONCON) of each doctor.
+            Dim sDay As String = refReqdate.ToString("ddd", Globalization.CultureInfo.InvariantCulture).ToUpper()
+            Return DataHelper.GetTable("SELECT DOCTOR.DO_CODE AS DoCode, DOCTOR.DOC_NAME AS DocName, department.DPC_DESC AS DepartmentName, " &
+                "CASE WHEN EXISTS (SELECT 1 FROM DOCLEAVE L WHERE L.DO_CODE = DOCTOR.DO_CODE AND L.DO_DATE = @p1 AND L.DOC_MHCODE = @p0) THEN 'Y' ELSE 'N' END AS LeaveDay, " &
+                "CASE WHEN EXISTS (SELECT 1 FROM VW_DOCTOR V WHERE V.DO_CODE = DOCTOR.DO_CODE AND V.MH_CODE = @p0 AND UPPER(V.DOC_NONCON) LIKE CONCAT('%', @p2, '%')) THEN 'Y' ELSE 'N' END AS NonConsultDay " &
+                "FROM DOCTOR JOIN SPECIALITY ON SPECIALITY.SP_CODE = DOCTOR.SP_CODE JOIN DEPARTMENT department ON department.DP_CODE = SPECIALITY.DP_CODE " &
+                "WHERE NVL(DOCTOR.DOC_STATUS, 'Y') = 'Y' AND (@p0 = '' OR EXISTS (SELECT 1 FROM VW_DOCTOR V WHERE V.DO_CODE = DOCTOR.DO_CODE AND V.MH_CODE = @p0)) " & sFilter & " ORDER BY DOCTOR.DOC_NAME",
+                mhCode & "", refReqdate.Date, sDay)
         End Function
 
         ''' <summary>The doctors among sDoctors (a comma list) that have token sessions, by name.</summary>

@@ -3,11 +3,14 @@ Namespace Cylaza.Mediware.CAS.Domain
     Public Class IPMedicineRequestBLL
 
         Public Function GetCommonMedPackage(ByVal searchVal As String) As DataTable
-            Throw New NotImplementedException()
+            ' Common medicine packages (order templates of kind C) whose description holds the word.
+            Return DataHelper.GetTable("SELECT CO_CODE, COC_DESC FROM ORDER_TEMPLATE WHERE COC_TYPE = 'C' AND UPPER(COC_DESC) LIKE CONCAT('%', UPPER(@p0), '%') ORDER BY COC_DESC", searchVal & "")
         End Function
 
         Public Function GetGenericsforNS(ByVal pharmacyCode As String, ByVal searchVal As String) As DataTable
-            Throw New NotImplementedException()
+            ' Generics whose name holds the word; with a pharmacy, only those it has in stock.
+            Return DataHelper.GetTable("SELECT G.CM_CODE, G.CMC_DESC FROM GENERIC G WHERE UPPER(G.CMC_DESC) LIKE CONCAT('%', UPPER(@p1), '%') " &
+                "AND (@p0 = '' OR G.CM_CODE IN (SELECT I.CM_CODE FROM ITEM_BATCH_STOCK S JOIN ITEM_MASTER I ON I.IT_CODE = S.IT_CODE WHERE S.OU_CODE = @p0 AND S.ITN_QTY > 0)) ORDER BY G.CMC_DESC", pharmacyCode & "", searchVal & "")
         End Function
 
         ''' <summary>IV fluids whose name or alias holds the word.</summary>

@@ -3,11 +3,13 @@ Namespace Cylaza.Mediware.CAS.Domain
     Public Class IPPrescriptionBLL
 
         Public Function GetDosageQty(ByVal freqCode As Integer) As Double
-            Throw New NotImplementedException()
+            ' The quantity a day of the frequency.
+            Return Val(Convert.ToString(DataHelper.GetScalar("SELECT DSN_QTY FROM DOSAGE_FREQUENCY WHERE DS_CODE = @p0", freqCode)))
         End Function
 
         Public Function GetMedicienStatuscount(ByVal iPNo As String, ByVal itemCode As String) As Object
-            Throw New NotImplementedException()
+            ' How many active prescriptions of the item the in-patient has.
+            Return DataHelper.GetScalar("SELECT COUNT(*) FROM IP_PRESCRIPTION WHERE IP_NO = @p0 AND IT_CODE = @p1 AND IPC_STATUS = 'A'", iPNo & "", itemCode & "")
         End Function
 
         ''' <summary>The in-patients' medicine requisitions raised from fromDate to toDate (whole days) and still pending.</summary>

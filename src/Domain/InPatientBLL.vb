@@ -30,7 +30,8 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetDischargeRequestDetails(ByVal ipno As String) As DataTable
-            Throw New NotImplementedException()
+            ' The latest discharge request of the admission.
+            Return DataHelper.GetTable("SELECT DISCH_REASON, REQ_DATE, DISCHARGE_DATE FROM DISCHARGE_REQUEST WHERE IP_NO = @p0 ORDER BY REQ_DATE DESC", ipno & "")
         End Function
 
         ''' <summary>

@@ -3,7 +3,11 @@ Namespace Cylaza.Mediware.CAS.Domain
     Public Class InvestigationBLL
 
         Public Function AddRemoveFavourites(ByVal pdCode As String, ByVal doCode As String, ByVal sMode As String, ByVal consultType As String, ByVal coCode As String) As Boolean
-            Throw New NotImplementedException()
+            ' Mode "0" adds the investigation to the doctor's favourites (for the consult type and
+            ' template); any other mode removes it.
+            DataHelper.Execute("DELETE FROM INVESTIGATION_FAV WHERE DO_CODE = @p0 AND PD_CODE = @p1 AND CONSULTTYPE = @p2", doCode & "", pdCode & "", consultType & "")
+            If sMode = "0" Then DataHelper.Execute("INSERT INTO INVESTIGATION_FAV (DO_CODE, PD_CODE, CONSULTTYPE, CO_CODE) VALUES (@p0, @p1, @p2, @p3)", doCode & "", pdCode & "", consultType & "", coCode & "")
+            Return True
         End Function
 
         ''' <summary>The procedure groups of a type (all types when value1 is empty) whose name contains the word.</summary>

@@ -3,7 +3,10 @@ Namespace Cylaza.Mediware.CAS.Domain
     Public Class LabResultBLL
 
         Public Function FavouriteProcResult(ByVal doCode As String, ByVal pt_no As String) As DataTable
-            Throw New NotImplementedException()
+            ' The patient's results of the doctor's favourite investigations, by collection time.
+            Return DataHelper.GetTable("SELECT R.PD_CODE, NVL(P.PDC_ALIAS, P.PDC_DESC) AS alias_name, R.BMD_DATE AS Bmd_coll, NVL(R.TSC_RESULT, R.TSN_RESULT) AS Result " &
+                "FROM LAB_RESULT R JOIN PROCEDURES P ON P.PD_CODE = R.PD_CODE " &
+                "WHERE R.PT_NO = @p1 AND R.PD_CODE IN (SELECT PD_CODE FROM INVESTIGATION_FAV WHERE DO_CODE = @p0) ORDER BY R.BMD_DATE, alias_name", doCode & "", pt_no & "")
         End Function
 
         ''' <summary>The differential count of a sample line.</summary>

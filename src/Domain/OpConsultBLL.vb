@@ -120,11 +120,16 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function GetPatientAppointmentNotes(ByVal ptno As String, ByVal dt As Date, ByVal bkslno As Double) As DataTable
-            Throw New NotImplementedException()
+            ' The remarks of the patient's booking (by its number, or else on the day).
+            Return DataHelper.GetTable("SELECT APBK_PTNO AS PT_NO, APBK_APPREMARKS AS PTC_REMARKS FROM APPOINTMENT WHERE APBK_PTNO = @p0 " &
+                "AND ((@p2 > 0 AND APBK_SLNO = @p2) OR (@p2 = 0 AND DATE(APBK_APPDATE) = @p1)) ORDER BY APBK_SLNO DESC", ptno & "", dt.Date, bkslno)
         End Function
 
         Public Function GetReferenceDetails(ByVal ptno As String, ByVal visitNo As String) As DataTable
-            Throw New NotImplementedException()
+            ' Who referred the patient in the visit: the doctor, his speciality, the hospital and when.
+            Return DataHelper.GetTable("SELECT D.DOC_NAME AS Doctor, S.SPC_DESC AS SpecialityName, H.MHC_NAME AS mhc_desc, R.REF_DATE AS CDate FROM DOCTOR_REFERENCE R " &
+                "JOIN DOCTOR D ON D.DO_CODE = R.DO_CODE LEFT JOIN SPECIALITY S ON S.SP_CODE = D.SP_CODE LEFT JOIN MULTI_HOSPITAL H ON H.MH_CODE = R.MH_CODE " &
+                "WHERE R.PT_NO = @p0 AND R.VISIT_NO = @p1 ORDER BY R.REF_DATE DESC", ptno & "", visitNo & "")
         End Function
 
     End Class

@@ -3,12 +3,12 @@ Namespace Cylaza.Mediware.CAS.Domain
     Public Class PatientFileBLL
 
         Public Sub DeletePatientFile(ByVal fileid As String, ByVal ptno As String)
-            Throw New NotImplementedException()
+            DataHelper.Execute("DELETE FROM PATIENT_FILE WHERE PFILEID = @p0 AND PT_NO = @p1", fileid & "", ptno & "")
         End Sub
 
-        ''' <summary>The HTTP base (SFC_HTTPPATH) under which the patient's scanned files are served.</summary>
+        ''' <summary>The HTTP base (SFC_HTTPPATH) under which the patient's scanned files are served, and the FTP store (path and sign-in) that keeps them.</summary>
         Public Function GetScannedFilePath(ByVal patientNo As String) As DataTable
-            Return DataHelper.GetTable("SELECT SFC_HTTPPATH FROM SCANNED_FILE_PATH WHERE PT_NO = @p0", patientNo)
+            Return DataHelper.GetTable("SELECT SFC_HTTPPATH, SFN_PATHID, SFC_FTPPATH, SFC_FTPPATHUSNAME, SFC_FTPPATHPWD FROM SCANNED_FILE_PATH WHERE PT_NO = @p0", patientNo)
         End Function
 
         ''' <summary>The patient's files of one category (PHY_FILE), oldest first.</summary>

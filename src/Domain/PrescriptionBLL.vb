@@ -3,7 +3,11 @@ Namespace Cylaza.Mediware.CAS.Domain
     Public Class PrescriptionBLL
 
         Public Function GetPrescriptionTemplate(ByVal value1 As String, ByVal mhCode As String, ByVal doCode As String, ByVal sWord As String) As DataTable
-            Throw New NotImplementedException()
+            ' Templates of the kind (COC_TYPE; any kind when empty) of the hospital whose description holds
+            ' the word: those of the doctor, or of every doctor when no doctor is given; with their creator.
+            Return DataHelper.GetTable("SELECT T.CO_CODE AS Co_code, T.COC_DESC AS Coc_desc, NVL(U.USC_NAME, T.US_CODE) AS username FROM ORDER_TEMPLATE T " &
+                "LEFT JOIN USERS U ON U.US_CODE = T.US_CODE WHERE (@p0 = '' OR T.COC_TYPE = @p0) AND T.MH_CODE = @p1 AND (@p2 = '' OR T.DO_CODE = @p2) " &
+                "AND UPPER(T.COC_DESC) LIKE CONCAT('%', UPPER(@p3), '%') ORDER BY T.COC_DESC", value1 & "", mhCode & "", doCode & "", sWord & "")
         End Function
 
         ''' <summary>
@@ -38,7 +42,8 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         Public Function PrescriptionTemplateAll(ByVal pt_no As String, ByVal tempCode As String, ByVal doCode As String, ByVal sWord As String, ByVal genericCode As Object, ByVal pharmacyCode As Object, ByVal consultType As Object, ByVal allergyDisp As Boolean) As DataTable
-            Throw New NotImplementedException()
+            ' The medicines of a template whose name holds the word, with the template's dosage.
+            Return MedicineBLL.MedicineList(doCode, False, Convert.ToString(genericCode), sWord, Convert.ToString(pharmacyCode), True, 0, False, "", False, tempCode & "")
         End Function
 
     End Class
