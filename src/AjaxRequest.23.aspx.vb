@@ -150,7 +150,7 @@ Partial Public Class AjaxRequest
                     End If
                     Dim aImgtypes() As String = strImgtypes.Split(",")
                     Dim query0 = From x In aImgtypes _
-                                Where x.Contains(dtFile("FTPFILENAME")) _
+                                Where x.Contains(ftpFileName) _
                                 Select x
 
                     Dim strImagVal As String

@@ -30,8 +30,10 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT DTN_NO, DTC_NAME, DTC_STATUS FROM DISCHARGE_TEMPLATE WHERE (NVL(@p0, '') = '' OR DP_CODE = @p0) AND UPPER(DTC_NAME) LIKE '%' || UPPER(NVL(@p1, '')) || '%' AND (NVL(@p2, 'N') <> 'Y' OR DTC_STATUS = 'Y') ORDER BY DTC_NAME", sDpcode, sWord, sActiveOnly)
         End Function
 
+        ''' <summary>The patient's files of the discharge summary (PATIENT_FILE.DS_SLNO), oldest first, with their category.</summary>
         Public Function Loadfile(ByVal pT_NO As String, ByVal dsslno As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataHelper.GetTable("SELECT F.PFILEID, F.FILENAME, F.FTPFILENAME, F.FILESIZE, F.FILETYPE, F.DOCDATE, F.DESCRIPTION, F.EDITDATE, F.PHY_SLNO AS PHYSLNO, C.PHC_DESC AS PHY_DESC" &
+                " FROM PATIENT_FILE F LEFT JOIN PHY_FILE C ON C.PHY_SLNO = F.PHY_SLNO WHERE F.PT_NO = @p0 AND F.DS_SLNO = @p1 ORDER BY F.PFILEID", pT_NO, dsslno)
         End Function
 
     End Class

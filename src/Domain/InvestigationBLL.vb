@@ -43,8 +43,30 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return CInt(DataHelper.GetScalar("SELECT COUNT(DISTINCT BMC_SLNO) FROM LAB_RESULT WHERE DO_CODE = @p0 AND NVL(BMC_DOCVIEWED, 'N') = 'N' AND (NVL(@p1, '') = '' OR PT_NO = @p1)", doCode, value2))
         End Function
 
+        ''' <summary>
+        ''' The investigation lines (LAB_RESULT) billed from fromDate to toDate (Date.MinValue: no
+        ''' bound), of the doctor and the patient when given, with the names of the procedure
+        ''' (PDC_DESC) and of the sub test (SUBPDC_DESC) and the result ("Pending" until there is
+        ''' one). Status 1: results still pending (TSC_CHECKED N); 5: abnormal and 6: panic results;
+        ''' any other: results ready that the doctor has not viewed. A nursing station keeps the
+        ''' patients in its beds now.
+        ''' </summary>
         Public Function GetResults(ByVal doCode As String, ByVal pt_no As String, ByVal value3 As String, ByVal value4 As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal status As Integer, ByVal nSCode As String, ByVal value9 As String, ByVal value10 As Object, ByVal value11 As String, ByVal value12 As Object, ByVal value13 As String, ByVal value14 As String) As DataTable
-            Throw New NotImplementedException()
+            Dim sStatus As String
+            Select Case status
+                Case 1 : sStatus = "L.TSC_CHECKED = 'N'"
+                Case 5 : sStatus = "L.TSC_CHECKED = 'Y' AND L.TSC_ABNORMAL = 'Y'"
+                Case 6 : sStatus = "L.TSC_CHECKED = 'Y' AND L.TSC_PANIC = 'Y'"
+                Case Else : sStatus = "L.TSC_CHECKED = 'Y' AND NVL(L.BMC_DOCVIEWED, 'N') = 'N'"
+            End Select
+            Return DataHelper.GetTable("SELECT L.PD_CODE, L.PT_NO, L.BMC_SLNO, L.BMC_CNT, L.TSC_PDCODESUB, P.PDC_DESC, NVL(SP.PDC_DESC, P.PDC_DESC) AS SUBPDC_DESC," &
+                " CASE WHEN L.TSC_CHECKED = 'N' THEN 'Pending' ELSE NVL(L.TSC_RESULT, CAST(L.TSN_RESULT AS CHAR)) END AS RESULT, L.PRD_DATE, L.BMD_DATE, L.TSD_CHECKDATE, L.DO_CODE" &
+                " FROM LAB_RESULT L LEFT JOIN PROCEDURES P ON P.PD_CODE = L.PD_CODE LEFT JOIN PROCEDURES SP ON SP.PD_CODE = L.TSC_PDCODESUB" &
+                " WHERE " & sStatus &
+                If(String.IsNullOrEmpty(doCode), "", " AND L.DO_CODE = @p0") & If(String.IsNullOrEmpty(pt_no), "", " AND L.PT_NO = @p1") &
+                If(fromDate = Date.MinValue, "", " AND L.BMD_DATE >= @p2") & If(toDate = Date.MinValue, "", " AND L.BMD_DATE < @p3") &
+                If(String.IsNullOrEmpty(nSCode), "", " AND L.PT_NO IN (SELECT I.PT_NO FROM IPADMISS I JOIN RMALL R ON R.IP_NO = I.IP_NO JOIN BED B ON B.BD_CODE = R.BD_CODE WHERE B.NS_CODE = @p4 AND R.RMD_RELESEDATE IS NULL)") &
+                " ORDER BY L.BMD_DATE, L.BMC_SLNO, L.PD_CODE, L.BMC_CNT", doCode, pt_no, fromDate.Date, toDate.Date.AddDays(1), nSCode)
         End Function
 
         ''' <summary>Nursing procedures whose name or alias holds the word.</summary>

@@ -13,9 +13,9 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "WHERE R.PT_NO = @p0 AND (@p1 = '' OR R.DO_CODE = @p1) ORDER BY R.DRD_DATE DESC", ptNo, If(docode, ""))
         End Function
 
-        ''' <summary>The patient ptNo (PATIENT), the photo also as PatientPhoto.</summary>
+        ''' <summary>The patient ptNo (PATIENT), the photo also as PatientPhoto and the salutation as PTC_TITLE.</summary>
         Public Function GetPatientById(ByVal ptNo As String, Optional ByVal value2 As String = "", Optional ByVal visitNo As String = "", Optional ByVal value4 As String = "", Optional ByVal value5 As String = "") As DataTable
-            Return DataHelper.GetTable("SELECT P.*, P.PTC_PHOTO AS PatientPhoto FROM PATIENT P WHERE P.PT_NO = @p0", ptNo)
+            Return DataHelper.GetTable("SELECT P.*, P.PTC_PHOTO AS PatientPhoto, S.SAC_ALIAS AS PTC_TITLE FROM PATIENT P LEFT JOIN SALUTATION S ON S.SA_CODE = P.SA_CODE WHERE P.PT_NO = @p0", ptNo)
         End Function
 
         ''' <summary>
