@@ -97,6 +97,8 @@ Public Class ClinicalFileTemplateTests
         Using c = Client()
             Assert.Equal("Prof:", app.Ask(c, "EMR-GetDoctorDefaultLabel", "DoCode=I-D7"))
             Assert.Equal("Dr:", app.Ask(c, "EMR-GetDoctorDefaultLabel", "DoCode=I-D8"))
+            ' A doctor without settings has no label: the page logs the failure and writes nothing.
+            Assert.Equal("", app.Ask(c, "EMR-GetDoctorDefaultLabel", "DoCode=I-DUNKNOWN"))
         End Using
     End Sub
 
@@ -306,6 +308,10 @@ Public Class ClinicalFileTemplateTests
             Assert.Contains(">Payer ID:PAY-2</div>", ip)
             Assert.Contains("<td style='width:10%' class='content'>POL-9</td>" & vbLf & "<td style='width:10%' class='content'>CARD-9</td>" & vbLf & "<td style='width:10%' class='content'>CLM-9</td>" & vbLf & "<td style='width:10%' class='content'>APR-9</td>", ip)
             Assert.DoesNotContain("POL-7", ip)
+            ' A to-date it can't read: the patient is shown, no bill is listed.
+            Dim badDate As String = app.Ask(c, "IN-GetSchemeInfo", "FromDate=01%2F03%2F2026&ToDate=31%2F13%2F2026&Scheme=I-SC2&pt_no=I-P2&IPNumber=I-IP2&InsuranceNo=I-PI1")
+            Assert.Contains("<div id='lblPatId' style='color: rgb(255, 0, 41);'>I-P2</div>", badDate)
+            Assert.DoesNotContain("tblIPSchemeInfo", badDate)
 
             Dim op As String = app.Ask(c, "IN-GetOPSchemeInfo", "ModuleName=OPC&ModuleNo=I-OB1&InsuranceNo=I-PI1&pt_no=I-P2")
             Assert.Contains(">Insurance:ISTAR HEALTH</div>", op)
