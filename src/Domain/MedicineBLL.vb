@@ -119,10 +119,12 @@ Namespace Cylaza.Mediware.CAS.Domain
         Friend Shared Function MedicineList(ByVal doCode As String, ByVal bFavourite As Boolean, ByVal genericCode As String, ByVal sWord As String, ByVal pharmacyCode As String, ByVal anyWhereSearch As Object, ByVal nMax As Integer, ByVal bHideNonSaleable As Boolean, ByVal schemeCode As String, ByVal bPharmacyWise As Boolean, Optional ByVal tempCode As String = "") As DataTable
             Dim bAnyWhere As Boolean = False
             Boolean.TryParse(Convert.ToString(anyWhereSearch), bAnyWhere)
+            ' The row that gives the dosage defaults: the template's (D) or the doctor's favourite (F).
+            Dim d As String = If(tempCode = "", "F", "D")
             Dim sSql As String = "SELECT I.IT_CODE AS ItemCode, I.ITC_DESC AS ItemName, I.ITC_DESC AS MedicineName, I.CM_CODE AS GenericCode, G.CMC_DESC AS GenericName, " &
                 "I.ITC_STRENGTH AS Strength, I.ITN_ORIGINALMRP AS MRP, G.CMC_DOUBLEVERIFICATION, I.ITC_HIGHVALUE AS HighValue, " &
-                "D.DS_CODE AS FREQUENCYCODE, Q.DSC_ALIAS AS FREQUENCY, Q.FM_CODE AS FMCODE, Q.DSC_FIRSTDOSE AS firstDoseTime, " &
-                "D.PERIODTYPE, D.PERIOD, D.DOSAGE, D.RM_CODE, R.RMC_DESC AS REMARKS, I.UT_CODE AS UOMCode, U.UTC_DESC AS UOM, " &
+                d & ".DS_CODE AS FREQUENCYCODE, Q.DSC_ALIAS AS FREQUENCY, Q.FM_CODE AS FMCODE, Q.DSC_FIRSTDOSE AS firstDoseTime, " &
+                d & ".PERIODTYPE, " & d & ".PERIOD, " & d & ".DOSAGE, " & d & ".RM_CODE, R.RMC_DESC AS REMARKS, I.UT_CODE AS UOMCode, U.UTC_DESC AS UOM, " &
                 "I.MR_CODE AS RouteCode, M.MR_DESC AS Route, C.MEDCATDESC AS CATAGORY, C.MCC_ALIAS AS CATGALIAS, " &
                 "CASE WHEN F.IT_CODE IS NULL THEN '0' ELSE '1' END AS favourite, I.ITC_ISCONSUMABLE AS ISCONSUMABLE, I.ITC_MEDICINE, " &
                 "CASE WHEN SI.IT_CODE IS NULL THEN 'N' ELSE 'Y' END AS Scheme, CASE WHEN I.ITC_DRUGDBCODE IS NULL THEN 'N' ELSE 'Y' END AS InDrugList, " &
@@ -131,12 +133,11 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "FROM ITEM_MASTER I LEFT JOIN GENERIC G ON G.CM_CODE = I.CM_CODE " &
                 "LEFT JOIN MEDICINE_FAV F ON F.IT_CODE = I.IT_CODE AND F.DO_CODE = @p0 " &
                 If(tempCode = "", "", "JOIN ORDER_TEMPLATE_ITEM D ON D.IT_CODE = I.IT_CODE AND D.CO_CODE = @p5 ") &
-                "LEFT JOIN DOSAGE_FREQUENCY Q ON Q.DS_CODE = D.DS_CODE LEFT JOIN MEDICINE_REMARKS R ON R.RM_CODE = D.RM_CODE " &
+                "LEFT JOIN DOSAGE_FREQUENCY Q ON Q.DS_CODE = " & d & ".DS_CODE LEFT JOIN MEDICINE_REMARKS R ON R.RM_CODE = " & d & ".RM_CODE " &
                 "LEFT JOIN UNIT U ON U.UT_CODE = I.UT_CODE LEFT JOIN MEDICINE_ROUTE M ON M.MR_CODE = I.MR_CODE " &
                 "LEFT JOIN MED_CATEGORY C ON C.MEDCATCODE = I.MC_CODE " &
                 "LEFT JOIN SCHEME_ITEM SI ON SI.IT_CODE = I.IT_CODE AND SI.SCHEMECODE = @p4 " &
                 "WHERE I.ITC_MEDICINE = 'Y' AND UPPER(I.ITC_DESC) LIKE UPPER(@p1)"
-            If tempCode = "" Then sSql = sSql.Replace("D.", "F.") ' no template: the defaults are those of the favourite row
             If bFavourite Then sSql &= " AND F.IT_CODE IS NOT NULL"
             If Len(genericCode) > 0 Then sSql &= " AND I.CM_CODE = @p3"
             If bHideNonSaleable Then sSql &= " AND NVL(I.ITC_SALEABLE, 'Y') <> 'N'"
