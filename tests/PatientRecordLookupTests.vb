@@ -134,8 +134,8 @@ Public Class PatientRecordLookupTests
 
     <Fact>
     Public Sub ProcedureResultShowsWhenThePatientHasFiles()
-        app.Sql("INSERT INTO PHY_FILE (PHY_SLNO, PHC_DESC, PHC_FOLDERNAME) VALUES ('H-PF1', 'HPROCRESULT', 'hfolder1')")
-        app.Sql("INSERT INTO PATIENT_FILE (PT_NO, PHY_SLNO, FILENAME, FTPFILENAME) VALUES ('H-PT10', 'H-PF1', 'ecg.pdf', 'f1.pdf')")
+        app.Sql("INSERT INTO PHY_FILE (PHY_SLNO, PHC_DESC, PHC_FOLDERNAME) VALUES ('9401', 'HPROCRESULT', 'hfolder1')")
+        app.Sql("INSERT INTO PATIENT_FILE (PT_NO, PHY_SLNO, FILENAME, FTPFILENAME) VALUES ('H-PT10', '9401', 'ecg.pdf', 'f1.pdf')")
         Using c = Client()
             Assert.Contains("Procedure Result</div>", app.Ask(c, "LoadProcedureResultPage", "PtNo=H-PT10"))
             Assert.Equal("", app.Ask(c, "LoadProcedureResultPage", "PtNo=H-PT99"))
@@ -144,10 +144,10 @@ Public Class PatientRecordLookupTests
 
     <Fact>
     Public Sub PatientFileListsTheFilesImagesAsViewerLinks()
-        app.Sql("INSERT INTO PHY_FILE (PHY_SLNO, PHC_DESC, PHC_FOLDERNAME) VALUES ('H-PF2', 'HSCANS', 'hscans')")
-        app.Sql("INSERT INTO PATIENT_FILE (PT_NO, PHY_SLNO, FILENAME, FTPFILENAME, FILESIZE, FILETYPE, DESCRIPTION) VALUES ('H-PT11', 'H-PF2', 'chest.jpg', 'h1.jpg', 12, 'IMAGE', 'HXRAY'), ('H-PT11', 'H-PF2', 'report.pdf', 'h2.pdf', 30, 'DOC', 'HREPORT')")
+        app.Sql("INSERT INTO PHY_FILE (PHY_SLNO, PHC_DESC, PHC_FOLDERNAME) VALUES ('9402', 'HSCANS', 'hscans')")
+        app.Sql("INSERT INTO PATIENT_FILE (PT_NO, PHY_SLNO, FILENAME, FTPFILENAME, FILESIZE, FILETYPE, DESCRIPTION) VALUES ('H-PT11', '9402', 'chest.jpg', 'h1.jpg', 12, 'IMAGE', 'HXRAY'), ('H-PT11', '9402', 'report.pdf', 'h2.pdf', 30, 'DOC', 'HREPORT')")
         Using c = Client()
-            Dim answer As String = app.Ask(c, "EMR-PatientFile", "PT_NO=H-PT11&physlno=H-PF2")
+            Dim answer As String = app.Ask(c, "EMR-PatientFile", "PT_NO=H-PT11&physlno=9402")
             Assert.Contains("href='exec:IMGVIEWER /App_Data/PatientFiles/H-PT11/hscans/h1.jpg'>chest.jpg</a>", answer)
             Assert.Contains("data-filename='report.pdf' data-category='HSCANS' class='ftpfile '>report.pdf</div>", answer)
             Assert.Contains(">12 KB</td>", answer)
@@ -155,6 +155,10 @@ Public Class PatientRecordLookupTests
             Dim all As String = app.Ask(c, "EMR-PatientFile", "PT_NO=H-PT11&physlno=")
             Assert.Contains("File category</th>", all)
             Assert.Contains("<td style='font-weight:bold;'>HSCANS</td>", all)
+            app.Sql("INSERT INTO PATIENT_FILE (PT_NO, PHY_SLNO, FILENAME, FTPFILENAME, DS_SLNO) VALUES ('H-PT11', '9402', 'summary.png', 'h3.png', 'H-DS1')")
+            Dim ds As String = app.Ask(c, "EMR-PatientFile", "PT_NO=H-PT11&physlno=&CallFrom=DS&dsslno=H-DS1")
+            Assert.Contains("href='exec:IMGVIEWER /App_Data/PatientFiles/H-PT11/hscans/h3.png'>summary.png</a>", ds)
+            Assert.DoesNotContain("chest.jpg", ds)
         End Using
     End Sub
 

@@ -42,4 +42,19 @@ Public Class TheatreAndNursingLookupTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub IcdListListsTheCodesBeginningWithTheFilterAndTheFavouritesWhenAsked()
+        app.Sql("INSERT INTO ICD (IC_CODE, ICC_DESC, ICC_VERSION) VALUES ('HZ91', 'HICDDESCONE', ''), ('HZ92', 'HICDDESCTWO', ''), ('HX91', 'HICDOTHER', '')")
+        app.Sql("INSERT INTO ICD_FAV (DO_CODE, IC_CODE, ICC_VERSION) VALUES ('H-ICD1', 'HZ92', '')")
+        Using client = app.SignedInClient("H-U1", "H-HO1", "H-D1")
+            Dim answer As String = app.Ask(client, "EMR-GetICDList", "DoCode=H-ICD1&Favourite=false&Filter=HZ9")
+            Assert.Contains("InsertICD('HZ91', 'HICDDESCONE');"">", answer)
+            Assert.Contains("<span style='color:red'>HZ9</span>1", answer)
+            Assert.DoesNotContain("HX91", answer)
+            Dim favourites As String = app.Ask(client, "EMR-GetICDList", "DoCode=H-ICD1&Favourite=true&Filter=HZ9&ctrlId=txtI")
+            Assert.Contains("InsertICD('HZ92', 'HICDDESCTWO', 'txtI');", favourites)
+            Assert.DoesNotContain("HZ91", favourites)
+        End Using
+    End Sub
+
 End Class
