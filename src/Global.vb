@@ -1,4 +1,6 @@
-' The application class that Global.asax names; ApplicationInstance returns it.
+' The application class that ApplicationInstance casts to: the class that ASP.NET compiles a
+' Global.asax into has this name, so a Global.asax can't name it here (the two would clash) and
+' the application runs as a plain HttpApplication. Nothing calls ApplicationInstance.
 Namespace ASP
 
     Public Class global_asax
