@@ -86,6 +86,19 @@ Public Class NotificationChatTests
     End Sub
 
     <Fact>
+    Public Sub DrugInteractionWarnsOfTheDiagnosesOfAnOutPatientConsultation()
+        app.Sql("INSERT INTO DRUGDB_MAPPING (DM_TYPE, DM_ITEMCODE, DM_EXTERNAL, DRUGDBCODE) VALUES ('generic', 'L-G6', 'N', 'DB-IBUP')")
+        app.Sql("INSERT INTO PATIENT (PT_NO, PTC_SEX, PTN_YEARAGE, PTN_MONTHAGE, PTN_DAYAGE) VALUES ('L-P7', 'M', 50, 0, 0)")
+        app.Sql("INSERT INTO ICD (IC_CODE, ICC_DESC, ICC_VERSION) VALUES ('K26.9', 'L duodenal ulcer', '10')")
+        app.Sql("INSERT INTO PATIENT_DIAGNOSIS (PT_NO, OPN_KEY, DO_CODE, ICD_CODE) VALUES ('L-P7', 9401, 'L-D9', 'K26.9')")
+        Using client = app.SignedInClient("L-U1", "LH")
+            Dim request As String = "{""druginteractionRequest"":{""genericCodes"":[""L-G6""],""patientProfile"":{""patientId"":""L-P7"",""encounterType"":""{0}"",""encounterID"":""9401"",""doctorCode"":""L-D9""}}}"
+            Assert.Contains("Ibuprofen\u003c/td\u003e\u003ctd\u003eContraindicated\u003c/td\u003e\u003ctd\u003eDiagnosis K26.9.", app.PageMethod(client, "GetDrugInteraction", request.Replace("{0}", "OP")))
+            Assert.Contains("No interactions found.", app.PageMethod(client, "GetDrugInteraction", request.Replace("{0}", "IP")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DrugDatabaseMethodsTellWhenItIsNotConfigured()
         Dim config As String = Path.Combine(app.Root, "Web.config")
         Dim original As String = File.ReadAllText(config)
@@ -261,6 +274,50 @@ Public Class NotificationChatTests
             Assert.Matches(Card("DivNurseProcedure", 0), answer)
             Assert.Matches(Card("PhysioResultView", 0), answer)
             Assert.Matches(Card("InsQuery", 2), answer)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NurseStationNotificationsCountTheResultsOfItsPatients()
+        app.Sql("INSERT INTO BED (BD_CODE, BDC_NO, NS_CODE) VALUES ('L-B1', 'L1', 'L-NS2')")
+        app.Sql("INSERT INTO IPADMISS (IP_NO, PT_NO) VALUES ('L-IP5', 'L-P9')")
+        app.Sql("INSERT INTO RMALL (BD_CODE, IP_NO, PT_NO) VALUES ('L-B1', 'L-IP5', 'L-P9')")
+        app.Sql("INSERT INTO LAB_RESULT (BMC_SLNO, BMC_CNT, PT_NO, BMD_DATE, PD_CODE, TSC_CHECKED, TSC_ABNORMAL, TSC_PANIC, TSC_OUTSIDE) VALUES " &
+                "('L-S10', 1, 'L-P9', NOW(), 'L-PD1', 'Y', 'Y', 'Y', 'N'), ('L-S10', 2, 'L-P9', NOW(), 'L-PD2', 'Y', 'Y', 'N', 'N'), " &
+                "('L-S11', 1, 'L-P9', NOW(), 'L-PD3', 'Y', 'N', 'N', 'Y'), ('L-S12', 1, 'L-P10', NOW(), 'L-PD1', 'Y', 'Y', 'Y', 'Y')")
+        Using client = app.SignedInClient("L-U1", "LH")
+            Dim answer As String = app.Ask(client, "NS_GetNotifications", "From=NS&NS_Code=L-NS2")
+            Assert.Matches("id ='DivEMRAbnormal'.*?<span class='Datacount'>2</span>", answer)
+            Assert.Matches("id ='DivEMRPanic'.*?<span class='Datacount'>1</span>", answer)
+            Assert.Matches("id ='DivEMROutside'.*?<span class='Datacount'>1</span>", answer)
+            Assert.Equal("", app.Ask(client, "NS_GetNotifications", "From=NS&NS_Code=L-NS9"))
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("", "", "N", "InsertFrequency('L BD','9801','');")>
+    <InlineData("", "txtFreq", "N", "InsertFrequency('L BD','9801','txtFreq','');")>
+    <InlineData("Y", "", "N", "InsertMultiDosageFrequency('L BD','9801','');")>
+    <InlineData("Y", "txtFreq", "Y", "InsertMultiDosageFrequency('L REG','9801','txtFreq','');")>
+    Public Sub PrescriptionFrequenciesWriteTheCallOfTheirControl(ByVal multiDosage As String, ByVal controlId As String, ByVal regional As String, ByVal expected As String)
+        app.Sql("INSERT INTO DOSAGE_FREQUENCY (DS_CODE, DSC_ALIAS, DSC_REGALIAS) VALUES ('9801', 'L BD', 'L REG') ON DUPLICATE KEY UPDATE DSC_ALIAS = 'L BD'")
+        Using client = app.SignedInClient("L-U1", "LH", "L-D9")
+            Dim answer As String = app.Ask(client, "EMR_PrescFrequencies", "Filter=L B&MultiDosage=" & multiDosage & "&controlId=" & controlId & "&PrescRegLang=" & regional & "&DoCode=L-D9&bFavourite=True")
+            Assert.Contains(expected, answer)
+            Assert.StartsWith("<Ul>", answer)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PrescriptionFrequenciesOfTheDoctorsFavourites()
+        app.Sql("INSERT INTO DOSAGE_FREQUENCY (DS_CODE, DSC_ALIAS) VALUES ('9802', 'L QID'), ('9803', 'L QDS')")
+        app.Sql("INSERT INTO FREQUENCY_FAV (DO_CODE, DS_CODE) VALUES ('L-D9', 9802)")
+        Using client = app.SignedInClient("L-U1", "LH", "L-D9")
+            Dim favourites As String = app.Ask(client, "EMR_PrescFrequencies", "Filter=L Q&DoCode=L-D9&bFavourite=False")
+            Assert.Contains("'L QID','9802'", favourites)
+            Assert.DoesNotContain("L QDS", favourites)
+            Assert.Contains("L QDS", app.Ask(client, "EMR_PrescFrequencies", "Filter=L Q&DoCode=L-D9&bFavourite=True"))
+            Assert.Equal("", app.Ask(client, "EMR_PrescFrequencies", "Filter=zzq&DoCode=L-D9&bFavourite=True"))
         End Using
     End Sub
 
