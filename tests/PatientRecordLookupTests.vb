@@ -122,6 +122,21 @@ Public Class PatientRecordLookupTests
     End Sub
 
     <Fact>
+    Public Sub TemplateProceduresMarkThoseMappedToTodaysDiagnosesOfTheAdmission()
+        app.Sql("INSERT INTO ORDER_TEMPLATE (CO_CODE, COC_DESC, COC_TYPE, MH_CODE) VALUES ('H-CO3', 'HTEMPLATEICD', 'I', 'H-HO1')")
+        app.Sql("INSERT INTO ORDER_TEMPLATE_ITEM (CO_CODE, PD_CODE) VALUES ('H-CO3', 'H-PD4'), ('H-CO3', 'H-PD5')")
+        app.Sql("INSERT INTO PROCEDURES (PD_CODE, PDC_DESC) VALUES ('H-PD4', 'HPROCMAPPED'), ('H-PD5', 'HPROCPLAIN')")
+        app.Sql("INSERT INTO IP_CONSULT (IP_NO, PT_NO, DO_CODE, VSD_DATE) VALUES ('H-IP1', 'H-PT14', 'H-ID1', NOW())")
+        app.Sql("INSERT INTO PATIENT_DIAGNOSIS (PT_NO, IP_NO, DO_CODE, ICD_CODE) VALUES ('H-PT14', 'H-IP1', 'H-ID1', 'HZ81')")
+        app.Sql("INSERT INTO ICD_PROCEDURE (IC_CODE, PD_CODE) VALUES ('HZ81', 'H-PD4')")
+        Using c = Client()
+            Dim answer As String = app.Ask(c, "EMR_GetTemplateProcedures", "TempCode=H-CO3&SetICDMapping=Y&OPIP=IP&IpNo=H-IP1&Pt_No=H-PT14&DoCode=H-ID1&RateHide=Y")
+            Assert.Contains("HPROCMAPPED<img src='../img/Suggestion_Bulb.png'", answer)
+            Assert.Contains("HPROCPLAIN</td>", answer)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TemplateInstructionsListTheTemplatesSpecialCare()
         app.Sql("INSERT INTO SPECIAL_CARE (SC_CODE, SCC_DESC) VALUES ('H-SC1', 'HCAREBEDREST'), ('H-SC2', 'HCAREOTHER')")
         app.Sql("INSERT INTO ORDER_TEMPLATE_ITEM (CO_CODE, SC_CODE) VALUES ('H-CO2', 'H-SC1')")
