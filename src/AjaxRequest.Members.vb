@@ -1,5 +1,5 @@
 ' Members of the page that its request types and lab result code call and that no file of the
-' first commit holds. Each gets its real body in the issue of its module.
+' first commit holds.
 Partial Public Class AjaxRequest
     Inherits System.Web.UI.Page
 
