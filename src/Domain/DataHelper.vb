@@ -57,6 +57,27 @@ Namespace Cylaza.Mediware.CAS.Domain
             End Using
         End Function
 
+        ''' <summary>
+        ''' A T filled from the first row of dt: each column fills the property that has its name
+        ''' (a null leaves it as it is); the defaults of T when there is no row.
+        ''' </summary>
+        Public Shared Function FirstRowAs(Of T As New)(ByVal dt As DataTable) As T
+            Dim dto As New T
+            If dt.Rows.Count = 0 Then Return dto
+            For Each col As DataColumn In dt.Columns
+                Dim prop = GetType(T).GetProperty(col.ColumnName, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
+                Dim value As Object = dt.Rows(0)(col)
+                If prop Is Nothing OrElse IsDBNull(value) Then Continue For
+                If prop.PropertyType.IsEnum Then
+                    value = [Enum].ToObject(prop.PropertyType, value)
+                ElseIf prop.PropertyType IsNot GetType(Object) Then
+                    value = Convert.ChangeType(value, prop.PropertyType)
+                End If
+                prop.SetValue(dto, value)
+            Next
+            Return dto
+        End Function
+
     End Class
 
 End Namespace

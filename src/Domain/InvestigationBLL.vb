@@ -2,6 +2,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class InvestigationBLL
 
+        ' The lab result L is of a patient admitted on a bed of the nursing station @p{0}.
+        Private Const InNursingStation As String = "L.PT_NO IN (SELECT I.PT_NO FROM IPADMISS I JOIN RMALL R ON R.IP_NO = I.IP_NO JOIN BED B ON B.BD_CODE = R.BD_CODE WHERE B.NS_CODE = @p{0} AND R.RMD_RELESEDATE IS NULL)"
+
         Public Function AddRemoveFavourites(ByVal pdCode As String, ByVal doCode As String, ByVal sMode As String, ByVal consultType As String, ByVal coCode As String) As Boolean
             ' Mode "0" adds the investigation to the doctor's favourites (for the consult type and
             ' template); any other mode removes it.
@@ -21,7 +24,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' </summary>
         Public Function GetOutsideProcedure(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal value7 As Integer, ByVal nSCode As String, ByVal callFrom As String) As DataTable
             Return DataHelper.GetTable("SELECT L.PD_CODE, L.PT_NO, L.BMC_SLNO, L.BMD_DATE FROM LAB_RESULT L WHERE L.TSC_OUTSIDE = 'Y' AND L.BMD_DATE >= @p0 AND L.BMD_DATE < @p1 AND (@p2 = '' OR L.DO_CODE = @p2) " &
-                "AND (@p3 = '' OR L.PT_NO IN (SELECT R.PT_NO FROM RMALL R JOIN BED B ON B.BD_CODE = R.BD_CODE WHERE B.NS_CODE = @p3 AND R.RMD_RELESEDATE IS NULL)) ORDER BY L.BMD_DATE",
+                "AND (@p3 = '' OR " & String.Format(InNursingStation, 3) & ") ORDER BY L.BMD_DATE",
                 fromDate.Date, toDate.Date.AddDays(1), doCode & "", nSCode & "")
         End Function
 
@@ -33,7 +36,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         Public Function GetResultAlerts(ByVal doCode As String, ByVal callFrom As String, ByVal pt_no As String, ByVal ns_Code As String, ByVal ouCode As String) As DataTable
             Return DataHelper.GetTable("SELECT NVL(SUM(CASE WHEN TSC_ABNORMAL = 'Y' THEN 1 ELSE 0 END), 0) AS ABNORMAL, NVL(SUM(CASE WHEN TSC_PANIC = 'Y' THEN 1 ELSE 0 END), 0) AS PANIC, " &
                 "COUNT(DISTINCT BMC_SLNO) AS RESULT FROM LAB_RESULT L WHERE NVL(L.BMC_DOCVIEWED, 'N') = 'N' AND (@p0 = '' OR L.DO_CODE = @p0) AND (@p1 = '' OR L.PT_NO = @p1) " &
-                "AND (@p2 = '' OR L.PT_NO IN (SELECT R.PT_NO FROM RMALL R JOIN BED B ON B.BD_CODE = R.BD_CODE WHERE B.NS_CODE = @p2 AND R.RMD_RELESEDATE IS NULL))",
+                "AND (@p2 = '' OR " & String.Format(InNursingStation, 2) & ")",
                 doCode & "", pt_no & "", ns_Code & "")
         End Function
 
@@ -65,7 +68,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " WHERE " & sStatus &
                 If(String.IsNullOrEmpty(doCode), "", " AND L.DO_CODE = @p0") & If(String.IsNullOrEmpty(pt_no), "", " AND L.PT_NO = @p1") &
                 If(fromDate = Date.MinValue, "", " AND L.BMD_DATE >= @p2") & If(toDate = Date.MinValue, "", " AND L.BMD_DATE < @p3") &
-                If(String.IsNullOrEmpty(nSCode), "", " AND L.PT_NO IN (SELECT I.PT_NO FROM IPADMISS I JOIN RMALL R ON R.IP_NO = I.IP_NO JOIN BED B ON B.BD_CODE = R.BD_CODE WHERE B.NS_CODE = @p4 AND R.RMD_RELESEDATE IS NULL)") &
+                If(String.IsNullOrEmpty(nSCode), "", " AND " & String.Format(InNursingStation, 4)) &
                 " ORDER BY L.BMD_DATE, L.BMC_SLNO, L.PD_CODE, L.BMC_CNT", doCode, pt_no, fromDate.Date, toDate.Date.AddDays(1), nSCode)
         End Function
 

@@ -100,7 +100,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' <summary>The admission history templates whose name holds sWord.</summary>
         Public Function GetAdmissionHistoryTemplate(ByVal sWord As String) As DataTable
             Return DataHelper.GetTable("SELECT ADMHIST_NAME, ADMHIST_ISOLATION, ADMHIST_VITALSIGNS, ADMHIST_DIET, ADMHIST_ACTIVITY FROM ADMISSION_HISTORY_TEMPLATE " &
-                "WHERE UPPER(ADMHIST_NAME) LIKE @p0 ORDER BY ADMHIST_NAME", "%" & (sWord & "").ToUpper() & "%")
+                "WHERE UPPER(ADMHIST_NAME) LIKE @p0 ORDER BY ADMHIST_NAME", SqlText.LikeWord(sWord))
         End Function
 
         ''' <summary>The insurance claim form files of the visit, in the order they were uploaded.</summary>

@@ -9,12 +9,12 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>The anaesthesia airways whose description holds sWord.</summary>
         Public Function GetAnasthesiaAirwayMast(ByVal sWord As String) As DataTable
-            Return DataHelper.GetTable("SELECT AI_CODE, AI_DESC FROM ANAESTHESIA_AIRWAY WHERE UPPER(AI_DESC) LIKE @p0 ORDER BY AI_DESC", "%" & (sWord & "").ToUpper() & "%")
+            Return DataHelper.GetTable("SELECT AI_CODE, AI_DESC FROM ANAESTHESIA_AIRWAY WHERE UPPER(AI_DESC) LIKE @p0 ORDER BY AI_DESC", SqlText.LikeWord(sWord))
         End Function
 
         ''' <summary>The anaesthesia IV accesses whose description holds sWord.</summary>
         Public Function GetAnasthesiaIVAccessMast(ByVal sWord As String) As DataTable
-            Return DataHelper.GetTable("SELECT IV_CODE, IV_DESC FROM ANAESTHESIA_IVACCESS WHERE UPPER(IV_DESC) LIKE @p0 ORDER BY IV_DESC", "%" & (sWord & "").ToUpper() & "%")
+            Return DataHelper.GetTable("SELECT IV_CODE, IV_DESC FROM ANAESTHESIA_IVACCESS WHERE UPPER(IV_DESC) LIKE @p0 ORDER BY IV_DESC", SqlText.LikeWord(sWord))
         End Function
 
         ''' <summary>
@@ -22,7 +22,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' anaesthetics administered) whose description holds sWord.
         ''' </summary>
         Public Function GetAnasthesiaRegionalMast(ByVal sType As String, ByVal sWord As String) As DataTable
-            Return DataHelper.GetTable("SELECT RE_CODE, RE_DESC FROM ANAESTHESIA_REGIONAL WHERE REC_TYPE = @p0 AND UPPER(RE_DESC) LIKE @p1 ORDER BY RE_DESC", sType, "%" & (sWord & "").ToUpper() & "%")
+            Return DataHelper.GetTable("SELECT RE_CODE, RE_DESC FROM ANAESTHESIA_REGIONAL WHERE REC_TYPE = @p0 AND UPPER(RE_DESC) LIKE @p1 ORDER BY RE_DESC", sType, SqlText.LikeWord(sWord))
         End Function
 
         ''' <summary>The active implants that the given conditions (" and ...") keep, by name.</summary>

@@ -42,20 +42,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' DoctorSettingsDto that has its name. A doctor without a row gets the defaults.
         ''' </summary>
         Public Function GetDoctorSettings(ByVal doCode As String) As DoctorSettingsDto
-            Dim settings As New DoctorSettingsDto
-            Dim dt As DataTable = DataHelper.GetTable("SELECT * FROM DOCTOR_SETTINGS WHERE DO_CODE = @p0", doCode)
-            If dt.Rows.Count = 0 Then Return settings
-            For Each col As DataColumn In dt.Columns
-                Dim prop = GetType(DoctorSettingsDto).GetProperty(col.ColumnName, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
-                If prop IsNot Nothing AndAlso Not IsDBNull(dt.Rows(0)(col)) Then
-                    If prop.PropertyType Is GetType(Object) Then
-                        prop.SetValue(settings, dt.Rows(0)(col))
-                    Else
-                        prop.SetValue(settings, Convert.ChangeType(dt.Rows(0)(col), prop.PropertyType))
-                    End If
-                End If
-            Next
-            Return settings
+            Return DataHelper.FirstRowAs(Of DoctorSettingsDto)(DataHelper.GetTable("SELECT * FROM DOCTOR_SETTINGS WHERE DO_CODE = @p0", doCode))
         End Function
 
         ''' <summary>
@@ -71,21 +58,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' property of HospitalSettingsDto that has its name.
         ''' </summary>
         Public Function GetHospitalSettings() As HospitalSettingsDto
-            Dim settings As New HospitalSettingsDto
-            Dim dt As DataTable = DataHelper.GetTable("SELECT * FROM HOSPITAL_SETTINGS ORDER BY HS_SLNO LIMIT 1")
-            If dt.Rows.Count = 0 Then Return settings
-            For Each col As DataColumn In dt.Columns
-                Dim prop = GetType(HospitalSettingsDto).GetProperty(col.ColumnName, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
-                If prop IsNot Nothing AndAlso Not IsDBNull(dt.Rows(0)(col)) Then
-                    Dim value As Object = dt.Rows(0)(col)
-                    If prop.PropertyType.IsEnum Then
-                        prop.SetValue(settings, [Enum].ToObject(prop.PropertyType, value))
-                    Else
-                        prop.SetValue(settings, Convert.ChangeType(value, prop.PropertyType))
-                    End If
-                End If
-            Next
-            Return settings
+            Return DataHelper.FirstRowAs(Of HospitalSettingsDto)(DataHelper.GetTable("SELECT * FROM HOSPITAL_SETTINGS ORDER BY HS_SLNO LIMIT 1"))
         End Function
 
         ''' <summary>The insurance companies whose name holds the word, by name.</summary>
