@@ -284,7 +284,7 @@ Partial Public Class AjaxRequest
     Private Sub CD_GetProcedureList(ByVal sFilter As String)
         Dim objGen As GenFunction = New GenFunction
 
-        Dim objTariff As DataTable = New DataTable
+        Dim objTariff As DataTable = New CareDeskBLL().GetProcedureList(sFilter)
 
         Dim SBHtml As New StringBuilder
         Dim text As String = ""

@@ -245,8 +245,8 @@ Partial Public Class AjaxRequest
                     emr.ChatTime = Date.Now.ToString("HH:mm:ss tt", CultureInfo.InvariantCulture)
                     emr.ChatTimeID = _chatMsgDto.ChatTimeID
                     objDto.Add(emr)
-                    Return objBLL.SaveChatHistory(objDto)
                 Next
+                Return objBLL.SaveChatHistory(objDto)
             End If
             Return ""
         Catch ex As Exception

@@ -211,7 +211,7 @@ Public Class AppointmentActionTests
             Dim sQuery As String = Q("AppSerial", "94821", "AppLhCode", "B-H1", "Doctor", "B-D1", "Date", "01/08/2030", "Time", "11:20", "Schedule", "", "Session", "B-CS1", "ApproxTime", "11:20 AM")
             Assert.Equal("Cannot copy appointment. The slot is already booked.", app.Ask(client, "CopyAppointment", sQuery & "&Token=3&CopyMode=C"))
             Assert.Equal("1", app.Ask(client, "CopyAppointment", sQuery & "&Token=4&CopyMode=C"))
-            Assert.Equal(1, app.Sql("UPDATE APPOINTMENT SET APBK_SLNO = 94823 WHERE APBK_DOCTORCODE = 'B-D1' AND APBK_APPDATE = '2030-08-01' AND APBK_SESSIONCODE = 'B-CS1' AND APBK_APPTOKEN = 4 AND APBK_APPROXTIME = '11:20 AM' AND APBK_APPMODE = 3"))
+            Assert.Equal(1, app.Sql("UPDATE APPOINTMENT SET APBK_SLNO = 94823 WHERE APBK_DOCTORCODE = 'B-D1' AND APBK_APPDATE = '2030-08-01' AND APBK_SESSIONCODE = 'B-CS1' AND APBK_APPTOKEN = 4 AND APBK_APPROXTIME = '11:20 AM' AND APBK_APPMODE = 1"))
             Assert.Contains("<h1 class='tPatientName'>BIBIN TOKEN</h1>", Info(client, 94823))
             ' A move in session mode frees the token it leaves.
             Assert.Equal("1", app.Ask(client, "CopyAppointment", Q("AppSerial", "94823", "AppLhCode", "B-H1", "Doctor", "B-D1", "Date", "01/08/2030", "Time", "11:40", "Schedule", "", "Session", "B-CS1", "ApproxTime", "11:40 AM") & "&Token=5&CopyMode=X"))
@@ -278,32 +278,43 @@ Public Class AppointmentActionTests
     End Sub
 
     <Theory>
-    <InlineData(2, "B-R1", "2030-07-01")>
-    <InlineData(3, "B-R2", "2030-07-02")>
-    Public Sub PendingRequestBecomesAnAppointment(ByVal nMode As Integer, ByVal sRequest As String, ByVal sDate As String)
+    <InlineData(0, "B-D1", "B-R1", "2030-07-01")>
+    <InlineData(1, "B-D8", "B-R2", "2030-07-02")>
+    Public Sub PendingRequestBecomesAnAppointment(ByVal nMode As Integer, ByVal sDoctor As String, ByVal sRequest As String, ByVal sDate As String)
         app.Sql("INSERT INTO APPOINTMENT_REQUEST (APR_SLNO, APRC_PTNAME) VALUES (@p0, 'Rani Pending')", sRequest)
+        ' Dr B-D8 gives tokens in session B-CS8 and has a schedule without an OPD category.
+        app.Sql("INSERT IGNORE INTO DOCTOR (DO_CODE, DOC_NAME, SP_CODE) VALUES ('B-D8', 'BELA TOKEN', 'B-SP1')")
+        app.Sql("INSERT IGNORE INTO DOCTOR_SCHEDULE (SCH_CODE, DO_CODE, MH_CODE, SCH_FROMTIME, SCH_TOTIME, SCH_SLOTDURATION) VALUES ('B-S8', 'B-D8', 'B-H1', '2000-01-01 09:00', '2000-01-01 10:00', 15)")
+        app.Sql("INSERT IGNORE INTO CLINIC_SESSION (CS_CODE, CSC_DESC, CSN_STIME, CSN_ETIME) VALUES ('B-CS8', 'BMORNING', '2000-01-01 09:00', '2000-01-01 10:00')")
+        app.Sql("INSERT IGNORE INTO DOCTOR_SESSION (DO_CODE, CS_CODE, MH_CODE, SSN_ADVBOOK, SSN_ADVSTART, SSN_DURATION) VALUES ('B-D8', 'B-CS8', 'B-H1', 10, 1, 10)")
         Dim sDay As String = Date.ParseExact(sDate, "yyyy-MM-dd", CultureInfo.InvariantCulture).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
+        Dim nSlno As Integer = 96000 + nMode
         app.Sql("UPDATE HOSPITAL_SETTINGS SET AppointmentMode = @p0", nMode)
         Try
             Using client = SignIn()
-                Dim answer As String = app.Ask(client, "createappointmentfrompending", Q("AppSerial", "0", "AppLhCode", "B-H1", "docode", "B-D1", "Date", sDay, "Time", "10:40",
-                                                 "Token", "5", "Schedule", "B-S1", "Session", "B-CS1", "slno", sRequest, "PatientName", "Rani Pending", "MobNo", "0509998888",
+                Dim answer As String = app.Ask(client, "createappointmentfrompending", Q("AppSerial", "0", "AppLhCode", "B-H1", "docode", sDoctor, "Date", sDay, "Time", "10:45",
+                                                 "Token", "5", "Schedule", "B-S1", "Session", "B-CS8", "slno", sRequest, "PatientName", "Rani Pending", "MobNo", "0509998888",
                                                  "Email", "rani@example.com", "Address", "Palm Street", "sacode", "MRS", "Remarks", "", "ptno", ""))
                 Assert.Equal("1", answer)
-                Assert.Equal(1, Renumber("B-D1", sDate, 0, 96000 + nMode))
-                Dim sInfo As String = Info(client, 96000 + nMode)
+                Assert.Equal(1, Renumber(sDoctor, sDate, 0, nSlno))
+                Dim sInfo As String = Info(client, nSlno)
                 Assert.Contains("<h1 class='tPatientName'>RANI PENDING</h1>", sInfo)
                 Assert.Contains("<h2 class='tDate'>" & sDay & "</h2>", sInfo)
                 Assert.Contains("<h3 class='tAddress'>Palm Street</h3>", sInfo)
                 Assert.Contains("<h3 class='tAddress'>RANI@EXAMPLE.COM</h3>", sInfo)
                 Assert.Contains("<h3 class='tAddress'>0509998888</h3>", sInfo)
                 Assert.Equal(1, app.Sql("UPDATE APPOINTMENT_REQUEST SET APRC_STATUS = 'B' WHERE APR_SLNO = @p0 AND APRC_STATUS = 'B'", sRequest))
-                If nMode = 2 Then
-                    ' Schedule mode: the slot of the schedule, from the time to the end of its 15 minutes.
-                    Assert.Equal(1, app.Sql("UPDATE APPOINTMENT SET APBK_APPTOKEN = APBK_APPTOKEN WHERE APBK_SLNO = @p0 AND APBK_SCHEDULESERIAL = 'B-S1' AND APBK_OPDCODE = 'B-OP1' AND TO_CHAR(APBK_APPFROM, 'HH24:MI') = '10:40' AND TO_CHAR(APBK_APPTO, 'HH24:MI') = '10:55' AND APBK_APPREMARKS = 'Created From Pending Requestion'", 96000 + nMode))
+                Dim sView As String = app.Ask(client, "AppDayView", Q("Hospital", "B-H1", "Date", sDay, "Doctors", sDoctor, "Page", "0", "DispCount", "7", "ScheduledDoctors", "true"))
+                If nMode = 0 Then
+                    ' Slot mode: the slot of the schedule, from the time to the end of its 15 minutes.
+                    Assert.Equal(1, app.Sql("UPDATE APPOINTMENT SET APBK_APPTOKEN = APBK_APPTOKEN WHERE APBK_SLNO = @p0 AND APBK_SCHEDULESERIAL = 'B-S1' AND APBK_OPDCODE = 'B-OP1' AND TO_CHAR(APBK_APPFROM, 'HH24:MI') = '10:45' AND TO_CHAR(APBK_APPTO, 'HH24:MI') = '11:00' AND APBK_APPREMARKS = 'Created From Pending Requestion'", nSlno))
+                    Assert.Contains("data-slot='10:45' data-Sch='B-S1' data-mode='A' data-app='96000'", sView)
+                    Assert.Contains("<span class='AppTime'>10:45 AM</span> - Rani Pending", sView)
                 Else
-                    ' Session mode: the token of the session.
-                    Assert.Equal(1, app.Sql("UPDATE APPOINTMENT SET APBK_APPTOKEN = APBK_APPTOKEN WHERE APBK_SLNO = @p0 AND APBK_SESSIONCODE = 'B-CS1' AND APBK_APPTOKEN = 5 AND APBK_APPFROM IS NULL", 96000 + nMode))
+                    ' Token mode: the token of the session.
+                    Assert.Equal(1, app.Sql("UPDATE APPOINTMENT SET APBK_APPTOKEN = APBK_APPTOKEN WHERE APBK_SLNO = @p0 AND APBK_SESSIONCODE = 'B-CS8' AND APBK_APPTOKEN = 5 AND APBK_APPFROM IS NULL AND APBK_OPDCODE = ''", nSlno))
+                    Assert.Contains("data-session='B-CS8' id='divSlot20300702B-CS851' data-token='5' data-app='96001'", sView)
+                    Assert.Contains(" - Rani Pending(09:40 AM)", sView)
                 End If
             End Using
         Finally

@@ -144,11 +144,14 @@ Public Class ClinicalLookupTests
         End Using
     End Sub
 
-    ''' <summary>CD-GetProcedureList reads no table (its list stays empty): it answers nothing.</summary>
+    ''' <summary>CD-GetProcedureList lists the procedures whose description holds the filter, the filter highlighted.</summary>
     <Fact>
-    Public Sub ChargeProcedureListAnswersNothing()
+    Public Sub ChargeProcedureListShowsTheMatchingProcedures()
+        app.Sql("INSERT INTO PROCEDURES (PD_CODE, PDC_DESC) VALUES ('I-CP1', 'ICHEST X-RAY'), ('I-CP2', 'IKNEE X-RAY')")
         Using client = app.SignedInClient("I-U1", "I-H1", "I-D1")
-            Assert.Equal("", app.Ask(client, "CD-GetProcedureList", "Filter=ichest"))
+            Dim answer As String = app.Ask(client, "CD-GetProcedureList", "Filter=ichest")
+            Assert.Contains("<li><a href=""javascript:InsertProcedure('I-CP1', 'ICHEST X-RAY');""><span style='color:red'>ICHEST</span> X-RAY</a></li>", answer)
+            Assert.DoesNotContain("I-CP2", answer)
         End Using
     End Sub
 

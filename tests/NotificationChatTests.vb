@@ -12,12 +12,17 @@ Public Class NotificationChatTests
 
     <Fact>
     Public Sub ChatMessageComesBackInHistoryAndOfflineUntilViewed()
-        app.Sql("INSERT INTO USERS (US_CODE, USC_NAME) VALUES ('L-U1', 'Lena Sender'), ('L-U2', 'Liam Reader')")
+        app.Sql("INSERT INTO USERS (US_CODE, USC_NAME) VALUES ('L-U1', 'Lena Sender'), ('L-U2', 'Liam Reader'), ('L-U6', 'Lily Reader')")
         Using client = app.SignedInClient("L-U1", "LH")
-            Assert.Contains("""d"":""", app.PageMethod(client, "SaveChatMessage", "{""_chatMsgDto"":{""msg"":""ward round at 10"",""Uscode"":""L-U1LH"",""ToUsCode"":""L-U2LH""}}"))
+            ' A group message: each addressee gets it.
+            Assert.Contains("""d"":""", app.PageMethod(client, "SaveChatMessage", "{""_chatMsgDto"":{""msg"":""ward round at 10"",""Uscode"":""L-U1LH"",""ToUsCode"":""L-U2LH,L-U6LH""}}"))
             Dim history As String = app.PageMethod(client, "LoadChatHistory", "{""UserCode"":""L-U1"",""MhCode"":""LH"",""LastChatId"":""0""}")
             Assert.Contains("""FromUserName"":""Lena Sender""", history)
             Assert.Contains("""msg"":""ward round at 10"",""ToUsCode"":""L-U2LH""", history)
+            Assert.Contains("""msg"":""ward round at 10"",""ToUsCode"":""L-U6LH""", history)
+        End Using
+        Using client = app.SignedInClient("L-U6", "LH")
+            Assert.Contains("""msg"":""ward round at 10""", app.PageMethod(client, "LoadOfflineChatMessage", "{""UserCode"":""L-U6"",""MhCode"":""LH""}"))
         End Using
         Using client = app.SignedInClient("L-U2", "LH")
             Assert.Contains("""msg"":""ward round at 10""", app.PageMethod(client, "LoadOfflineChatMessage", "{""UserCode"":""L-U2"",""MhCode"":""LH""}"))

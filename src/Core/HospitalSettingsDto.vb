@@ -5,8 +5,8 @@ Namespace Cylaza.Mediware.CAS.Core
         Public Enum AppointmentModes
             SlotBased = 0
             APPToken = 1
-            ScheduleMode = 2
-            SessionBasedMode = 3
+            ScheduleMode = 0
+            SessionBasedMode = 1
         End Enum
 
         Public Property AppointmentMode As AppointmentModes

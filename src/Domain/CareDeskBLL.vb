@@ -7,6 +7,11 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable("SELECT NA_SLNO, ENT_DATE FROM NURSES_ASSESSMENT WHERE PT_NO = @p0 AND VISIT_NO = @p1 AND NA_CODE = @p2 ORDER BY ENT_DATE, NA_SLNO", sPatientNo, visitno, naCode)
         End Function
 
+        ''' <summary>The active procedures whose description holds the filter (PdCode, pdcdesc), by description.</summary>
+        Public Function GetProcedureList(ByVal sFilter As String) As DataTable
+            Return DataHelper.GetTable("SELECT PD_CODE AS PdCode, PDC_DESC AS pdcdesc FROM PROCEDURES WHERE NVL(PDC_STATUS, 'Y') = 'Y' AND UPPER(PDC_DESC) LIKE @p0 ORDER BY PDC_DESC", SqlText.LikeWord(sFilter))
+        End Function
+
         ''' <summary>The procedures done at a nurses' assessment (PD_CODE, PDC_DESC).</summary>
         Public Function GetNurseProc(ByVal naSlno As Object) As DataTable
             Return DataHelper.GetTable("SELECT N.PD_CODE, P.PDC_DESC FROM NURSE_PROCEDURE N LEFT JOIN PROCEDURES P ON P.PD_CODE = N.PD_CODE WHERE N.NA_SLNO = @p0 ORDER BY N.NPR_SLNO", naSlno)

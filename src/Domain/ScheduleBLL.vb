@@ -10,7 +10,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         Public Function GetScheduleForDoctor(ByVal sDoctors As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal hospital As String) As DataTable
             Dim dtSch As DataTable = DataHelper.GetTable("SELECT S.SCH_CODE, S.DO_CODE, D.DOC_NAME, NVL(P.SPC_DESC, '') AS SPC_DESC, S.SCH_TITLE, S.SCH_DAYS," &
                 " S.SCH_FROMDATE, S.SCH_TODATE, S.SCH_FROMTIME, S.SCH_TOTIME, S.SCH_SLOTDURATION, S.SCH_BREAKSTART, S.SCH_BREAKEND," &
-                " S.OPDC_CODE, O.OPDC_SHORT, O.OPDC_DESC" &
+                " NVL(S.OPDC_CODE, '') AS OPDC_CODE, O.OPDC_SHORT, O.OPDC_DESC" &
                 " FROM DOCTOR_SCHEDULE S JOIN DOCTOR D ON D.DO_CODE = S.DO_CODE LEFT JOIN SPECIALITY P ON P.SP_CODE = D.SP_CODE" &
                 " LEFT JOIN OPD_CATEGORY O ON O.OPDC_CODE = S.OPDC_CODE" &
                 " WHERE FIND_IN_SET(S.DO_CODE, @p0) > 0 AND (@p1 = '' OR S.MH_CODE = @p1)" &

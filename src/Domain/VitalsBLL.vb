@@ -41,9 +41,18 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataHelper.GetTable(VitalsWithPanicSql() & " WHERE V.PT_NO = @p0 AND V.OPIP = 'O' ORDER BY V.VSD_DATE DESC, V.VS_SLNO DESC", ptNo)
         End Function
 
-        ''' <summary>The vital signs readings of the in-patient stay visitNo, the latest first, each with the panic ranges of its hospital (0: none).</summary>
+        ''' <summary>
+        ''' The vital signs readings of the in-patient stay visitNo, the latest first, each with the panic
+        ''' ranges of its hospital (0: none); a vital not taken is 0, as the summaries that read every vital take it.
+        ''' </summary>
         Public Function RetrieveVitalsPanicAlertIP(ByVal visitNo As String) As DataTable
-            Return DataHelper.GetTable(VitalsWithPanicSql() & " WHERE V.VISIT_NO = @p0 AND V.OPIP = 'I' ORDER BY V.VSD_DATE DESC, V.VS_SLNO DESC", visitNo)
+            Dim dt As DataTable = DataHelper.GetTable(VitalsWithPanicSql() & " WHERE V.VISIT_NO = @p0 AND V.OPIP = 'I' ORDER BY V.VSD_DATE DESC, V.VS_SLNO DESC", visitNo)
+            For Each row As DataRow In dt.Rows
+                For Each col As DataColumn In dt.Columns
+                    If col.DataType Is GetType(Decimal) AndAlso IsDBNull(row(col)) Then row(col) = 0D
+                Next
+            Next
+            Return dt
         End Function
 
         Private Shared ReadOnly PanicColumns() As String = {"TEMP", "PULSE", "RESP", "SBP", "DBP", "WEIGHT", "HEIGHT", "HR", "HEADC", "BIRTHWEIGHT", "WAISTC", "HIPC", "MIDARM", "HEADNECKC", "SPO2", "CRT", "BLOODGLUCOSE", "PAINSCORE"}
