@@ -34,7 +34,7 @@ if [ ! -d "$RUN/db/mysql" ]; then
   NEW_DB=1
 fi
 mariadbd --no-defaults --user=root --datadir="$RUN/db" --socket="$RUN/db.sock" --port="$DB_PORT" \
-  --bind-address=127.0.0.1 --pid-file="$RUN/mariadb.pid" --sql-mode=ORACLE --lower-case-table-names=1 \
+  --bind-address=127.0.0.1 --pid-file="$RUN/mariadb.pid" --sql-mode=ORACLE,NO_BACKSLASH_ESCAPES --lower-case-table-names=1 \
   > "$RUN/mariadb.log" 2>&1 &
 for _ in $(seq 100); do $DB -e "SELECT 1" > /dev/null 2>&1 && break; sleep 0.2; done
 if [ "$NEW_DB" = 1 ] || ! $DB -e "USE his" > /dev/null 2>&1; then

@@ -226,7 +226,7 @@ Partial Public Class AjaxRequest
             sInfo = sInfo & "                <h3 class='tAddress'>Created On:" & objDto.DBD_ENTDATE.ToString("dd/MM/yyyy hh:mm", CultureInfo.InvariantCulture) & "</h3><br/> "
         End If
         If Not (IsDBNull(objDto.DBD_EDITDATE)) Then
-            sInfo = sInfo & "                <h3 class='tAddress'>Last Edited On:" & objDto.DBD_EDITDATE.ToString("dd/MM/yyyy hh:mm", CultureInfo.InvariantCulture) & "  By " & HttpUtility.HtmlEncode(Convert.ToString(Userby)) & "</h3><br/> "
+            sInfo = sInfo & "                <h3 class='tAddress'>Last Edited On:" & CDate(objDto.DBD_EDITDATE).ToString("dd/MM/yyyy hh:mm", CultureInfo.InvariantCulture) & "  By " & HttpUtility.HtmlEncode(Convert.ToString(Userby)) & "</h3><br/> "
         End If
         sInfo = sInfo & "            </div> "
 

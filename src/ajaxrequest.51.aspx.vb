@@ -122,7 +122,7 @@ Partial Class AjaxRequest
         End If
 
         If Not IsDBNull(objradio.EditDate) Then
-            sbr.Append("                <h3 class='tAddress'>Last Edited On:" & (objradio.EditDate.ToString("dd/MM/yyyy hh:mm", CultureInfo.InvariantCulture)) & "  By " & LockedBy & "</h3><br/> ")
+            sbr.Append("                <h3 class='tAddress'>Last Edited On:" & (CDate(objradio.EditDate).ToString("dd/MM/yyyy hh:mm", CultureInfo.InvariantCulture)) & "  By " & LockedBy & "</h3><br/> ")
         End If
 
         sbr.Append("            </div> ")

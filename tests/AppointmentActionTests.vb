@@ -135,6 +135,8 @@ Public Class AppointmentActionTests
             For Each sPart As String In expected.Split("|"c)
                 Assert.Contains(sPart, answer)
             Next
+            ' A booking never edited (the radiology one) says nothing of an edit.
+            Assert.DoesNotContain("Last Edited On:01/01/0001", answer)
         End Using
     End Sub
 

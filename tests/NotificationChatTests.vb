@@ -227,7 +227,7 @@ Public Class NotificationChatTests
     <Fact>
     Public Sub EmrNotificationsOfTheInPatientDeskWithReferencePatients()
         app.Sql("INSERT INTO VERBAL_ORDER (DO_CODE, PT_NO, VOC_APPROVED) VALUES ('L-D3', 'L-P4', 'N'), ('L-D3', 'L-P4', 'Y')")
-        app.Sql("INSERT INTO DRUG_SCHEDULE (DO_CODE, PT_NO, DSD_DATE, DSC_MARKED) VALUES ('L-D3', 'L-P4', NOW() - INTERVAL 1 HOUR, 'N'), ('L-D3', 'L-P4', NOW() - INTERVAL 2 HOUR, 'N')")
+        app.Sql("INSERT INTO DRUG_SCHEDULE (DO_CODE, PT_NO, DSD_DATE, DSC_MARKED) VALUES ('L-D3', 'L-P4', NOW() - INTERVAL 1 HOUR, 'N'), ('L-D3', 'L-P4', NOW() - INTERVAL 2 HOUR, 'N'), ('L-D9', 'L-P4', NOW() - INTERVAL 1 HOUR, 'N')")
         app.Sql("INSERT INTO USER_DOCTOR (US_CODE, DO_CODE, MH_CODE) VALUES ('L-U6', 'L-D3', 'LH')")
         app.Sql("INSERT INTO PATIENT (PT_NO, PTC_PTNAME) VALUES ('L-P4', 'L Referred')")
         app.Sql("INSERT INTO IPADMISS (IP_NO, PT_NO, DO_CODE, IPD_DATE, IPC_STATUS, IPC_MHCODE) VALUES ('L-IP1', 'L-P4', 'L-D4', NOW(), 'N', 'LH')")
@@ -239,6 +239,10 @@ Public Class NotificationChatTests
             Assert.Matches(Card("InvestigationResultView", 0), answer)
             Assert.Matches(Card("ReferenceList", 1), answer)
             Assert.DoesNotContain("PhysioResultView", answer)
+            ' Each code of the list is a code: one that reads as SQL matches no doctor.
+            answer = app.Ask(client, "EMR_GetNotifications", "docode=" & Uri.EscapeDataString("L-D3,ZZ\') OR 1=1 #") & "&From=IP&VsdDate=01/01/2026")
+            Assert.Matches(Card("DrugScheduleStatus", 2), answer)
+            Assert.Matches(Card("ReferenceList", 1), answer)
         End Using
     End Sub
 

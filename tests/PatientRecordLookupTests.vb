@@ -78,14 +78,14 @@ Public Class PatientRecordLookupTests
         app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME) VALUES ('H-MD1', 'HMRDDOCTOR')")
         app.Sql("INSERT INTO MRD_CHART_REQUEST (PT_NO, DO_CODE, OU_CODE, PTD_DATETIME) VALUES ('H-PT8', 'H-MD1', 'H-OU1', '2031-01-02 10:00:00'), ('H-PT9', 'H-MD1', 'H-OU1', '2031-01-03 10:00:00')")
         Using c = Client()
-            Dim answer As String = app.Ask(c, "MRD-RequestedChartList", "SheduleDate=2031-01-02&DoCode=H-MD1")
+            Dim answer As String = app.Ask(c, "MRD-RequestedChartList", "SheduleDate=02/01/2031&DoCode=H-MD1")
             Assert.Contains("<td>02/01/2031 10:00:00 AM</td>", answer)
             Assert.Contains("<td class='PatientId'>H-PT8</td>", answer)
             Assert.Contains("<td>HMRDPATIENT</td>", answer)
             Assert.Contains("<td>HMRDDOCTOR</td>", answer)
             Assert.Contains("<td>HOUTLETONE</td>", answer)
             Assert.DoesNotContain("H-PT9", answer)
-            Assert.Contains("No patient waiting for visit !", app.Ask(c, "MRD-RequestedChartList", "SheduleDate=2031-01-04"))
+            Assert.Contains("No patient waiting for visit !", app.Ask(c, "MRD-RequestedChartList", "SheduleDate=04/01/2031"))
         End Using
     End Sub
 

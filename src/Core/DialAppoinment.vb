@@ -22,7 +22,7 @@ Namespace Cylaza.Mediware.CAS.Core
 
         Public Property DBD_BOOKTOTIME As Date
 
-        Public Property DBD_EDITDATE As Date
+        Public Property DBD_EDITDATE As Object
 
         Public Property DBD_ENTDATE As Date
 

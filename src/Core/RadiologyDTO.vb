@@ -10,7 +10,7 @@ Namespace Cylaza.Mediware.CAS.Core
 
         Public Property DoCode As String
 
-        Public Property EditDate As Date
+        Public Property EditDate As Object
 
         Public Property Email As Object
 

@@ -2,8 +2,8 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     ''' <summary>
     ''' Fills a booking Dto (radiology, physiotherapy, ayurveda, dialysis) from a row whose columns
-    ''' carry the names of its properties. A null date of birth stays DBNull (the pages test it with
-    ''' IsDBNull); other null texts become "" and null dates stay unset.
+    ''' carry the names of its properties. A null date read as Object (date of birth, edit date) stays
+    ''' DBNull (the pages test it with IsDBNull); other null texts become "" and null dates stay unset.
     ''' </summary>
     Friend NotInheritable Class BookingRows
 
@@ -19,7 +19,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 If prop Is Nothing Then Continue For
                 Dim value As Object = dr(col)
                 If IsDBNull(value) Then
-                    If prop.PropertyType Is GetType(Object) AndAlso col.ColumnName.ToUpper().Contains("DOB") Then
+                    If prop.PropertyType Is GetType(Object) AndAlso col.DataType Is GetType(Date) Then
                         prop.SetValue(dto, DBNull.Value)
                     ElseIf prop.PropertyType Is GetType(Object) OrElse prop.PropertyType Is GetType(String) Then
                         prop.SetValue(dto, "")

@@ -113,14 +113,14 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' <summary>
         ''' Medicines (ITEM_MASTER rows with ITC_MEDICINE "Y") whose name begins with the word, or holds it
         ''' with anyWhereSearch; bFavourite: only the doctor's favourites; the dosage defaults come from the
-        ''' doctor's favourite row, or from the template's row when a template code is given (then only its
-        ''' medicines). stock: in the pharmacy; Storestock: in the stores (OUTLET type S).
+        ''' doctor's favourite row, or from the template's row when a template code is given, empty or not
+        ''' (then only its medicines). stock: in the pharmacy; Storestock: in the stores (OUTLET type S).
         ''' </summary>
-        Friend Shared Function MedicineList(ByVal doCode As String, ByVal bFavourite As Boolean, ByVal genericCode As String, ByVal sWord As String, ByVal pharmacyCode As String, ByVal anyWhereSearch As Object, ByVal nMax As Integer, ByVal bHideNonSaleable As Boolean, ByVal schemeCode As String, ByVal bPharmacyWise As Boolean, Optional ByVal tempCode As String = "") As DataTable
+        Friend Shared Function MedicineList(ByVal doCode As String, ByVal bFavourite As Boolean, ByVal genericCode As String, ByVal sWord As String, ByVal pharmacyCode As String, ByVal anyWhereSearch As Object, ByVal nMax As Integer, ByVal bHideNonSaleable As Boolean, ByVal schemeCode As String, ByVal bPharmacyWise As Boolean, Optional ByVal tempCode As String = Nothing) As DataTable
             Dim bAnyWhere As Boolean = False
             Boolean.TryParse(Convert.ToString(anyWhereSearch), bAnyWhere)
             ' The row that gives the dosage defaults: the template's (D) or the doctor's favourite (F).
-            Dim d As String = If(tempCode = "", "F", "D")
+            Dim d As String = If(tempCode Is Nothing, "F", "D")
             Dim sSql As String = "SELECT I.IT_CODE AS ItemCode, I.ITC_DESC AS ItemName, I.ITC_DESC AS MedicineName, I.CM_CODE AS GenericCode, G.CMC_DESC AS GenericName, " &
                 "I.ITC_STRENGTH AS Strength, I.ITN_ORIGINALMRP AS MRP, G.CMC_DOUBLEVERIFICATION, I.ITC_HIGHVALUE AS HighValue, " &
                 d & ".DS_CODE AS FREQUENCYCODE, Q.DSC_ALIAS AS FREQUENCY, Q.FM_CODE AS FMCODE, Q.DSC_FIRSTDOSE AS firstDoseTime, " &
@@ -132,7 +132,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "(SELECT SUM(S.ITN_QTY) FROM ITEM_BATCH_STOCK S JOIN OUTLET O ON O.OU_CODE = S.OU_CODE WHERE S.IT_CODE = I.IT_CODE AND O.OUC_TYPE = 'S') AS Storestock " &
                 "FROM ITEM_MASTER I LEFT JOIN GENERIC G ON G.CM_CODE = I.CM_CODE " &
                 "LEFT JOIN MEDICINE_FAV F ON F.IT_CODE = I.IT_CODE AND F.DO_CODE = @p0 " &
-                If(tempCode = "", "", "JOIN ORDER_TEMPLATE_ITEM D ON D.IT_CODE = I.IT_CODE AND D.CO_CODE = @p5 ") &
+                If(tempCode Is Nothing, "", "JOIN ORDER_TEMPLATE_ITEM D ON D.IT_CODE = I.IT_CODE AND D.CO_CODE = @p5 ") &
                 "LEFT JOIN DOSAGE_FREQUENCY Q ON Q.DS_CODE = " & d & ".DS_CODE LEFT JOIN MEDICINE_REMARKS R ON R.RM_CODE = " & d & ".RM_CODE " &
                 "LEFT JOIN UNIT U ON U.UT_CODE = I.UT_CODE LEFT JOIN MEDICINE_ROUTE M ON M.MR_CODE = I.MR_CODE " &
                 "LEFT JOIN MED_CATEGORY C ON C.MEDCATCODE = I.MC_CODE " &

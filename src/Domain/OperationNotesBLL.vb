@@ -4,7 +4,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>The departments of the given doctors (their codes as a quoted list: A','B).</summary>
         Public Function GeOpNotesDPCode(ByVal strDPCodes As String) As DataTable
-            Return DataHelper.GetTable("SELECT DISTINCT S.DP_CODE AS Dp_code FROM DOCTOR A JOIN SPECIALITY S ON S.SP_CODE = A.SP_CODE WHERE A.DO_CODE IN ('" & strDPCodes & "')")
+            Dim values As New List(Of Object)
+            Dim sDoctors As String = SqlText.InMarks(strDPCodes, values)
+            Return DataHelper.GetTable("SELECT DISTINCT S.DP_CODE AS Dp_code FROM DOCTOR A JOIN SPECIALITY S ON S.SP_CODE = A.SP_CODE WHERE A.DO_CODE IN (" & sDoctors & ")", values.ToArray())
         End Function
 
         ''' <summary>The anaesthesia airways whose description holds sWord.</summary>
@@ -43,7 +45,9 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' <summary>The operation-note templates of the type for the given departments (a quoted, comma-separated list).</summary>
         Public Function GetOperationNotesTemplates(ByVal sType As String, ByVal strSlnos As String) As DataTable
             If String.IsNullOrEmpty(strSlnos) Then Return DataHelper.GetTable("SELECT OT_SLNO, OPDESC FROM OPNOTE_TEMPLATE WHERE 1 = 0")
-            Return DataHelper.GetTable("SELECT OT_SLNO, OPDESC FROM OPNOTE_TEMPLATE WHERE OTC_TYPE = @p0 AND DP_CODE IN (" & strSlnos & ") ORDER BY OT_SLNO", sType)
+            Dim values As New List(Of Object) From {sType}
+            Dim sDepartments As String = SqlText.InMarks(strSlnos.Substring(1, strSlnos.Length - 2), values)
+            Return DataHelper.GetTable("SELECT OT_SLNO, OPDESC FROM OPNOTE_TEMPLATE WHERE OTC_TYPE = @p0 AND DP_CODE IN (" & sDepartments & ") ORDER BY OT_SLNO", values.ToArray())
         End Function
 
         ''' <summary>The suture materials that the given where-clause keeps, by name.</summary>

@@ -13,12 +13,13 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' nursing station nsCode when one is given; openOnly "Y" keeps the references not yet closed.
         ''' </summary>
         Public Function GetReferencePatient(ByVal doCodes As String, ByVal nsCode As String, ByVal dichargeHours As Object, ByVal openOnly As String) As DataTable
+            Dim values As New List(Of Object) From {doCodes, Date.Now.AddHours(-Val(dichargeHours & "")), If(nsCode, ""), If(openOnly, "")}
+            Dim sDoctors As String = SqlText.InMarks(doCodes, values)
             Return DataHelper.GetTable(InPatientBLL.InPatientSelect &
                 " JOIN IP_REFERENCE CV ON CV.IP_NO = I.IP_NO LEFT JOIN IP_TRANSFER TR ON TR.IP_NO = I.IP_NO AND 1 = 0" &
-                " WHERE CV.REF_DOCODE IN ('" & doCodes & "') AND (NVL(I.IPC_STATUS, 'N') = 'N' OR I.IPD_DISC >= @p1)" &
+                " WHERE CV.REF_DOCODE IN (" & sDoctors & ") AND (NVL(I.IPC_STATUS, 'N') = 'N' OR I.IPD_DISC >= @p1)" &
                 " AND (@p2 = '' OR B.NS_CODE = @p2) AND (@p3 <> 'Y' OR CV.CVC_CLOSE = 'N')" &
-                " ORDER BY CV.CVD_DATE",
-                doCodes, Date.Now.AddHours(-Val(dichargeHours & "")), If(nsCode, ""), If(openOnly, ""))
+                " ORDER BY CV.CVD_DATE", values.ToArray())
         End Function
 
     End Class
