@@ -237,7 +237,7 @@ Partial Public Class AjaxRequest
             End If
             Response.Write(sb.ToString())
         Catch ex As Exception
-
+            ClsFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             DaTa.Dispose()
         End Try
@@ -259,7 +259,7 @@ Partial Public Class AjaxRequest
                 sb.AppendLine("<tr><td><b>Diagnosis</b></td><td><b>Select</b></td></tr>")
             End If
             For Each drow As DataRow In DaTa.Rows
-                sb.AppendLine("<tr class='trclass'><td>" + HttpUtility.HtmlEncode(drow("ICC_DESC").ToString()) + "</td><td><input type='checkbox' runat='server' id='chkSelect' class='clsChkAnaest' style='margin-left:10px;/>'</td><td style='display:none;' ><input type='hidden' id='hidDiagnosis' runat='server' value='" + HttpUtility.HtmlEncode(drow("ICC_DESC").ToString()) + "'/></td>")
+                sb.AppendLine("<tr class='trclass'><td>" + HttpUtility.HtmlEncode(drow("ICC_DESC").ToString()) + "</td><td><input type='checkbox' runat='server' id='chkSelect' class='clsChkAnaest' style='margin-left:10px;'/></td><td style='display:none;' ><input type='hidden' id='hidDiagnosis' runat='server' value='" + HttpUtility.HtmlEncode(drow("ICC_DESC").ToString()) + "'/></td>")
                 sb.AppendLine("<td style='display:none;'><input type='hidden' id='hdnDiagCode' runat='server' value='" + HttpUtility.HtmlEncode(drow("IC_CODE").ToString()) + "'/></td><td style='display:none;'><input type='hidden' id='hdnDiagcodes' runat='server' /></td>")
             Next
             sb.AppendLine("</tbody>")
