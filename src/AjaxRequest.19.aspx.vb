@@ -33,13 +33,14 @@ Partial Public Class AjaxRequest
             End If
             For Each objRow As DataRow In objInfo.Rows
                 DocName = objRow("DOC_NAME").ToString()
-                sBuilder.AppendLine("<li><a href=""javascript:InsertRefDoctors('" + objRow("DO_CODE").ToString().Trim() + "','" + StrConv(objRow("DOC_NAME").ToString().Trim().Replace("'", ""), VbStrConv.ProperCase) + "','" + StrConv(objRow("RHC_DESC").ToString(), VbStrConv.ProperCase) + "','" + StrConv(objRow("DPC_DESC").ToString(), VbStrConv.ProperCase) + "');"">" + StrConv(DocName, VbStrConv.ProperCase) & "</a></li>")
+                sBuilder.AppendLine("<li><a href=""javascript:InsertRefDoctors('" + objRow("DO_CODE").ToString().Trim() + "','" + StrConv(objRow("DOC_NAME").ToString().Trim().Replace("'", ""), VbStrConv.ProperCase) + "','" + ScriptArgument(StrConv(objRow("RHC_DESC").ToString(), VbStrConv.ProperCase)) + "','" + ScriptArgument(StrConv(objRow("DPC_DESC").ToString(), VbStrConv.ProperCase)) + "');"">" + StrConv(DocName, VbStrConv.ProperCase) & "</a></li>")
             Next
             If objInfo.Rows.Count > 0 Then
                 sBuilder.AppendLine("</Ul>")
             End If
             Response.Write(sBuilder.ToString())
         Catch ex As Exception
+            Gen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             objInfo.Dispose()
         End Try
@@ -66,13 +67,14 @@ Partial Public Class AjaxRequest
                     DocName += ", "
                 End If
                 DocName += StrConv(objRow("RHC_DESC").ToString().Trim(), VbStrConv.ProperCase)
-                sBuilder.AppendLine("<li><a href=""javascript:InsertReqDoctors('" + objRow("DO_CODE").ToString().Trim() + "','" + StrConv(objRow("DOC_NAME").ToString().Trim().Replace("'", ""), VbStrConv.ProperCase) + "','" & ScriptArgument(ReffDocId) & "','" & ScriptArgument(DoctorCode) & "','" & ScriptArgument(DepId) & "','" & ScriptArgument(HospId) & "','" + StrConv(objRow("DPC_DESC").ToString().Trim(), VbStrConv.ProperCase) + "','" + StrConv(objRow("RHC_DESC").ToString().Trim(), VbStrConv.ProperCase) + "');"">" + StrConv(DocName, VbStrConv.ProperCase) + "</a></li>")
+                sBuilder.AppendLine("<li><a href=""javascript:InsertReqDoctors('" + objRow("DO_CODE").ToString().Trim() + "','" + StrConv(objRow("DOC_NAME").ToString().Trim().Replace("'", ""), VbStrConv.ProperCase) + "','" & ScriptArgument(ReffDocId) & "','" & ScriptArgument(DoctorCode) & "','" & ScriptArgument(DepId) & "','" & ScriptArgument(HospId) & "','" + ScriptArgument(StrConv(objRow("DPC_DESC").ToString().Trim(), VbStrConv.ProperCase)) + "','" + ScriptArgument(StrConv(objRow("RHC_DESC").ToString().Trim(), VbStrConv.ProperCase)) + "');"">" + StrConv(DocName, VbStrConv.ProperCase) + "</a></li>")
             Next
             If objInfo.Rows.Count > 0 Then
                 sBuilder.AppendLine("</Ul>")
             End If
             Response.Write(sBuilder.ToString())
         Catch ex As Exception
+            Gen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             objInfo.Dispose()
         End Try
@@ -109,8 +111,8 @@ Partial Public Class AjaxRequest
                     strVal.Append(String.Concat("", index.ToString(), " </td>"))
                     strVal.Append("<td style='word-wrap:break-word;cursor:pointer;' align='left' class='clsaddpresc'  data-cocode='" & ItemRow("Co_code") & "'> ")
                     strVal.Append("<input type='hidden' id='hidPrescTempCode' value='" & ItemRow("Co_code") & "'>")
-                    strVal.Append("" & ItemRow("Coc_desc") & "</td>")
-                    strVal.Append("<td style='word-wrap:break-word;cursor:pointer;' align='left' class='clsaddpresc'  data-cocode='" & ItemRow("Co_code") & "'> " & ItemRow("username") & "</td>")
+                    strVal.Append("" & HttpUtility.HtmlEncode(ItemRow("Coc_desc").ToString()) & "</td>")
+                    strVal.Append("<td style='word-wrap:break-word;cursor:pointer;' align='left' class='clsaddpresc'  data-cocode='" & ItemRow("Co_code") & "'> " & HttpUtility.HtmlEncode(ItemRow("username").ToString()) & "</td>")
                     strVal.Append("<td style='word-wrap:break-word;cursor:pointer;' align='left'>")
                     strVal.Append(" <img src='../img/edit.png' alt='' class='clsTemplateEdit NewButton' style='padding: 0px;'  data-cocode='" & ItemRow("Co_code") & "' title='Choose medicines from template' /></td>")
                     strVal.Append("<td style='word-wrap:break-word;cursor:pointer;' align='left'> " &
@@ -126,7 +128,7 @@ Partial Public Class AjaxRequest
                     End If
                 End If
                 For Each objRow As DataRow In dtTemplates.Rows
-                    strVal.AppendLine("<li><a href=""javascript:InsertTemplate('" & objRow("Co_code").ToString() & "','" & objRow("Coc_desc") & "');"">" & GenFunction.HighlightWord(objRow("Coc_desc").ToString(), sWord, "") & "</a></li>")
+                    strVal.AppendLine("<li><a href=""javascript:InsertTemplate('" & objRow("Co_code").ToString() & "','" & ScriptArgument(objRow("Coc_desc").ToString()) & "');"">" & GenFunction.HighlightWord(objRow("Coc_desc").ToString(), sWord, "") & "</a></li>")
                 Next
                 If dtTemplates.Rows.Count > 0 Then
                     strVal.AppendLine("</Ul>")
@@ -149,7 +151,7 @@ Partial Public Class AjaxRequest
                 sBuilder.AppendLine("<Ul>")
             End If
             For Each objRow As DataRow In dt.Rows
-                sBuilder.AppendLine("<li class='startpoint' data-controlData='" & IIf(Not IsDBNull(objRow("EDC_CONTROLDATA")), objRow("EDC_CONTROLDATA").ToString(), "") & "' data-controlType='" & IIf(Not IsDBNull(objRow("EDC_CONTROLTYPE")), objRow("EDC_CONTROLTYPE").ToString(), "") & "'><a href=""javascript:InsertComplaint('" & objRow("EDC_DESC").ToString() & "','" & objRow("EDN_SLNO") & "','" & IIf(Not IsDBNull(objRow("EDC_CONTROLTYPE")), objRow("EDC_CONTROLTYPE").ToString(), "") & "');"">" & GenFunction.HighlightWord(objRow("EDC_DESC").ToString(), sWord, "") & "</a></li>")
+                sBuilder.AppendLine("<li class='startpoint' data-controlData='" & IIf(Not IsDBNull(objRow("EDC_CONTROLDATA")), objRow("EDC_CONTROLDATA").ToString(), "") & "' data-controlType='" & IIf(Not IsDBNull(objRow("EDC_CONTROLTYPE")), objRow("EDC_CONTROLTYPE").ToString(), "") & "'><a href=""javascript:InsertComplaint('" & ScriptArgument(objRow("EDC_DESC").ToString()) & "','" & objRow("EDN_SLNO") & "','" & IIf(Not IsDBNull(objRow("EDC_CONTROLTYPE")), objRow("EDC_CONTROLTYPE").ToString(), "") & "');"">" & GenFunction.HighlightWord(objRow("EDC_DESC").ToString(), sWord, "") & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sBuilder.AppendLine("</Ul>")
