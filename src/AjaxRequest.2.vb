@@ -52,29 +52,29 @@ Partial Public Class AjaxRequest
                 sbData.AppendLine("<Ul>")
                 For Each drow As DataRow In dt.Rows
                     If drow("insured") = "Y" Then 'If Procedure is a Covered one- Green highlight
-                        sbData.AppendLine("<li style='background-color:rgb(191, 247, 200)'><a href='javascript:void(0)' onclick=""javascript:InsertProForMultiple('" & drow("ProDesc") & "','" & drow("ProCode") & "','" & drow("ProRate") & "','" & drow("insured") & "','" & drow("ProAlias") & "','" & drow("DA_CODE") & "','" & drow("DC_CODE") & "','" & drow("DisAuthority") & "','" & drow("DisCategory") & "','" & drow("PDC_RATEDIT") & "','" & drow("TXC_DESC") & "','" & drow("TXN_PURPER") & "','" & drow("TXN_SALPER") & "','" & drow("TXN_MRPPER") & "','" & drow("TX_CODE") & "','" & drow("TAXSPLITPER") & "');"">")
+                        sbData.AppendLine("<li style='background-color:rgb(191, 247, 200)'><a href='javascript:void(0)' onclick=""javascript:InsertProForMultiple('" & JsArg(drow("ProDesc")) & "','" & drow("ProCode") & "','" & drow("ProRate") & "','" & drow("insured") & "','" & JsArg(drow("ProAlias")) & "','" & drow("DA_CODE") & "','" & drow("DC_CODE") & "','" & drow("DisAuthority") & "','" & drow("DisCategory") & "','" & drow("PDC_RATEDIT") & "','" & drow("TXC_DESC") & "','" & drow("TXN_PURPER") & "','" & drow("TXN_SALPER") & "','" & drow("TXN_MRPPER") & "','" & drow("TX_CODE") & "','" & drow("TAXSPLITPER") & "');"">")
                         sbData.AppendLine(GenFunction.HighlightWord(drow("ProDesc").ToString(), ProcedureName, "") & "<span style='color:gray;margin-left: 7px;'>")
                         sbData.AppendLine("(" + GenFunction.HighlightWord(drow("ProAlias").ToString(), ProcedureName, "") + ")")
                         If Not drow("PCC_DESC").ToString.Trim() = "" And HideCatStatus = "N" Then
-                            sbData.AppendLine("(" & GenFunction.HighlightWord(drow("PCC_DESC").ToString(), ProcedureName, "") + ")</span>")
+                            sbData.AppendLine("(" & GenFunction.HighlightWord(drow("PCC_DESC").ToString(), ProcedureName, "") + ")")
                         End If
 
                         If Not drow("CptCode").ToString.Trim() = "" Then
-                            sbData.AppendLine("(" & GenFunction.HighlightWord(drow("CptCode").ToString(), ProcedureName, "") + ")</span>")
+                            sbData.AppendLine("(" & GenFunction.HighlightWord(drow("CptCode").ToString(), ProcedureName, "") + ")")
                         End If
-                        sbData.AppendLine("</a></li>")
+                        sbData.AppendLine("</span></a></li>")
                     Else
-                        sbData.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertProForMultiple('" & drow("ProDesc") & "','" & drow("ProCode") & "','" & drow("ProRate") & "','" & drow("insured") & "','" & drow("ProAlias") & "','" & drow("DA_CODE") & "','" & drow("DC_CODE") & "','" & drow("DisAuthority") & "','" & drow("DisCategory") & "','" & drow("PDC_RATEDIT") & "','" & drow("TXC_DESC") & "','" & drow("TXN_PURPER") & "','" & drow("TXN_SALPER") & "','" & drow("TXN_MRPPER") & "','" & drow("TX_CODE") & "','" & drow("TAXSPLITPER") & "');"">")
+                        sbData.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertProForMultiple('" & JsArg(drow("ProDesc")) & "','" & drow("ProCode") & "','" & drow("ProRate") & "','" & drow("insured") & "','" & JsArg(drow("ProAlias")) & "','" & drow("DA_CODE") & "','" & drow("DC_CODE") & "','" & drow("DisAuthority") & "','" & drow("DisCategory") & "','" & drow("PDC_RATEDIT") & "','" & drow("TXC_DESC") & "','" & drow("TXN_PURPER") & "','" & drow("TXN_SALPER") & "','" & drow("TXN_MRPPER") & "','" & drow("TX_CODE") & "','" & drow("TAXSPLITPER") & "');"">")
                         sbData.AppendLine(GenFunction.HighlightWord(drow("ProDesc").ToString(), ProcedureName, "") & "<span style='color:gray;margin-left: 7px;'>")
                         sbData.AppendLine("(" + GenFunction.HighlightWord(drow("ProAlias").ToString(), ProcedureName, "") + ")")
                         If Not drow("PCC_DESC").ToString.Trim() = "" And HideCatStatus = "N" Then
-                            sbData.AppendLine("(" & GenFunction.HighlightWord(drow("PCC_DESC").ToString(), ProcedureName, "") + ")</span>")
+                            sbData.AppendLine("(" & GenFunction.HighlightWord(drow("PCC_DESC").ToString(), ProcedureName, "") + ")")
                         End If
 
                         If Not drow("CptCode").ToString.Trim() = "" Then
-                            sbData.AppendLine("(" & GenFunction.HighlightWord(drow("CptCode").ToString(), ProcedureName, "") + ")</span>")
+                            sbData.AppendLine("(" & GenFunction.HighlightWord(drow("CptCode").ToString(), ProcedureName, "") + ")")
                         End If
-                        sbData.AppendLine("</a></li>")
+                        sbData.AppendLine("</span></a></li>")
                     End If
 
                 Next
@@ -246,12 +246,12 @@ Partial Public Class AjaxRequest
                             formHighlight += "<img src='../Img/scheme.png' title='Scheme'>"
                         End If
                     End If
-                    sbData.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertProcList('" & procAndAliasInRightPanel + "','" & drow("PD_CODE") & "','" & BuildingCode & "','" & PickupBy & "','" & ServiceType & "','" & pdType & "','" & PriceCode & "','" & CptCode & "','" & GradeColor & "');"">" & formHighlight & "</a></li>")
+                    sbData.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertProcList('" & JsArg(procAndAliasInRightPanel) + "','" & drow("PD_CODE") & "','" & BuildingCode & "','" & PickupBy & "','" & ServiceType & "','" & pdType & "','" & PriceCode & "','" & JsArg(CptCode) & "','" & GradeColor & "');"">" & formHighlight & "</a></li>")
                 Next
                 sbData.AppendLine("</Ul>")
             Else
                 sbData.AppendLine("<Ul>")
-                sbData.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sbData.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 sbData.AppendLine("</Ul>")
             End If
             Response.Write(sbData.ToString())
@@ -279,7 +279,7 @@ Partial Public Class AjaxRequest
                     Dim formHighlight As String = ""
                     Dim procAndAliasInRightPanel As String = ""
                     RightPanelDesc = drow("PDC_DESC").ToString()
-                    procAndAliasInLeftPanel = drow("PDC_ALIAS")
+                    procAndAliasInLeftPanel = drow("PDC_ALIAS").ToString()
                     If Not String.IsNullOrEmpty(SearchVal) Then
                         formHighlight = GenFunction.HighlightWord(RightPanelDesc, SearchVal, "")
                         formHighlight &= IIf(String.IsNullOrEmpty(procAndAliasInLeftPanel), "", "<span style='color:gray'> (" + GenFunction.HighlightWord(procAndAliasInLeftPanel, SearchVal, "") + ")</span>")
@@ -287,12 +287,12 @@ Partial Public Class AjaxRequest
                         formHighlight = RightPanelDesc & IIf(String.IsNullOrEmpty(procAndAliasInLeftPanel), "", "<span style='color:gray'> (" + procAndAliasInLeftPanel + ")</span>")
                     End If
                     procAndAliasInRightPanel = RightPanelDesc & IIf(String.IsNullOrEmpty(procAndAliasInLeftPanel), "", " (" + procAndAliasInLeftPanel + ")")
-                    sbData.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertProcList('" & procAndAliasInRightPanel & "','" & drow("PD_CODE") & "');"">" & formHighlight & "</a></li>")
+                    sbData.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertProcList('" & JsArg(procAndAliasInRightPanel) & "','" & drow("PD_CODE") & "');"">" & formHighlight & "</a></li>")
                 Next
                 sbData.AppendLine("</Ul>")
             Else
                 sbData.AppendLine("<Ul>")
-                sbData.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sbData.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 sbData.AppendLine("</Ul>")
             End If
             Response.Write(sbData.ToString())
