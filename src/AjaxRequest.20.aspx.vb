@@ -36,11 +36,11 @@ Partial Public Class AjaxRequest
             End If
             If Request("controlId") <> "" Then
                 For Each dr As DataRow In oDt.Rows
-                    sb.AppendLine("<li><a href=""javascript:InsertUOM('" & dr("UNC_ALIAS") & "','" & dr("UN_CODE") & "','" & dr("UN_AUTOCALCULATE") & "','" & ScriptArgument(Request("controlId")) & "');"">" & System.Text.RegularExpressions.Regex.Replace(dr("UNC_ALIAS").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" & HttpUtility.HtmlEncode(sWord).Replace("$", "$$") & "</span>", System.Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
+                    sb.AppendLine("<li><a href=""javascript:InsertUOM('" & ScriptArgument(dr("UNC_ALIAS").ToString()) & "','" & ScriptArgument(dr("UN_CODE").ToString()) & "','" & ScriptArgument(dr("UN_AUTOCALCULATE").ToString()) & "','" & ScriptArgument(Request("controlId")) & "');"">" & System.Text.RegularExpressions.Regex.Replace(dr("UNC_ALIAS").ToString(), System.Text.RegularExpressions.Regex.Escape(sWord), "<span style='color:red'>" & HttpUtility.HtmlEncode(sWord).Replace("$", "$$") & "</span>", System.Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
                 Next
             Else
                 For Each dr As DataRow In oDt.Rows
-                    sb.AppendLine("<li><a href=""javascript:InsertUOM('" & dr("UNC_ALIAS") & "','" & dr("UN_CODE") & "','" & dr("UN_AUTOCALCULATE") & "');"">" & System.Text.RegularExpressions.Regex.Replace(dr("UNC_ALIAS").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" & HttpUtility.HtmlEncode(sWord).Replace("$", "$$") & "</span>", System.Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
+                    sb.AppendLine("<li><a href=""javascript:InsertUOM('" & ScriptArgument(dr("UNC_ALIAS").ToString()) & "','" & ScriptArgument(dr("UN_CODE").ToString()) & "','" & ScriptArgument(dr("UN_AUTOCALCULATE").ToString()) & "');"">" & System.Text.RegularExpressions.Regex.Replace(dr("UNC_ALIAS").ToString(), System.Text.RegularExpressions.Regex.Escape(sWord), "<span style='color:red'>" & HttpUtility.HtmlEncode(sWord).Replace("$", "$$") & "</span>", System.Text.RegularExpressions.RegexOptions.IgnoreCase) & "</a></li>")
                 Next
             End If
             If oDt.Rows.Count > 0 Then
@@ -131,11 +131,11 @@ Partial Public Class AjaxRequest
             End If
             If Request("controlId") <> "" Then
                 For Each dr As DataRow In oDt.Rows
-                    sb.AppendLine("<li style='white-space:pre-wrap;max-width:225px;'><a href=""javascript:InsertRemark('" & dr("RMC_DESC") & "','" & dr("RM_CODE") & "','" & ScriptArgument(Request("controlId")) & "');"">" & GenFunction.HighlightWord(dr("RMC_DESC").ToString(), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li style='white-space:pre-wrap;max-width:225px;'><a href=""javascript:InsertRemark('" & ScriptArgument(dr("RMC_DESC").ToString()) & "','" & ScriptArgument(dr("RM_CODE").ToString()) & "','" & ScriptArgument(Request("controlId")) & "');"">" & GenFunction.HighlightWord(dr("RMC_DESC").ToString(), sWord, "") & "</a></li>")
                 Next
             Else
                 For Each dr As DataRow In oDt.Rows
-                    sb.AppendLine("<li style='white-space:pre-wrap;max-width:225px;'><a href=""javascript:InsertRemark('" & dr("RMC_DESC") & "','" & dr("RM_CODE") & "');"">" & GenFunction.HighlightWord(dr("RMC_DESC").ToString(), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li style='white-space:pre-wrap;max-width:225px;'><a href=""javascript:InsertRemark('" & ScriptArgument(dr("RMC_DESC").ToString()) & "','" & ScriptArgument(dr("RM_CODE").ToString()) & "');"">" & GenFunction.HighlightWord(dr("RMC_DESC").ToString(), sWord, "") & "</a></li>")
                 Next
             End If
             If oDt.Rows.Count > 0 Then
@@ -211,7 +211,7 @@ Partial Public Class AjaxRequest
                     End If
                     iCount = 0
                     sb.AppendLine("<div class='EduDocArea LGShadow'>")
-                    sb.AppendLine("   <h1>" & sDocTitle & "</h1>")
+                    sb.AppendLine("   <h1>" & HttpUtility.HtmlEncode(sDocTitle) & "</h1>")
                     sb.AppendLine("   <div class='EduDocUserInfo'>By Dr." & StrConv(dr("DoctorName"), VbStrConv.ProperCase) & " on " & CDate(dr("CreatedDate")).ToString("dd MMM yy", System.Globalization.CultureInfo.InvariantCulture) & "</div>")
                     sb.AppendLine("   <div class='EduDocContent'>")
                     sb.AppendLine("   <article style='width: 100%;'>" & sDocDescription & "</article>")
@@ -256,7 +256,7 @@ Partial Public Class AjaxRequest
                     Else
                         sEditDocDisable = ""
                     End If
-                    sb.AppendLine("   <td><img src='../img/Eye16.png' border='0' class='NewButton imgDocView' data-mode='" & sDocType & "' data-url='" & sUrlPath & "' title='Click to View'/></td></tr>")
+                    sb.AppendLine("   <td><img src='../img/Eye16.png' border='0' class='NewButton imgDocView' data-mode='" & HttpUtility.HtmlEncode(sDocType) & "' data-url='" & HttpUtility.HtmlEncode(sUrlPath) & "' title='Click to View'/></td></tr>")
 
                 End If
                 iDocSlNo = dr("DocSlNo")
