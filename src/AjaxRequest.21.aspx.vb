@@ -199,9 +199,9 @@ Partial Public Class AjaxRequest
 
                     sbProgressNotes.Append("<td> <div class='SubText' id='SubText" & sCount & "'> " & genFunction.GetDateString(progressRow("EDD_DATE"), "dd/MM/yyyy hh:mm:ss tt") & " </div> ")
                     sbProgressNotes.Append("</BR>")
-                    sbProgressNotes.Append(" <div class='Prognotes' id='Prognotes" & sCount & "' > " & progressRow("EDC_NOTES") & "</div>")
+                    sbProgressNotes.Append(" <div class='Prognotes' id='Prognotes" & sCount & "' > " & System.Web.HttpUtility.HtmlEncode(progressRow("EDC_NOTES").ToString()) & "</div>")
                     sbProgressNotes.Append("</td>")
-                    sbProgressNotes.Append("<td><input type='hidden' class='EDSLNO' id='ProgsSlno" & sCount & "' value='" & progressRow("ED_SLNO") & "' ")
+                    sbProgressNotes.Append("<td><input type='hidden' class='EDSLNO' id='ProgsSlno" & sCount & "' value='" & progressRow("ED_SLNO") & "' />")
                     sbProgressNotes.Append("</td>")
                     sbProgressNotes.Append("</tr>")
                     dateprevious = progressRow("EDD_DATE")
@@ -245,7 +245,7 @@ Partial Public Class AjaxRequest
                         sbPastPersonalHistory.AppendLine("<Ul>")
                     End If
                     For Each drrow As DataRow In dtPersonalPast.Rows
-                        sbPastPersonalHistory.AppendLine("<li><a href=""javascript:InsertValue('" & drrow("OCCUPATIONNAME") & "','" & drrow("OCCUPATIONCODE") & "','" & sControlId & "');"">" & GenFunction.HighlightWord(drrow("OCCUPATIONNAME").ToString, sWord, "") & "</a></li>")
+                        sbPastPersonalHistory.AppendLine("<li><a href=""javascript:InsertValue('" & JsHrefArgument(drrow("OCCUPATIONNAME").ToString) & "','" & JsHrefArgument(drrow("OCCUPATIONCODE").ToString) & "','" & JsHrefArgument(sControlId) & "');"">" & GenFunction.HighlightWord(drrow("OCCUPATIONNAME").ToString, sWord, "") & "</a></li>")
                     Next
                     If dtPersonalPast.Rows.Count > 0 Then
                         sbPastPersonalHistory.AppendLine("</Ul>")
@@ -258,7 +258,7 @@ Partial Public Class AjaxRequest
                         sbPastPersonalHistory.AppendLine("<Ul>")
                     End If
                     For Each drrow As DataRow In dtPersonalPast.Rows
-                        sbPastPersonalHistory.AppendLine("<li><a href=""javascript:InsertValue('" & drrow("MDC_WORD") & "','" & "" & "','" & sControlId & "');"">" & GenFunction.HighlightWord(drrow("MDC_WORD").ToString, sWord, "") & "</a></li>")
+                        sbPastPersonalHistory.AppendLine("<li><a href=""javascript:InsertValue('" & JsHrefArgument(drrow("MDC_WORD").ToString) & "','" & "" & "','" & sControlId & "');"">" & GenFunction.HighlightWord(drrow("MDC_WORD").ToString, sWord, "") & "</a></li>")
                     Next
                     If dtPersonalPast.Rows.Count > 0 Then
                         sbPastPersonalHistory.AppendLine("</Ul>")
@@ -282,7 +282,7 @@ Partial Public Class AjaxRequest
                 sbFamilyPastHistory.AppendLine("<Ul>")
             End If
             For Each drrow As DataRow In dtFamilyPast.Rows
-                sbFamilyPastHistory.AppendLine("<li><a href=""javascript:InsertValue('" & drrow("MDC_WORD") & "','" & JsHrefArgument(sControlId) & "');"">" & GenFunction.HighlightWord(drrow("MDC_WORD").ToString, sWord, "") & "</a></li>")
+                sbFamilyPastHistory.AppendLine("<li><a href=""javascript:InsertValue('" & JsHrefArgument(drrow("MDC_WORD").ToString) & "','" & JsHrefArgument(sControlId) & "');"">" & GenFunction.HighlightWord(drrow("MDC_WORD").ToString, sWord, "") & "</a></li>")
             Next
             If dtFamilyPast.Rows.Count > 0 Then
                 sbFamilyPastHistory.AppendLine("</Ul>")
