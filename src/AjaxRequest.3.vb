@@ -73,12 +73,12 @@ Partial Public Class AjaxRequest
                     sblabResult.Append("<div style='right:10px; width:50%; float:right;margin-top:-10px'>")
                     If (Not IsDBNull(m_dtLab.Rows(0)("DoctorViewRemarks"))) Then
                         sblabResult.Append("    <span class='TLabel'>Doctor Viewed Remarks</span> ")
-                        sblabResult.Append("    <span class='TValue'>" & Trim(m_dtLab.Rows(0)("DoctorViewRemarks")) & "</span> ")
+                        sblabResult.Append("    <span class='TValue'>" & Server.HtmlEncode(Trim(m_dtLab.Rows(0)("DoctorViewRemarks"))) & "</span> ")
                     End If
                     If (Not IsDBNull(m_dtLab.Rows(0)("PatientInformRemarks"))) Then
-                        If sblabResult.Length > 0 Then sblabResult.Append("<br/>")
+                        If Not IsDBNull(m_dtLab.Rows(0)("DoctorViewRemarks")) Then sblabResult.Append("<br/>")
                         sblabResult.Append("    <span class='TLabel'>Patient Informed Remarks</span> ")
-                        sblabResult.Append("    <span class='TValue'>" & Trim(m_dtLab.Rows(0)("PatientInformRemarks")) & "</span> ")
+                        sblabResult.Append("    <span class='TValue'>" & Server.HtmlEncode(Trim(m_dtLab.Rows(0)("PatientInformRemarks"))) & "</span> ")
                     End If
                     sblabResult.Append("</div>")
 
@@ -436,6 +436,7 @@ Partial Public Class AjaxRequest
                             If m_dtFormatedFormResult.Rows.Count > 0 Then
                                 m_strText.Append(Categorize(PrevPDC_DESC, PrevPD_Code, m_drLabResult(i)("PGC_DESC"), m_drLabResult(i)("BMD_DATE"), m_drLabResult(i)("PDC_PRINT")))
                                 For i_lngMCount = 0 To m_dtFormatedFormResult.Rows.Count - 1
+                                    m_strText1 = String.Empty
                                     If m_dtFormatedFormResult.Rows(i_lngMCount)("tsc_resultinfile") = "Y" Then
                                         If Not IsDBNull(m_dtFormatedFormResult.Rows(i_lngMCount)("tsc_resultfilename")) Then
                                             documentpath = m_dtFormatedFormResult.Rows(i_lngMCount)("tsc_resultfilePATH") & "\" & m_dtFormatedFormResult.Rows(i_lngMCount)("tsc_resultfilename")
@@ -453,10 +454,9 @@ Partial Public Class AjaxRequest
                                         m_strText1 = ConvertRtfToText(m_strText1, False, False)
                                         m_strText1 = NL2BR(m_strText1)
                                     End If
-
+                                    m_strText.Append(m_strText1)
 
                                 Next
-                                m_strText.Append(m_strText1)
 
                             End If
                             sblabResult.Append(m_strText.ToString)
