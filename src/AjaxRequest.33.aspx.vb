@@ -248,7 +248,7 @@ Partial Public Class AjaxRequest
                 End If
 
                 If Not IsDBNull(dRow("INS_SLNO")) Then
-                    insure = "<div  style='display: inline-block;'><img src='../Img/umbrella.png' title='Insured' alt='alert img' style='width:'16px'/></div>"
+                    insure = "<div  style='display: inline-block;'><img src='../Img/umbrella.png' title='Insured' alt='alert img' style='width:16px'/></div>"
                 End If
 
                 If Not IsDBNull(dRow("Cu_code")) Then
@@ -282,7 +282,7 @@ Partial Public Class AjaxRequest
                 If Schedlst.Select("IP_NO='" & dRow("IP_NO") & "' AND PT_NO='" & dRow("PT_NO") & "' and TBC_RESCHEDULE='Y'", "").Length > 0 Then
                     Resheduledt = Schedlst.Select("IP_NO='" & dRow("IP_NO") & "' AND PT_NO='" & dRow("PT_NO") & "' and TBC_RESCHEDULE='Y'", "").CopyToDataTable()
                     If Resheduledt.Rows.Count > 0 AndAlso Resheduledt.Rows(0)("TBC_RESCHEDULE") = "Y" Then
-                        Schedule += "</div><div  style='display: inline-block;'><img src='../Img/SurRes.png' title='Surgery Rescheduled ' alt='alert img' style='width:18px;' /></div>"
+                        Schedule += "<div  style='display: inline-block;'><img src='../Img/SurRes.png' title='Surgery Rescheduled ' alt='alert img' style='width:18px;' /></div>"
                     End If
                 End If
                 ' Cancelled is shown only for entries not flagged for rescheduling. A patient can
