@@ -38,7 +38,7 @@ Partial Class AjaxRequest
             strb.Append("<tr>")
             strb.Append("<td>Remarks:")
             strb.Append("</td>")
-            strb.Append("<td> <textarea type='text' id='txtRemarks' autocomplete='off' maxlength='150' style='width: 95%; height: 50px;resize: none;' />")
+            strb.Append("<td> <textarea type='text' id='txtRemarks' autocomplete='off' maxlength='150' style='width: 95%; height: 50px;resize: none;' ></textarea>")
             strb.Append("</td>")
             strb.Append("</tr>")
             strb.Append("<tr>")
@@ -104,10 +104,11 @@ Partial Class AjaxRequest
                 ' leaves the status unchanged.
                 If saverelrequest = True Then
                     obj.RRUpdateStatus(Request("Ip_no"), Request("Pt_no"), Request("BD_CODE"), Request("RT_CODE"), DateTime.MinValue)
-
+                Else
+                    Return False
                 End If
             End If
-            ' Both paths return True. After a logged exception, control falls past this line and
+            ' Both paths return True unless a new request fails to save. After a logged exception, control falls past this line and
             ' the function returns False, the Boolean default.
             Return True
         Catch ex As Exception
