@@ -26,7 +26,7 @@ Partial Public Class AjaxRequest
 
                 strListVal.AppendLine("<Ul>")
                 For Each dr As DataRow In dtProcedureTime.Rows
-                    strListVal.AppendLine("<li><a href=""javascript:InsertPickupTime('" & dr("PPC_DESC") & "','" & dr("PP_CODE") & "','" & dr("PPC_TIME") & "');"">" & GenFunction.HighlightWord(dr("PPC_DESC").ToString(), Searchval) & "</a></li>")
+                    strListVal.AppendLine("<li><a href=""javascript:InsertPickupTime('" & dr("PPC_DESC").ToString().Replace("'", "\'") & "','" & dr("PP_CODE") & "','" & dr("PPC_TIME") & "');"">" & GenFunction.HighlightWord(dr("PPC_DESC").ToString(), Searchval) & "</a></li>")
 
                 Next
                 strListVal.AppendLine("</Ul>")
@@ -126,6 +126,7 @@ Partial Public Class AjaxRequest
                 strListVal.AppendLine("<Ul>")
                 For Each dr As DataRow In dtMedicine.Rows
                     AddImage = ""
+                    isDoubleVerifyItem = ""
                     If Not IsDBNull(dr("ShemeItemCode")) Then
                         If pervalinfo <> "" Then
                             AddImage = "<img src='../Img/umbrella.png' title='Insured'/> "
@@ -154,7 +155,7 @@ Partial Public Class AjaxRequest
                         End If
                     End If
 
-                    strListVal.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertMedicines('" & dr("ITC_DESC") & "','" & Server.UrlEncode(dr("IT_CODE")) & "','" & dr("CMC_DESC") & "','" & Server.UrlEncode(dr("cm_code")) & "','" & dr("Amount") & "', '" & dr("ITC_BREAKABLE") & "', '" & dr("ITN_BREAKQTY") & "','" & dr("itc_mrptype") & "','" & dr("ITN_STRIP") & "','" & dr("itn_pack") & "');"">" & GenFunction.HighlightWord(dr("ITC_DESC").ToString() & "(" & dr("CMC_DESC").ToString() & ")", SearchVal) & "<span style='color:gray;margin-left: 7px;'>(" & GenFunction.HighlightWord(dr("ITC_ALIAS").ToString(), SearchVal) & ")</span> " & AddImage & isDoubleVerifyItem & "</a></li>")
+                    strListVal.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertMedicines('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("ITC_DESC").ToString())) & "','" & Server.UrlEncode(dr("IT_CODE")) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("CMC_DESC").ToString())) & "','" & Server.UrlEncode(dr("cm_code")) & "','" & dr("Amount") & "', '" & dr("ITC_BREAKABLE") & "', '" & dr("ITN_BREAKQTY") & "','" & dr("itc_mrptype") & "','" & dr("ITN_STRIP") & "','" & dr("itn_pack") & "');"">" & GenFunction.HighlightWord(dr("ITC_DESC").ToString() & "(" & dr("CMC_DESC").ToString() & ")", SearchVal) & "<span style='color:gray;margin-left: 7px;'>(" & GenFunction.HighlightWord(dr("ITC_ALIAS").ToString(), SearchVal) & ")</span> " & AddImage & isDoubleVerifyItem & "</a></li>")
 
                 Next
                 strListVal.AppendLine("</Ul>")
@@ -181,7 +182,7 @@ Partial Public Class AjaxRequest
             If dtMedicine.Rows.Count > 0 Then
                 strListVal.AppendLine("<Ul>")
                 For Each dr As DataRow In dtMedicine.Rows
-                    strListVal.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertMedicines('" + dr("ITC_DESC").ToString() + "','" + Server.UrlEncode(dr("IT_CODE")) + "');"">" + GenFunction.HighlightWord(dr("ITC_DESC").ToString(), Searchval) + "</a></li>")
+                    strListVal.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertMedicines('" + JsArg(dr("ITC_DESC")) + "','" + Server.UrlEncode(dr("IT_CODE")) + "');"">" + GenFunction.HighlightWord(dr("ITC_DESC").ToString(), Searchval) + "</a></li>")
                 Next
             Else
                 strListVal.AppendLine("<Ul>")
