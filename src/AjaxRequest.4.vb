@@ -127,7 +127,7 @@ Partial Public Class AjaxRequest
                                     End If
                                 ElseIf IsDBNull(drLabResult.Item("TSN_RESULT")) = False And drLabResult.Item("TSN_RESULT").ToString.Trim <> "" Then
                                     If IsNumeric(drLabResult.Item("TSN_FROM_NORM")) And IsNumeric(drLabResult.Item("TSN_TO_NORM")) Then
-                                        If (drLabResult.Item("TSN_RESULT") < drLabResult.Item("TSN_FROM_NORM") Or drLabResult.Item("TSN_RESULT") > drLabResult.Item("TSN_TO_NORM")) Then
+                                        If (Val(drLabResult.Item("TSN_RESULT")) < CDbl(drLabResult.Item("TSN_FROM_NORM")) Or Val(drLabResult.Item("TSN_RESULT")) > CDbl(drLabResult.Item("TSN_TO_NORM"))) Then
                                             sbsignificantdata.Append("<td  class='TableData FB' style='padding-top: 3px;text-align: center;'>" & prov & "<span style='color:red'>" & Val(drLabResult.Item("TSN_RESULT")) & "  " & IIf(IsDBNull(drLabResult.Item("tsc_resultsymbol")), "", drLabResult.Item("tsc_resultsymbol")) & "</span></td>")
                                         Else
                                             sbsignificantdata.Append("<td  class='TableData FB' style='padding-top: 3px;text-align: center;'>" & prov & "" & Val(drLabResult.Item("TSN_RESULT")) & "  " & IIf(IsDBNull(drLabResult.Item("tsc_resultsymbol")), "", drLabResult.Item("tsc_resultsymbol")) & "</td>")
@@ -212,8 +212,9 @@ Partial Public Class AjaxRequest
                         If PhyIsNKADocsettings = True And (dtNKAHistory IsNot Nothing AndAlso dtNKAHistory.Rows.Count > 0) Then
                             If dtNKAHistory.Rows(0)("OTHERALLERGY").ToString().ToUpper = "NKA" Then
                                 sbsignificantdata.Append("<tr>")
-                                sbsignificantdata.Append("</td><td style='color:red;vertical-align:top;border-bottom:1px solid rgb(230, 230, 230)'>")
+                                sbsignificantdata.Append("<td style='color:red;vertical-align:top;border-bottom:1px solid rgb(230, 230, 230)'>")
                                 sbsignificantdata.Append("<article>No Known Allergies</article>")
+                                sbsignificantdata.Append("</td></tr>")
                             End If
                         End If
 
@@ -422,7 +423,7 @@ skipAllergy:
                     sbsignificantdata.Append(str)
                     sbsignificantdata.Append("</table>")
                     sbsignificantdata.Append("</div>")
-                    sbsignificantdata.Append("<div>")
+                    sbsignificantdata.Append("</div>")
                 End If
 
                 'Expected Discharge Date
@@ -432,7 +433,7 @@ skipAllergy:
 
                     sbsignificantdata.Append("<div style=' float:left;margin-top: 5px;' >")
                     sbsignificantdata.Append("<div class='SubText' style='margin-top: 0px;margin-bottom: 0px; float:left;'>Expected Discharge Date </div><div style='float:right;margin-top: 5px;margin-left: 7px;'><span style='color: black;font-weight: bold;'> " & CDate(dtApproxDis.Rows(0).Item("IPD_PREDISDATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " </span></div>")
-                    sbsignificantdata.Append("<div>")
+                    sbsignificantdata.Append("</div>")
                 End If
 
                 Response.Write(sbsignificantdata.ToString().Trim())
