@@ -31,7 +31,7 @@ Partial Public Class AjaxRequest
             End If
             For Each RowDE As DataRow In dt.Rows
                 mSearchCriteria = sFilter.Split(" ")
-                mNewString = RowDE.Item("VENDORNAME").ToString()
+                mNewString = HttpUtility.HtmlEncode(RowDE.Item("VENDORNAME").ToString())
                 For indx As Integer = 0 To mSearchCriteria.Count - 1
                     If mSearchCriteria(indx).Length > 0 Then
                         mNewString = GenFunction.HighlightWord(mNewString, mSearchCriteria(indx), "<<{0}>>")
@@ -41,7 +41,7 @@ Partial Public Class AjaxRequest
                 mNewString = mNewString.Replace(">>", "</span>")
 
 
-                mSB.AppendLine("<li><a href=""javascript:InsertVendors('" & RowDE.Item("VENDORCODE").ToString.Trim & "','" & RowDE.Item("VENDORNAME").ToString.Trim & "','" & JsHrefArg(senderName) & "');"">" & mNewString & "</a></li>")
+                mSB.AppendLine("<li><a href=""javascript:InsertVendors('" & JsHrefArg(RowDE.Item("VENDORCODE").ToString.Trim) & "','" & JsHrefArg(RowDE.Item("VENDORNAME").ToString.Trim) & "','" & JsHrefArg(senderName) & "');"">" & mNewString & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 mSB.AppendLine("</Ul>")
@@ -110,7 +110,7 @@ Partial Public Class AjaxRequest
                 mNewString = mNewString.Replace(">>", "</span>")
 
 
-                mSB.AppendLine("<li><a href=""javascript:InsertTailors('" & RowDE.Item("TAILORCODE").ToString.Trim & "','" & RowDE.Item("TAILORNAME").ToString.Trim & "','" & JsHrefArg(senderName) & "');"">" & mNewString & "</a></li>")
+                mSB.AppendLine("<li><a href=""javascript:InsertTailors('" & JsHrefArg(RowDE.Item("TAILORCODE").ToString.Trim) & "','" & JsHrefArg(RowDE.Item("TAILORNAME").ToString.Trim) & "','" & JsHrefArg(senderName) & "');"">" & mNewString & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 mSB.AppendLine("</Ul>")
@@ -178,7 +178,7 @@ Partial Public Class AjaxRequest
             mSB.AppendLine("</Ul>")
         Else
             mSB.AppendLine("<Ul>")
-            mSB.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+            mSB.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
             mSB.AppendLine("</Ul>")
         End If
 
@@ -200,12 +200,12 @@ Partial Public Class AjaxRequest
             If dt.Rows.Count > 0 Then
                 mStrBuild.AppendLine("<Ul>")
                 For Each dr As DataRow In dt.Rows
-                    mStrBuild.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgeryType('" & dr("STC_DESC") & "','" & dr("ST_CODE") & "');"">" & GenFunction.HighlightWord(dr("STC_DESC").ToString(), SearchVal, "") & "</a></li>")
+                    mStrBuild.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgeryType('" & JsAttrArg(dr("STC_DESC").ToString()) & "','" & JsAttrArg(dr("ST_CODE").ToString()) & "');"">" & GenFunction.HighlightWord(dr("STC_DESC").ToString(), SearchVal, "") & "</a></li>")
                 Next
                 mStrBuild.AppendLine("</Ul>")
             Else
                 mStrBuild.AppendLine("<Ul>")
-                mStrBuild.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                mStrBuild.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 mStrBuild.AppendLine("</Ul>")
             End If
             Me.Response.Write(mStrBuild.ToString)
@@ -256,15 +256,15 @@ Partial Public Class AjaxRequest
                         sT_Code_desc = ""
                     End If
                     If (IsDBNull(dr("SRC_ECLAIMCODE"))) = False Then
-                        mStrBuild.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgeryName('" & dr("SRC_DESC") & "','" & dr("SR_CODE") & "','" & dr("SRN_HOURS") & "','" & dr("SRC_ECLAIMCODE") & "','" & sT_Code_id & "','" & sT_Code_desc & "','" & dr("SRC_ALIAS") & "','" & JsAttrArg(mSur) & "');"">" & GenFunction.HighlightWord("(" & dr("SRC_ECLAIMCODE").ToString() & ") " & dr("SRC_DESC").ToString(), Surgery, "") & " - <span style='color:#C0C0C1;font-style: italic;'>" & GenFunction.HighlightWord(dr("SRC_ALIAS").ToString(), Surgery, "") & "</span></a></li>")
+                        mStrBuild.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgeryName('" & JsAttrArg(dr("SRC_DESC").ToString()) & "','" & JsAttrArg(dr("SR_CODE").ToString()) & "','" & JsAttrArg(dr("SRN_HOURS").ToString()) & "','" & JsAttrArg(dr("SRC_ECLAIMCODE").ToString()) & "','" & JsAttrArg(sT_Code_id) & "','" & JsAttrArg(sT_Code_desc) & "','" & JsAttrArg(dr("SRC_ALIAS").ToString()) & "','" & JsAttrArg(mSur) & "');"">" & GenFunction.HighlightWord("(" & dr("SRC_ECLAIMCODE").ToString() & ") " & dr("SRC_DESC").ToString(), Surgery, "") & " - <span style='color:#C0C0C1;font-style: italic;'>" & GenFunction.HighlightWord(dr("SRC_ALIAS").ToString(), Surgery, "") & "</span></a></li>")
                     Else
-                        mStrBuild.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgeryName('" & dr("SRC_DESC") & "','" & dr("SR_CODE") & "','" & dr("SRN_HOURS") & "','" & dr("SRC_ECLAIMCODE") & "','" & sT_Code_id & "','" & sT_Code_desc & "','" & dr("SRC_ALIAS") & "','" & JsAttrArg(mSur) & "');"">" & GenFunction.HighlightWord("" & dr("SRC_DESC").ToString(), Surgery, "") & " - <span style='color:#C0C0C1;font-style: italic;'>" & GenFunction.HighlightWord(dr("SRC_ALIAS").ToString(), Surgery, "") & "</span></a></li>")
+                        mStrBuild.AppendLine("<li><a href=""javascript:void(0)"" onclick=""javascript:InsertSurgeryName('" & JsAttrArg(dr("SRC_DESC").ToString()) & "','" & JsAttrArg(dr("SR_CODE").ToString()) & "','" & JsAttrArg(dr("SRN_HOURS").ToString()) & "','" & JsAttrArg(dr("SRC_ECLAIMCODE").ToString()) & "','" & JsAttrArg(sT_Code_id) & "','" & JsAttrArg(sT_Code_desc) & "','" & JsAttrArg(dr("SRC_ALIAS").ToString()) & "','" & JsAttrArg(mSur) & "');"">" & GenFunction.HighlightWord("" & dr("SRC_DESC").ToString(), Surgery, "") & " - <span style='color:#C0C0C1;font-style: italic;'>" & GenFunction.HighlightWord(dr("SRC_ALIAS").ToString(), Surgery, "") & "</span></a></li>")
                     End If
                 Next
                 mStrBuild.AppendLine("</Ul>")
             Else
                 mStrBuild.AppendLine("<Ul>")
-                mStrBuild.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                mStrBuild.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 mStrBuild.AppendLine("</Ul>")
             End If
             Me.Response.Write(mStrBuild.ToString)
@@ -298,7 +298,7 @@ Partial Public Class AjaxRequest
                 mStrBuild.AppendLine("</Ul>")
             Else
                 mStrBuild.AppendLine("<Ul>")
-                mStrBuild.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                mStrBuild.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 mStrBuild.AppendLine("</Ul>")
             End If
             Me.Response.Write(mStrBuild.ToString)
