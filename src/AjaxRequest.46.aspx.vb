@@ -650,7 +650,7 @@ Partial Public Class AjaxRequest
                             strContent.AppendLine("<td>" & HtmlText(Drow("BedDesc")) & "")
                             strContent.AppendLine("<input type='hidden' id='hiddata_Bed' runat='server' value='" & HtmlText(Drow("BedDesc")) & "' />")
                             strContent.AppendLine("<img src='' class='OpReferr' " & Patientinfo & " style='display:none;'></td>")
-                        ElseIf PageCode = "" Then
+                        Else
                             strContent.AppendLine("<td><img src='../Img/ico-search2.png' class='PLink' " & Patientinfo & " title='View Patient Record' style='display:none;'></td>")
                         End If
                         Patientinfo = ""
