@@ -380,11 +380,11 @@ Partial Public Class AjaxRequest
                                                             AppLive = "<img src='img/confirm.png' border='0'  class='Confirmed' />"
                                                         End If
 
-                                                        If Apps(0)("VSC_FOLLOWUP") = "Y" Then AppLive = AppLive & "<img src='Img/followup.png' border='0'  class='FollowUP'  />"
+                                                        If row2("VSC_FOLLOWUP") = "Y" Then AppLive = AppLive & "<img src='Img/followup.png' border='0'  class='FollowUP'  />"
 
-                                                        If Apps(0)("ADC_TELECONSULT") = "Y" Then AppLive = AppLive & "<img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' />"
+                                                        If row2("ADC_TELECONSULT") = "Y" Then AppLive = AppLive & "<img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' />"
 
-                                                        If Apps(0)("ADC_APPTYPE").ToString = "P" Then
+                                                        If row2("ADC_APPTYPE").ToString = "P" Then
                                                             AppLive = AppLive & "<img src='Img/Phone.png' title='Phone Booking' border='0'   class='PhoneBook' />"
                                                         End If
 
@@ -560,11 +560,11 @@ Partial Public Class AjaxRequest
                                                                 AppLive = "<img src='img/confirm.png' border='0'  class='Confirmed' />"
                                                             End If
 
-                                                            If Apps(0)("VSC_FOLLOWUP") = "Y" Then AppLive = AppLive & "<img src='Img/followup.png' border='0'   class='FollowUP' />"
+                                                            If row2("VSC_FOLLOWUP") = "Y" Then AppLive = AppLive & "<img src='Img/followup.png' border='0'   class='FollowUP' />"
 
-                                                            If Apps(0)("ADC_TELECONSULT") = "Y" Then AppLive = AppLive & "<img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' />"
+                                                            If row2("ADC_TELECONSULT") = "Y" Then AppLive = AppLive & "<img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' />"
 
-                                                            If Apps(0)("ADC_APPTYPE").ToString = "P" Then
+                                                            If row2("ADC_APPTYPE").ToString = "P" Then
                                                                 AppLive = AppLive & "<img src='Img/Phone.png' title='Phone Booking' border='0'   class='PhoneBook' />"
                                                             End If
                                                             If IsDBNull(row2("ApBk_PtNo")) Or row2("ApBk_PtNo").ToString.Trim = "" Then
