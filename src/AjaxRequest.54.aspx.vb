@@ -31,7 +31,7 @@ Partial Class AjaxRequest
             strHtml.AppendLine("<Ul>")
             If Not IsNothing(dt) AndAlso dt.Rows.Count > 0 Then
                 For Each drv As DataRow In dt.Rows
-                    strHtml.AppendLine("<li><a href=""javascript:void(0);"" onclick=""javascript:InsertKitDetails('" & drv("IT_CODE").ToString & "','" & drv("ITC_DESC") & "','" & drv("ITC_BATCHNO") & "','" & drv("ITN_QTY") & "','" & drv("ITC_DOCNO") & "','" & drv("ITD_DOCDT") & "','" & drv("ITC_DOCTYPE") & "','" & drv("ITC_SLNO") & "','" & drv("OU_CODE") & "');"">" & GenFunction.HighlightWord(drv("ITC_DESC").ToString & "(Batch : " & drv("ITC_BATCHNO") & "[" & drv("ITN_QTY") & "])", Word, "") & "</a></li>")
+                    strHtml.AppendLine("<li><a href=""javascript:void(0);"" onclick=""javascript:InsertKitDetails('" & drv("IT_CODE").ToString & "','" & JsArg(drv("ITC_DESC")) & "','" & JsArg(drv("ITC_BATCHNO")) & "','" & drv("ITN_QTY") & "','" & drv("ITC_DOCNO") & "','" & drv("ITD_DOCDT") & "','" & drv("ITC_DOCTYPE") & "','" & drv("ITC_SLNO") & "','" & drv("OU_CODE") & "');"">" & GenFunction.HighlightWord(drv("ITC_DESC").ToString & "(Batch : " & drv("ITC_BATCHNO") & "[" & drv("ITN_QTY") & "])", Word, "") & "</a></li>")
                 Next
             Else
                 strHtml.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
@@ -215,7 +215,7 @@ Partial Class AjaxRequest
             If dt.Rows.Count > 0 Then
 
                 For Each drv As DataRow In dt.Rows
-                    strHtml.AppendLine("<li><a href=""javascript:void(0);"" onclick=""javascript:InsertTechnician('" & drv("EM_CODE").ToString & "','" & drv("EMC_NAME") & "');"">" & GenFunction.HighlightWord(drv("EMC_NAME").ToString, sword, "") & "</a></li>")
+                    strHtml.AppendLine("<li><a href=""javascript:void(0);"" onclick=""javascript:InsertTechnician('" & drv("EM_CODE").ToString & "','" & JsArg(drv("EMC_NAME")) & "');"">" & GenFunction.HighlightWord(drv("EMC_NAME").ToString, sword, "") & "</a></li>")
                 Next
             Else
                 strHtml.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
@@ -249,7 +249,7 @@ Partial Class AjaxRequest
 
             For Each drv As DataRow In dt.Rows
 
-                strhtml.AppendLine("<li><a href=""javascript:InsertBagTypes('" & drv("BT_CODE") & "','" & drv("BTC_NAME") & "');"">" & GenFunction.HighlightWord(drv("BTC_NAME").ToString, sWord, "") & "</a></li>")
+                strhtml.AppendLine("<li><a href=""javascript:InsertBagTypes('" & drv("BT_CODE") & "','" & JsArg(drv("BTC_NAME")) & "');"">" & GenFunction.HighlightWord(drv("BTC_NAME").ToString, sWord, "") & "</a></li>")
 
             Next
             If dt.Rows.Count > 0 Then
