@@ -243,9 +243,9 @@ Partial Public Class AjaxRequest
 
                 If Not String.IsNullOrEmpty(sCtrlId) Then
 
-                    _SBList.AppendLine("<li><a href=""javascript:InsertICD('" & rowIcd("IC_CODE").ToString().Trim() & "', '" & rowIcd("ICC_DESC").ToString().Trim() & "', '" & sCtrlId & "');"">" & str & "</a></li>")
+                    _SBList.AppendLine("<li><a href=""javascript:InsertICD('" & rowIcd("IC_CODE").ToString().Trim() & "', '" & ToScriptArgument(rowIcd("ICC_DESC").ToString().Trim()) & "', '" & sCtrlId & "');"">" & str & "</a></li>")
                 Else
-                    _SBList.AppendLine("<li><a href=""javascript:InsertICD('" & rowIcd("IC_CODE").ToString().Trim() & "', '" & rowIcd("ICC_DESC").ToString().Trim() & "');"">" & str & "</a></li>")
+                    _SBList.AppendLine("<li><a href=""javascript:InsertICD('" & rowIcd("IC_CODE").ToString().Trim() & "', '" & ToScriptArgument(rowIcd("ICC_DESC").ToString().Trim()) & "');"">" & str & "</a></li>")
 
                 End If
 
@@ -258,7 +258,7 @@ Partial Public Class AjaxRequest
             Response.Write(_SBList.ToString)
 
         Catch ex As Exception
-
+            obj.AddToLogFile("Method : " + MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             _DTICDList.Dispose()
         End Try
@@ -306,9 +306,9 @@ Partial Public Class AjaxRequest
 
                 If Not String.IsNullOrEmpty(sCtrlId) Then
 
-                    _SBList.AppendLine("<li><a href=""javascript:InsertDepartment('" & rowDept("DP_CODE").ToString().Trim() & "','" & rowDept("DPC_DESC").ToString().Trim() & "','" & sCtrlId & "');"">" & Str & "</a></li>")
+                    _SBList.AppendLine("<li><a href=""javascript:InsertDepartment('" & rowDept("DP_CODE").ToString().Trim() & "','" & ToScriptArgument(rowDept("DPC_DESC").ToString().Trim()) & "','" & sCtrlId & "');"">" & Str & "</a></li>")
                 Else
-                    _SBList.AppendLine("<li><a href=""javascript:InsertDepartment('" & rowDept("DP_CODE").ToString().Trim() & "','" & rowDept("DPC_DESC").ToString().Trim() & "');"">" & Str & "</a></li>")
+                    _SBList.AppendLine("<li><a href=""javascript:InsertDepartment('" & rowDept("DP_CODE").ToString().Trim() & "','" & ToScriptArgument(rowDept("DPC_DESC").ToString().Trim()) & "');"">" & Str & "</a></li>")
 
                 End If
 
@@ -323,7 +323,7 @@ Partial Public Class AjaxRequest
             Response.Write(_SBList.ToString)
 
         Catch ex As Exception
-
+            obj.AddToLogFile("Method : " + MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             _DtDeptList.Dispose()
         End Try
@@ -370,9 +370,9 @@ Partial Public Class AjaxRequest
 
                 If Not String.IsNullOrEmpty(sCtrlId) Then
 
-                    _SBList.AppendLine("<li><a href=""javascript:InsertDepartment('" & rowDept("DP_CODE").ToString().Trim() & "','" & rowDept("DPC_DESC").ToString().Trim() & "','" & sCtrlId & "');"">" & Str & "</a></li>")
+                    _SBList.AppendLine("<li><a href=""javascript:InsertDepartment('" & rowDept("DP_CODE").ToString().Trim() & "','" & ToScriptArgument(rowDept("DPC_DESC").ToString().Trim()) & "','" & sCtrlId & "');"">" & Str & "</a></li>")
                 Else
-                    _SBList.AppendLine("<li><a href=""javascript:InsertDepartment('" & rowDept("DP_CODE").ToString().Trim() & "','" & rowDept("DPC_DESC").ToString().Trim() & "');"">" & Str & "</a></li>")
+                    _SBList.AppendLine("<li><a href=""javascript:InsertDepartment('" & rowDept("DP_CODE").ToString().Trim() & "','" & ToScriptArgument(rowDept("DPC_DESC").ToString().Trim()) & "');"">" & Str & "</a></li>")
 
                 End If
 
@@ -386,7 +386,7 @@ Partial Public Class AjaxRequest
             Response.Write(_SBList.ToString)
 
         Catch ex As Exception
-
+            obj.AddToLogFile("Method : " + MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             _DtDeptList.Dispose()
         End Try
@@ -410,7 +410,8 @@ Partial Public Class AjaxRequest
                 Response.Write(strbuilder.ToString())
             End If
         Catch ex As Exception
-
+            Dim objLog As GenFunction = New GenFunction()
+            objLog.AddToLogFile("Method : " + MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             dtResult.Dispose()
         End Try
