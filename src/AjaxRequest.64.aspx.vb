@@ -219,7 +219,7 @@ Partial Public Class AjaxRequest
         Dim text As String = ""
         Dim SelectedVal As String = ""
 
-        ' Any exception leaves the response empty and is not logged. Finally still disposes the
+        ' Any exception leaves the response empty and is logged. Finally still disposes the
         ' table.
         Try
 
@@ -266,7 +266,7 @@ Partial Public Class AjaxRequest
             Response.Write(SBHtml.ToString())
 
         Catch ex As Exception
-
+            objGen.AddToLogFile("Method : " & MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             objUsers.Dispose()
 
@@ -329,7 +329,7 @@ Partial Public Class AjaxRequest
             Response.Write(SBHtml.ToString())
 
         Catch ex As Exception
-
+            objGen.AddToLogFile("Method : " & MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             objTariff.Dispose()
 
