@@ -177,7 +177,7 @@ Partial Public Class AjaxRequest
 
                             strbVitals.AppendLine("<tr>")
                             strbVitals.AppendLine("<td>" & gf.GetDateString(dtRow("vsd_date"), "dd/MM/yyyy") & "</td>")
-                            strbVitals.AppendLine("<td>Head C (cm)(/min)</td>")
+                            strbVitals.AppendLine("<td>Head C (cm)</td>")
                             strbVitals.AppendLine("<td style='color:red;text-align:right;padding-right:5px'>" & dtRow("HEADC") & " </td>")
                             strbVitals.AppendLine("<td > <" & dtRow("HEADC_PANIC_MIN") & " ,  > " & dtRow("HEADC_PANIC_MAX") & "</td>")
                             strbVitals.AppendLine("</tr>")
@@ -230,7 +230,7 @@ Partial Public Class AjaxRequest
 
                             strbVitals.AppendLine("<tr>")
                             strbVitals.AppendLine("<td>" & gf.GetDateString(dtRow("vsd_date"), "dd/MM/yyyy") & "</td>")
-                            strbVitals.AppendLine("<td>Mid-Arm C(cm)</td>")
+                            strbVitals.AppendLine("<td>Head Neck C(cm)</td>")
                             strbVitals.AppendLine("<td style='color:red;text-align:right;padding-right:5px'>" & dtRow("HEADNECKC") & " </td>")
                             strbVitals.AppendLine("<td > <" & dtRow("HEADNECKC_PANIC_MIN") & " ,  > " & dtRow("HEADNECKC_PANIC_MAX") & "</td>")
                             strbVitals.AppendLine("</tr>")
