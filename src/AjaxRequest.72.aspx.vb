@@ -46,7 +46,7 @@ Partial Public Class AjaxRequest
             If oDT.Rows.Count > 0 Then
                 HTML.AppendLine("<Ul>")
                 For Each srow As DataRow In oDT.Rows
-                    HTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDietTypeList('" & srow("DietDesc") & "','" & srow("DietCode") & "');"">" &
+                    HTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDietTypeList('" & srow("DietDesc").ToString().Replace("'", "\'") & "','" & srow("DietCode") & "');"">" &
                 GenFunction.HighlightWord(srow("DietDesc").ToString(), Searchval) &
                 "<span style='color:gray;margin-left: 7px;'>(" &
                 GenFunction.HighlightWord(srow("DietAlias").ToString(), Searchval) &
@@ -145,7 +145,7 @@ Partial Public Class AjaxRequest
                 For Each srow As DataRow In oDt.Rows
                     cls = " class='Doctor' "
                     style = " checked='checked' "
-                    chk = chk & "<li data-docode=" & srow("DO_CODE") & " data-docname='" & srow("DOC_NAME").ToString() & "'><a href='#' " & cls & style & " > " & srow("DOC_NAME").ToString() & "<input type='checkbox' " & cls & " style='float: right;margin-right: 19px;top: 3px;border-style: none;display:none'/></a></li>"
+                    chk = chk & "<li data-docode=" & srow("DO_CODE") & " data-docname='" & srow("DOC_NAME").ToString().Replace("'", "&#39;") & "'><a href='#' " & cls & style & " > " & srow("DOC_NAME").ToString() & "<input type='checkbox' " & cls & " style='float: right;margin-right: 19px;top: 3px;border-style: none;display:none'/></a></li>"
                 Next
                 chk += "</ul>"
                 chk += "<input type='button' class='NewButton' id='btnDrOk' value='Ok' runat='server' style='width: 55px;margin-left: 101px;margin-top: 2px;display:none'/>"
@@ -288,7 +288,7 @@ Partial Public Class AjaxRequest
                 For Each srow As DataRow In oDt.Rows
                     cls = " class='Doctor' "
                     style = " checked='checked' "
-                    chk = chk & "<li data-eqcode=" & srow("EQ_CODE") & " data-eqname='" & StrConv(Trim(srow("EQ_NAME")), VbStrConv.ProperCase) & "'><a href='#' " & cls & style & " >" & StrConv(Trim(srow("EQ_NAME")), VbStrConv.ProperCase) & "<input type='checkbox' " & cls & " style='float: right;margin-right: 19px;top: 3px;border-style: none;display:none'/></a></li>"
+                    chk = chk & "<li data-eqcode=" & srow("EQ_CODE") & " data-eqname='" & StrConv(Trim(srow("EQ_NAME")), VbStrConv.ProperCase).Replace("'", "&#39;") & "'><a href='#' " & cls & style & " >" & StrConv(Trim(srow("EQ_NAME")), VbStrConv.ProperCase) & "<input type='checkbox' " & cls & " style='float: right;margin-right: 19px;top: 3px;border-style: none;display:none'/></a></li>"
                 Next
                 chk += "</ul>"
                 chk += "<input type='button' class='NewButton' id='btnEqOk' value='Ok' runat='server' style='width: 55px;margin-left: 101px;margin-top: 2px;display:none'/>"
