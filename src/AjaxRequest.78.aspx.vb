@@ -49,6 +49,8 @@ Partial Public Class AjaxRequest
                             htmlstr.AppendLine("<td class='TableData'>Female</td>")
                         ElseIf row("PP_GENDER") = "M" Then
                             htmlstr.AppendLine("<td class='TableData'>Male</td>")
+                        Else
+                            htmlstr.AppendLine("<td class='TableData'></td>")
                         End If
                     Else
                         htmlstr.AppendLine("<td class='TableData'></td>")
@@ -59,7 +61,7 @@ Partial Public Class AjaxRequest
                     htmlstr.AppendLine("<td class='TableData'>" & row("PP_BIRTHPLACE") & "</td>")
                     htmlstr.AppendLine("<td class='TableData'>" & row("PP_DURATION") & "</td>")
                     htmlstr.AppendLine("<td class='TableData'>" & row("PPC_CURRSTATUS") & "</td>")
-                    htmlstr.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & row("PP_COMMENTS") & "</td>")
+                    htmlstr.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & HttpUtility.HtmlEncode(row("PP_COMMENTS").ToString()) & "</td>")
                     htmlstr.AppendLine("</tr>")
                     iSI = iSI + 1
                 Next
@@ -252,7 +254,7 @@ Partial Public Class AjaxRequest
                 htmlstr.AppendLine("<table id='tblantinvgst' class='TableData  TableDataHover CommonTable' cellspacing='0' cellpadding='5' style='width:100%;'>")
                 htmlstr.AppendLine("<tr>")
                 htmlstr.AppendLine("<td style='width:15%;'>Investigation Remarks :</td>")
-                htmlstr.AppendLine("<td style='width:85%;'>" + prow("ANC_REVIEW").ToString() + "</td>")
+                htmlstr.AppendLine("<td style='width:85%;'>" + HttpUtility.HtmlEncode(prow("ANC_REVIEW").ToString()) + "</td>")
                 htmlstr.AppendLine("</tr>")
                 htmlstr.AppendLine("<tr>")
                 htmlstr.AppendLine("<td style='width:15%;'>DM/NIPT :</td>")
@@ -462,7 +464,7 @@ Partial Public Class AjaxRequest
                             htmlstr.AppendLine("<td>US EDD</td>")
                             htmlstr.AppendLine("<td>:</td>")
                         End If
-                        If Not IsDBNull(oRow("US")) Then
+                        If Not IsDBNull(oRow("EDD_REVISED")) Then
                             htmlstr.AppendLine("<td>Revised EDD</td>")
                             htmlstr.AppendLine("<td>: " & If(Not IsNothing(oRow("EDD_REVISED")), locFun.GetDateString(oRow("EDD_REVISED"), "dd/MM/yyyy"), oRow("EDD_REVISED")) & "</td>")
                         Else
@@ -1004,7 +1006,7 @@ Partial Public Class AjaxRequest
                             If Not IsDBNull(oRow("US_COMMENTS")) Then
                                 htmlstr.AppendLine("<tr>")
                                 htmlstr.AppendLine("<td>Comments</td>")
-                                htmlstr.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & oRow("US_COMMENTS") & "</td>")
+                                htmlstr.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & HttpUtility.HtmlEncode(oRow("US_COMMENTS").ToString()) & "</td>")
                                 htmlstr.AppendLine("</tr>")
                             End If
 
@@ -1055,7 +1057,7 @@ Partial Public Class AjaxRequest
                             If Not IsDBNull(oRow("DA_ANTENOTES")) Then
                                 htmlstr.AppendLine("<tr>")
                                 htmlstr.AppendLine("<td>Antenatal Notes</td>")
-                                htmlstr.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & oRow("DA_ANTENOTES") & "</td>")
+                                htmlstr.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & HttpUtility.HtmlEncode(oRow("DA_ANTENOTES").ToString()) & "</td>")
                                 htmlstr.AppendLine("</tr>")
                             End If
 
@@ -1092,7 +1094,7 @@ Partial Public Class AjaxRequest
                         If Not IsDBNull(oRow("DT_DELIVERYTYPE")) AndAlso oRow("DT_DELIVERYTYPE") = "Y" Then bisclass = True
                         If Not IsDBNull(oRow("DT_LABOURSUPP")) AndAlso oRow("DT_LABOURSUPP") = "Y" Then bisclass = True
                         If Not IsDBNull(oRow("DT_EARLYDISCHARGE")) AndAlso oRow("DT_EARLYDISCHARGE") = "Y" Then bisclass = True
-                        If Not IsDBNull(oRow("DT_CIRCUMREM")) AndAlso oRow("DT_CIRCUMREM") = "Y" Then bisclass = True
+                        If Not IsDBNull(oRow("DT_CIRCUM")) AndAlso oRow("DT_CIRCUM") = "Y" Then bisclass = True
                         If Not IsDBNull(oRow("DT_ROOM")) AndAlso oRow("DT_ROOM") = "Y" Then bisclass = True
                         If Not IsDBNull(oRow("ANC_DTOTHER")) AndAlso oRow("ANC_DTOTHER") = "Y" Then bisclass = True
 
@@ -1255,7 +1257,7 @@ Partial Public Class AjaxRequest
                                 htmlstr.AppendLine("</tr>")
                             End If
 
-                            If Not IsDBNull(oRow("DT_CIRCUMREM")) AndAlso oRow("DT_CIRCUMREM") = "Y" Then
+                            If Not IsDBNull(oRow("DT_CIRCUM")) AndAlso oRow("DT_CIRCUM") = "Y" Then
                                 htmlstr.AppendLine("<tr>")
                                 htmlstr.AppendLine("<td>Circumcision</td>")
                                 htmlstr.AppendLine("<td colspan='3'>:" & oRow("DT_CIRCUMREM") & "</td>")

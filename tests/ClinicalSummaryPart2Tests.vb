@@ -27,7 +27,7 @@ Public Class ClinicalSummaryPart2Tests
             app.Sql("INSERT INTO INFERTILITY_OBST (PT_NO, DO_CODE, VSC_SLNO, OPN_KEY, OBST_SLNO, OBST_SPONTANIOUS, OBST_LBIRTH) VALUES ('A7-P1', 'A7-D1', '7701', 77001, 1, 'SPONT-YES', 'LIVE-BOY')")
             app.Sql("INSERT INTO INFERTILITY_SEMEN (ISN_SLNO, PT_NO, DO_CODE, VSC_SLNO, OPN_KEY, ISD_DATE, ISC_VOLUME) VALUES (7701, 'A7-P1', 'A7-D1', '7701', 77001, '2026-11-01', '2.5 ML')")
             ' Antenatal: notes of consultation 77001, courses, previous pregnancy and lab remarks of Meera.
-            app.Sql("INSERT INTO ANTENATAL_NOTES (OPN_KEY, PT_NO, DO_CODE, IP_NO, LMP, EDD, GRAVIDA, ANC_ALLERGIES) VALUES (77001, 'A7-P1', 'A7-D1', '7701', '2026-06-01', '2027-03-08', 2, 'PENICILLIN')")
+            app.Sql("INSERT INTO ANTENATAL_NOTES (OPN_KEY, PT_NO, DO_CODE, IP_NO, LMP, EDD, GRAVIDA, ANC_ALLERGIES, DT_CIRCUM, DT_CIRCUMREM) VALUES (77001, 'A7-P1', 'A7-D1', '7701', '2026-06-01', '2027-03-08', 2, 'PENICILLIN', 'Y', 'AFTER DISCHARGE')")
             app.Sql("INSERT INTO ANTENATAL_NOTES (OPN_KEY, PT_NO, DO_CODE, IP_NO, ANC_REVIEW) VALUES (77002, 'A7-P1', 'A7-D1', '7702', 'REVIEW IN 2 WEEKS')")
             app.Sql("INSERT INTO ANTENATAL_COURSE (AC_SLNO, PT_NO, OPN_KEY, AC_DATE, AC_WEIGHT, AC_BP) VALUES (7701, 'A7-P1', 77001, '2026-11-02', 62.5, '120/80'), (7702, 'A7-P1', 77002, '2026-12-05', 64, '118/76')")
             app.Sql("INSERT INTO ANTENATAL_PREV_PREGNANCY (PP_SLNO, PT_NO, OPN_KEY, PP_YEAR, PP_GENDER, PP_DELTYPE) VALUES (7701, 'A7-P1', 77001, 2022, 'M', 'NORMAL DELIVERY')")
@@ -104,6 +104,7 @@ Public Class ClinicalSummaryPart2Tests
         Assert.Contains("<td class='TableData'>05/12/2026</td>", answer)
         Assert.Contains("<td class='TableData'>11.2</td>", answer)
         Assert.Contains("G2P1 AT 22 WEEKS", answer)
+        Assert.Contains("<td colspan='3'>:AFTER DISCHARGE</td>", answer)
         ' Consultation 77002 has notes without an LMP: the notes section is left out.
         Dim noLmp As String = Summary("EMR_AntenatalSummary", "PTNO=A7-P1&OPNKEY=77002&DoCode=A7-D1")
         Assert.DoesNotContain("Antenatal Notes", noLmp)
