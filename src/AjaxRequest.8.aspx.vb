@@ -83,7 +83,7 @@ Partial Class AjaxRequest
             oValueAppointmentDto.ApBk_AppFrom = TimeFromDate
             oValueAppointmentDto.ApBk_AppTo = timeToDate
             oValueAppointmentDto.ApBk_AppToken = nNewToken
-            If nNewToken >= 749 Then oValueAppointmentDto.ApBk_AppStandBy = "Y" Else oValueAppointmentDto.ApBk_AppStandBy = "N"
+            If nNewToken > 749 Then oValueAppointmentDto.ApBk_AppStandBy = "Y" Else oValueAppointmentDto.ApBk_AppStandBy = "N"
             oValueAppointmentDto.ApBk_AppArrivalMark = "N"
             oValueAppointmentDto.ApBk_AppCancel = "N"
             oValueAppointmentDto.ApBk_AppCancelRemark = ""
