@@ -135,7 +135,7 @@ Partial Public Class AjaxRequest : Inherits System.Web.UI.Page
                     str = "No"
                 End If
                 If str <> String.Empty Then
-                    Details = Details + "</tr><td>Pregnancy:</td><td><b>" & str & "</b></td></tr>"
+                    Details = Details + "<tr><td>Pregnancy:</td><td><b>" & str & "</b></td></tr>"
                 End If
 
                 str = String.Empty
@@ -258,7 +258,7 @@ Terminate:
                             StrData &= "<td style='width:10%;    vertical-align: top;'>" & HttpUtility.HtmlEncode(dtData.Rows(i).Item("PulseWidth").ToString) & "</td>"
                             StrData &= "<td style='width:20%;    vertical-align: top;'>" & HttpUtility.HtmlEncode(dtData.Rows(i).Item("Treatmentarea").ToString) & "</td>"
                             StrData &= "<td style='width:20%;    vertical-align: top;'>" & HttpUtility.HtmlEncode(dtData.Rows(i).Item("SideEffect").ToString) & "</td>"
-                            StrData &= "<td style='width:30%;    vertical-align: top;white-space: normal;word-break: break-word;'><div style=' width: 90%;max-width: 90%;overflow: hidden;text-overflow: ellipsis;'>" & HttpUtility.HtmlEncode(dtData.Rows(i).Item("Remark").ToString) & "<div/></td></tr>"
+                            StrData &= "<td style='width:30%;    vertical-align: top;white-space: normal;word-break: break-word;'><div style=' width: 90%;max-width: 90%;overflow: hidden;text-overflow: ellipsis;'>" & HttpUtility.HtmlEncode(dtData.Rows(i).Item("Remark").ToString) & "</div></td></tr>"
                         Next
                     End If
 
@@ -341,7 +341,7 @@ Terminate:
                     str = "No"
                 End If
                 If str <> String.Empty Then
-                    Details = Details + "</tr><td>Pregnancy:</td><td><b>" & str & "</b></td></tr>"
+                    Details = Details + "<tr><td>Pregnancy:</td><td><b>" & str & "</b></td></tr>"
                 End If
 
                 str = String.Empty
@@ -443,7 +443,7 @@ Term:
                             StrData &= "<td style='width:10%;    vertical-align: top;'>" & HttpUtility.HtmlEncode(dtData.Rows(i).Item("PulseWidth").ToString) & "</td>"
                             StrData &= "<td style='width:20%;    vertical-align: top;'>" & HttpUtility.HtmlEncode(dtData.Rows(i).Item("Treatmentarea").ToString) & "</td>"
                             StrData &= "<td style='width:20%;    vertical-align: top;'>" & HttpUtility.HtmlEncode(dtData.Rows(i).Item("SideEffect").ToString) & "</td>"
-                            StrData &= "<td style='width:30%;    vertical-align: top;white-space: normal;word-break: break-word;'><div style=' width: 90%;max-width: 90%;overflow: hidden;text-overflow: ellipsis;'>" & HttpUtility.HtmlEncode(dtData.Rows(i).Item("Remark").ToString) & "<div/></td></tr>"
+                            StrData &= "<td style='width:30%;    vertical-align: top;white-space: normal;word-break: break-word;'><div style=' width: 90%;max-width: 90%;overflow: hidden;text-overflow: ellipsis;'>" & HttpUtility.HtmlEncode(dtData.Rows(i).Item("Remark").ToString) & "</div></td></tr>"
                         Next
                     End If
 

@@ -33,7 +33,7 @@ Public Class ClinicalSummaryPart3Tests
             Assert.Contains(">12 J</td>", answer)
             Assert.Contains(">Upper lip</td>", answer)
             Assert.Contains(">Redness</td>", answer)
-            Assert.Contains(">tolerated<div/></td>", answer)
+            Assert.Contains(">tolerated</div></td>", answer)
         End Using
     End Sub
 
