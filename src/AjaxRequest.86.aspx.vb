@@ -51,10 +51,10 @@ Partial Public Class AjaxRequest
                 ' sbp and dbp are 0 or 1, so the integer Or is nonzero when either reading passed
                 ' its guard.
                 If (sbp Or dbp) Then
-                    ' Once either guard passes, all four comparisons run on both readings.
+                    ' Each reading is compared against its own limits only when its own guard passed.
                     ' Example: SBP 85 against limits 90 to 140 gives a red "85 / 60" even when DBP
                     ' 60 is within its own range.
-                    If Val(dtRow.Item("SBP")) < Val(dtRow.Item("SBP_PANIC_MIN")) Or Val(dtRow.Item("SBP")) > Val(dtRow.Item("SBP_PANIC_MAX")) Or Val(dtRow.Item("DBP")) < Val(dtRow.Item("DBP_PANIC_MIN")) Or Val(dtRow.Item("DBP")) > Val(dtRow.Item("DBP_PANIC_MAX")) Then
+                    If (sbp = 1 AndAlso (Val(dtRow.Item("SBP")) < Val(dtRow.Item("SBP_PANIC_MIN")) Or Val(dtRow.Item("SBP")) > Val(dtRow.Item("SBP_PANIC_MAX")))) Or (dbp = 1 AndAlso (Val(dtRow.Item("DBP")) < Val(dtRow.Item("DBP_PANIC_MIN")) Or Val(dtRow.Item("DBP")) > Val(dtRow.Item("DBP_PANIC_MAX")))) Then
                         ' Systolic and diastolic share one cell, written as "SBP / DBP".
                         htmlTable.AppendLine("<td class='TableData Hidevitalcol flagclass' style='text-align:center;color:red;'> " & If(Val(dtRow.Item("SBP")) <> 0, dtRow.Item("SBP") & " / " & dtRow.Item("DBP") & "</td>", ""))
                     Else
