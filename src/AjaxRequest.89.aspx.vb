@@ -85,6 +85,7 @@ Partial Public Class AjaxRequest
         Dim SettingBLL As New SettingsBLL
         Dim dt As New DataTable
         Try
+            If IsNothing(HttpContext.Current.Session("UserCode")) OrElse HttpContext.Current.Session("UserCode").ToString() <> UserCode Then Return JsonDataList
             dt = SettingBLL.LoadChatHistory(UserCode, MhCode, CLng(Val(LastChatId)), 100)
             If dt.Rows.Count > 0 Then
                 For Each dr As DataRow In dt.Rows
@@ -124,7 +125,7 @@ Partial Public Class AjaxRequest
 
             If dt.Rows.Count > 0 Then sb.AppendLine("<Ul>")
             For Each dr As DataRow In dt.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertIncidentcategory('" & dr.Item("IM_CODE") & "','" & dr.Item("IMC_DESC") & "');"">" & GenFunction.HighlightWord(dr.Item("IMC_DESC").ToString(), sWord, "") & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertIncidentcategory('" & dr.Item("IM_CODE") & "','" & System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(dr.Item("IMC_DESC").ToString())) & "');"">" & GenFunction.HighlightWord(dr.Item("IMC_DESC").ToString(), sWord, "") & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then sb.AppendLine("</Ul>")
             Response.Write(sb.ToString())
@@ -143,7 +144,7 @@ Partial Public Class AjaxRequest
 
             If dt.Rows.Count > 0 Then sb.AppendLine("<Ul>")
             For Each dr As DataRow In dt.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertIncidentType('" & dr.Item("ID_CODE") & "','" & dr.Item("IDC_DESC") & "','" & dr.Item("IM_CODE") & "','" & dr.Item("IMC_DESC") & "');"">" & GenFunction.HighlightWord(dr.Item("IDC_DESC").ToString(), sWord, "") & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertIncidentType('" & dr.Item("ID_CODE") & "','" & System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(dr.Item("IDC_DESC").ToString())) & "','" & dr.Item("IM_CODE") & "','" & System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(dr.Item("IMC_DESC").ToString())) & "');"">" & GenFunction.HighlightWord(dr.Item("IDC_DESC").ToString(), sWord, "") & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then sb.AppendLine("</Ul>")
             Response.Write(sb.ToString())
@@ -235,7 +236,8 @@ Partial Public Class AjaxRequest
             If dt.Rows.Count > 0 Then sb.AppendLine("</Ul>")
             Response.Write(sb.ToString())
         Catch ex As Exception
-
+            Dim GenFun As New GenFunction
+            GenFun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 #End Region
