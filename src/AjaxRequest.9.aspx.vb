@@ -72,8 +72,8 @@ Partial Public Class AjaxRequest
                 sb.AppendLine("src='" & "../Img/nophoto.png'")
             End If
             sb.AppendLine("style='padding: 4px;border-color: rgb(168, 168, 168);margin-bottom: 5px;height:88px;float:left; margin-right:10px' align='middle'>")
-            sb.AppendLine("<div id='lblPatId' style='color: rgb(255, 0, 41);'>" & dtpat.Rows(0)("PT_NO") & "</div>")
-            sb.AppendLine("  <div id='lblPatName' style='font-weight: bold;'>" & StrConv(dtpat.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase) & " </div>")
+            sb.AppendLine("<div id='lblPatId' style='color: rgb(255, 0, 41);'>" & HttpUtility.HtmlEncode(dtpat.Rows(0)("PT_NO").ToString()) & "</div>")
+            sb.AppendLine("  <div id='lblPatName' style='font-weight: bold;'>" & HttpUtility.HtmlEncode(StrConv(dtpat.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase)) & " </div>")
             If IsDBNull(dtpat.Rows(0)("PTD_DOB")) = False Then
                 sb.AppendLine(" <div id='lblPatDOB'>" & GetGender(dtpat.Rows(0)("PTC_SEX")) & ", " & obj.GetDateString(dtpat.Rows(0)("PTD_DOB"), "dd/MM/yyyy") & "</div>")
             Else
@@ -82,7 +82,7 @@ Partial Public Class AjaxRequest
 
             sb.AppendLine(" <div id='lblPatAge'>" & sAge & "</div>")
 
-            sb.AppendLine("<div id='lblPatContact' style=''>" & dtpat.Rows(0)("PTC_MOBILE").ToString() & "</div>   ")
+            sb.AppendLine("<div id='lblPatContact' style=''>" & HttpUtility.HtmlEncode(dtpat.Rows(0)("PTC_MOBILE").ToString()) & "</div>   ")
             Dim dttopup As DataTable
             dttopup = CDB.GetTopupInsurance(InsuranceNo, Request("TopUpBill"))
             If dttopup.Rows.Count > 0 Then
@@ -115,20 +115,20 @@ Partial Public Class AjaxRequest
                 sb.AppendLine("</thead>")
 
                 icnt = 1
+                sb.AppendLine("<tbody>")
                 For Each drVisit In DTvisit.Rows
-                    sb.AppendLine("<tbody>")
                     sb.AppendLine("<tr>")
-                    sb.AppendLine("<td style='width:10%' class='content'>" & drVisit("Ins_Policyno") & "</td>")
-                    sb.AppendLine("<td style='width:10%' class='content'>" & drVisit("Cardno") & "</td>")
-                    sb.AppendLine("<td style='width:10%' class='content'>" & drVisit("ClaimNo") & "</td>")
-                    sb.AppendLine("<td style='width:10%' class='content'>" & drVisit("ApprovalCode") & "</td>")
+                    sb.AppendLine("<td style='width:10%' class='content'>" & HttpUtility.HtmlEncode(drVisit("Ins_Policyno").ToString()) & "</td>")
+                    sb.AppendLine("<td style='width:10%' class='content'>" & HttpUtility.HtmlEncode(drVisit("Cardno").ToString()) & "</td>")
+                    sb.AppendLine("<td style='width:10%' class='content'>" & HttpUtility.HtmlEncode(drVisit("ClaimNo").ToString()) & "</td>")
+                    sb.AppendLine("<td style='width:10%' class='content'>" & HttpUtility.HtmlEncode(drVisit("ApprovalCode").ToString()) & "</td>")
                     sb.AppendLine("</tr>")
                     icnt += 1
                 Next
+                sb.AppendLine("</tbody>")
+                sb.AppendLine("</table>")
             End If
 
-            sb.AppendLine("</tbody>")
-            sb.AppendLine("</table>")
 
             sb.AppendLine("<div id='divPatientToolBar' style='display: none;'>")
             sb.AppendLine(" <div style='float:right;padding-right:5px;'>")
@@ -212,8 +212,8 @@ Partial Public Class AjaxRequest
             End If
 
             sb.AppendLine("style='padding: 4px;border-color: rgb(168, 168, 168);margin-bottom: 5px;height:88px;float:left; margin-right:10px' align='middle'>")
-            sb.AppendLine("<div id='lblPatId' style='color: rgb(255, 0, 41);'>" & dtpat.Rows(0)("PT_NO") & "</div>")
-            sb.AppendLine("  <div id='lblPatName' style='font-weight: bold;'>" & StrConv(dtpat.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase) & " </div>")
+            sb.AppendLine("<div id='lblPatId' style='color: rgb(255, 0, 41);'>" & HttpUtility.HtmlEncode(dtpat.Rows(0)("PT_NO").ToString()) & "</div>")
+            sb.AppendLine("  <div id='lblPatName' style='font-weight: bold;'>" & HttpUtility.HtmlEncode(StrConv(dtpat.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase)) & " </div>")
             If IsDBNull(dtpat.Rows(0)("PTD_DOB")) = False Then
                 sb.AppendLine(" <div id='lblPatDOB'>" & GetGender(dtpat.Rows(0)("PTC_SEX")) & ", " & obj.GetDateString(dtpat.Rows(0)("PTD_DOB"), "dd/MM/yyyy") & "</div>")
             Else
@@ -222,7 +222,7 @@ Partial Public Class AjaxRequest
 
             sb.AppendLine(" <div id='lblPatAge'>" & sAge & "</div>")
 
-            sb.AppendLine("<div id='lblPatContact' style=''>" & dtpat.Rows(0)("PTC_MOBILE").ToString() & "</div>   ")
+            sb.AppendLine("<div id='lblPatContact' style=''>" & HttpUtility.HtmlEncode(dtpat.Rows(0)("PTC_MOBILE").ToString()) & "</div>   ")
 
             Dim dttopup As DataTable
             dttopup = CDB.GetTopupInsurance(InsuranceNo, Request("TopUpBill"))
@@ -249,25 +249,24 @@ Partial Public Class AjaxRequest
             sb.AppendLine("</thead>")
 
 
+            sb.AppendLine("<tbody>")
             If dt.Rows.Count > 0 Then
                 icnt = 1
                 If ModuleName = "OPC" Or ModuleName = "PBL" Then
                     For Each drVisit In dt.Rows
-                        sb.AppendLine("<tbody>")
                         sb.AppendLine("<tr>")
-                        sb.AppendLine("<td style='width:10%' class='content'>" & drVisit("Ins_Policyno") & "</td>")
-                        sb.AppendLine("<td style='width:10%' class='content'>" & drVisit("Cardno") & "</td>")
-                        sb.AppendLine("<td style='width:10%' class='content'>" & drVisit("ClaimNo") & "</td>")
-                        sb.AppendLine("<td style='width:10%' class='content'>" & drVisit("ApprovalCode") & "</td>")
+                        sb.AppendLine("<td style='width:10%' class='content'>" & HttpUtility.HtmlEncode(drVisit("Ins_Policyno").ToString()) & "</td>")
+                        sb.AppendLine("<td style='width:10%' class='content'>" & HttpUtility.HtmlEncode(drVisit("Cardno").ToString()) & "</td>")
+                        sb.AppendLine("<td style='width:10%' class='content'>" & HttpUtility.HtmlEncode(drVisit("ClaimNo").ToString()) & "</td>")
+                        sb.AppendLine("<td style='width:10%' class='content'>" & HttpUtility.HtmlEncode(drVisit("ApprovalCode").ToString()) & "</td>")
                         sb.AppendLine("</tr>")
                         icnt += 1
                     Next
                 Else
                     For Each drVisit In dt.Rows
-                        sb.AppendLine("<tbody>")
                         sb.AppendLine("<tr>")
-                        sb.AppendLine("<td style='width:10%' class='content'>" & drVisit("Ins_Policyno") & "</td>")
-                        sb.AppendLine("<td style='width:10%' class='content'>" & drVisit("Cardno") & "</td>")
+                        sb.AppendLine("<td style='width:10%' class='content'>" & HttpUtility.HtmlEncode(drVisit("Ins_Policyno").ToString()) & "</td>")
+                        sb.AppendLine("<td style='width:10%' class='content'>" & HttpUtility.HtmlEncode(drVisit("Cardno").ToString()) & "</td>")
                         sb.AppendLine("<td style='width:10%' class='content'></td>")
                         sb.AppendLine("<td style='width:10%' class='content'></td>")
                         sb.AppendLine("</tr>")
