@@ -75,7 +75,6 @@ Partial Public Class AjaxRequest : Inherits System.Web.UI.Page
                             patientProfile.monthAge = CInt(icdData.Rows(0)("PTN_MONTHAGE"))
                             patientProfile.yearAge = CInt(icdData.Rows(0)("PTN_YEARAGE"))
                             patientProfile.dayAge = CInt(icdData.Rows(0)("PTN_DAYAGE"))
-                            patientProfile.lactating = True
                         End If
 
                         patientProfile = Nothing
