@@ -40,6 +40,7 @@ Partial Class AjaxRequest
 
             End If
             _OPMasterDo = objOperationNotesMaster.GetOperationNotesTemplates(Type, StrSlnos)
+            Finrow = 1
             If _OPMasterDo.Rows.Count > 0 Then
 
                 sb.AppendLine("<Ul>")
@@ -62,8 +63,8 @@ Partial Class AjaxRequest
 
             If _OPMasterDo.Rows.Count > 0 Then
 
-                sb.AppendLine("</div>")
                 sb.AppendLine("</table>")
+                sb.AppendLine("</div>")
                 sb.AppendLine("</li>")
                 sb.AppendLine("</Ul>")
                 sb.AppendLine("<input type='button' style='margin-top: 10px;margin-right: 5px;float:right;' id='btnClose' value='Close' title='Close' class='NewButton' runat='server' />")
@@ -108,7 +109,7 @@ Partial Class AjaxRequest
             If Request("ctrlId") <> "" Then
                 For Each DoctorsDt As DataRow In _Nusresdt.Rows
 
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertNurse('" & DoctorsDt("nr_name").ToString.Replace("'", "\'") & "','" & Request("ctrlId") & "','" & DoctorsDt("nr_Slno") & "','" & DoctorsDt("UserCode") & "');"">" & GenFunction.HighlightWord(DoctorsDt("nr_name").ToString, sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertNurse('" & DoctorsDt("nr_name").ToString.Replace("'", "\'") & "','" & JsArg(Request("ctrlId")) & "','" & DoctorsDt("nr_Slno") & "','" & DoctorsDt("UserCode") & "');"">" & GenFunction.HighlightWord(DoctorsDt("nr_name").ToString, sWord, "") & "</a></li>")
 
                 Next
             Else
@@ -143,15 +144,15 @@ Partial Class AjaxRequest
             If Request("Word") <> "" Then
                 For Each DoctorsDt As DataRow In _doctorsdt.Rows
                     If Request("ctrlId") <> "" Then
-                        sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertERDoctors('" & DoctorsDt("DOC_NAME").ToString.Replace("'", "\'") & "','" & Request("Word") & "','" & DoctorsDt("DO_CODE") & "','" & Request("ctrlId") & "');"">" & GenFunction.HighlightWord(DoctorsDt("DOC_NAME").ToString, sWord, "") & "</a></li>")
+                        sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertERDoctors('" & DoctorsDt("DOC_NAME").ToString.Replace("'", "\'") & "','" & JsArg(Request("Word")) & "','" & DoctorsDt("DO_CODE") & "','" & JsArg(Request("ctrlId")) & "');"">" & GenFunction.HighlightWord(DoctorsDt("DOC_NAME").ToString, sWord, "") & "</a></li>")
                     Else
-                        sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertERDoctors('" & DoctorsDt("DOC_NAME").ToString.Replace("'", "\'") & "','" & Request("Word") & "','" & DoctorsDt("DO_CODE") & "');"">" & GenFunction.HighlightWord(DoctorsDt("DOC_NAME").ToString, sWord, "") & "</a></li>")
+                        sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertERDoctors('" & DoctorsDt("DOC_NAME").ToString.Replace("'", "\'") & "','" & JsArg(Request("Word")) & "','" & DoctorsDt("DO_CODE") & "');"">" & GenFunction.HighlightWord(DoctorsDt("DOC_NAME").ToString, sWord, "") & "</a></li>")
                     End If
                 Next
             Else
                 For Each DoctorsDt As DataRow In _doctorsdt.Rows
                     If Request("ctrlId") <> "" Then
-                        sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertERDoctors('" & DoctorsDt("DOC_NAME").ToString.Replace("'", "\'") & "','N','" & DoctorsDt("DO_CODE") & "','" & Request("ctrlId") & "');"">" & GenFunction.HighlightWord(DoctorsDt("DOC_NAME").ToString, sWord, "") & "</a></li>")
+                        sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertERDoctors('" & DoctorsDt("DOC_NAME").ToString.Replace("'", "\'") & "','N','" & DoctorsDt("DO_CODE") & "','" & JsArg(Request("ctrlId")) & "');"">" & GenFunction.HighlightWord(DoctorsDt("DOC_NAME").ToString, sWord, "") & "</a></li>")
                     Else
                         sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertERDoctors('" & DoctorsDt("DOC_NAME").ToString.Replace("'", "\'") & "','N','" & DoctorsDt("DO_CODE") & "');"">" & GenFunction.HighlightWord(DoctorsDt("DOC_NAME").ToString, sWord, "") & "</a></li>")
                     End If
@@ -189,9 +190,9 @@ Partial Class AjaxRequest
                 For Each AnaDt As DataRow In _Anaesthasiadt.Rows
 
                     If TblFrom = "Y" Then
-                        sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertAnaesthasia('" & AnaDt("ANC_DESC").ToString.Replace("'", "\'") & "','" & Request("ctrlId") & "','" & AnaDt("AN_CODE") & "');"">" & GenFunction.HighlightWord(AnaDt("ANC_DESC").ToString, sWord, "") & "</a></li>")
+                        sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertAnaesthasia('" & AnaDt("ANC_DESC").ToString.Replace("'", "\'") & "','" & JsArg(Request("ctrlId")) & "','" & AnaDt("AN_CODE") & "');"">" & GenFunction.HighlightWord(AnaDt("ANC_DESC").ToString, sWord, "") & "</a></li>")
                     Else
-                        sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertAnaesthasia('" & AnaDt("AS_DESC").ToString.Replace("'", "\'") & "','" & Request("ctrlId") & "','" & AnaDt("AS_CODE") & "');"">" & GenFunction.HighlightWord(AnaDt("AS_DESC").ToString, sWord, "") & "</a></li>")
+                        sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertAnaesthasia('" & AnaDt("AS_DESC").ToString.Replace("'", "\'") & "','" & JsArg(Request("ctrlId")) & "','" & AnaDt("AS_CODE") & "');"">" & GenFunction.HighlightWord(AnaDt("AS_DESC").ToString, sWord, "") & "</a></li>")
                     End If
 
                 Next
@@ -237,7 +238,7 @@ Partial Class AjaxRequest
             If Request("ctrlId") <> "" Then
                 For Each WclosureDt As DataRow In _WoundClosueDt.Rows
 
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertWoundClosure('" & WclosureDt("WO_DESC").ToString.Replace("'", "\'") & "','" & Request("ctrlId") & "','" & WclosureDt("WO_CODE") & "');"">" & GenFunction.HighlightWord(WclosureDt("WO_DESC").ToString, sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertWoundClosure('" & WclosureDt("WO_DESC").ToString.Replace("'", "\'") & "','" & JsArg(Request("ctrlId")) & "','" & WclosureDt("WO_CODE") & "');"">" & GenFunction.HighlightWord(WclosureDt("WO_DESC").ToString, sWord, "") & "</a></li>")
                 Next
             Else
 
@@ -278,7 +279,7 @@ Partial Class AjaxRequest
             If Request("ctrlId") <> "" Then
                 For Each sureDt As DataRow In _SutureMaterial.Rows
 
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertStutureMaterial('" & sureDt("sm_DESC").ToString.Replace("'", "\'") & "','" & Request("ctrlId") & "','" & sureDt("sm_code") & "');"">" & GenFunction.HighlightWord(sureDt("sm_DESC").ToString, sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertStutureMaterial('" & sureDt("sm_DESC").ToString.Replace("'", "\'") & "','" & JsArg(Request("ctrlId")) & "','" & sureDt("sm_code") & "');"">" & GenFunction.HighlightWord(sureDt("sm_DESC").ToString, sWord, "") & "</a></li>")
                 Next
             Else
                 For Each sureDt As DataRow In _SutureMaterial.Rows
