@@ -42,7 +42,7 @@ Partial Class AjaxRequest
                         sHTML = sHTML & "<span></span>"
                     End If
                 End If
-                SBpharmacy.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPharmacy('" & dr("PHC_NAME").ToString().Replace("'", "\'") & "','" & dr("PH_CODE") & "','" & dr("ou_code") & "');"">" & sHTML & "" & GenFunction.HighlightWord(HttpUtility.HtmlEncode(dr("PHC_NAME").ToString()), HttpUtility.HtmlEncode(sWord)) & "</a></li>")
+                SBpharmacy.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPharmacy('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("PHC_NAME").ToString())) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("PH_CODE").ToString())) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("ou_code").ToString())) & "');"">" & sHTML & "" & GenFunction.HighlightWord(HttpUtility.HtmlEncode(dr("PHC_NAME").ToString()), HttpUtility.HtmlEncode(sWord)) & "</a></li>")
                 sHTML = ""
             Next
             If DtbPharmacy.Rows.Count > 0 Then
@@ -112,10 +112,10 @@ Partial Class AjaxRequest
                     End If
 
 
-                    sHTML = sHTML & "<input type='hidden' id='hdnIbmcslno' value=" & dr("bmc_slno") & " /> "
-                    sHTML = sHTML & "<input type='hidden' id='hdnIitcode' value=" & dr("it_code") & " /> "
-                    sHTML = sHTML & "<input type='hidden' id='hdnIpattype' value=" & dr("bmc_cacr") & " /> "
-                    sHTML = sHTML & "<input type='hidden' id='hdnitdesc' value=" & dr("itc_Desc") & " /> </td></tr>"
+                    sHTML = sHTML & "<input type='hidden' id='hdnIbmcslno' value=""" & HttpUtility.HtmlAttributeEncode(dr("bmc_slno").ToString()) & """ /> "
+                    sHTML = sHTML & "<input type='hidden' id='hdnIitcode' value=""" & HttpUtility.HtmlAttributeEncode(dr("it_code").ToString()) & """ /> "
+                    sHTML = sHTML & "<input type='hidden' id='hdnIpattype' value=""" & HttpUtility.HtmlAttributeEncode(dr("bmc_cacr").ToString()) & """ /> "
+                    sHTML = sHTML & "<input type='hidden' id='hdnitdesc' value=""" & HttpUtility.HtmlAttributeEncode(dr("itc_Desc").ToString()) & """ /> </td></tr>"
                 Next
                 sHTML = sHTML & "</tbody>"
                 sHTML = sHTML & "</table>"

@@ -58,15 +58,15 @@ Public Class NurseStationLookupTests
 
     <Fact>
     Public Sub MedItemwiseBillListsTheBillsOfTheItem()
-        app.Sql("INSERT INTO ITEM_MASTER (IT_CODE, ITC_DESC) VALUES ('J-IT3', 'J-CETIRIZINE')")
+        app.Sql("INSERT INTO ITEM_MASTER (IT_CODE, ITC_DESC) VALUES ('J-IT3', 'J CETIRIZINE 10MG')")
         app.Sql("INSERT INTO PHARMACY VALUES ('J-PH3', 'J WARD PHARMACY', 'J-OUP3')")
         app.Sql("INSERT INTO PHARMACY_BILL (BMC_SLNO, BM_NO, BMD_DATE, IP_NO, PH_CODE, BMC_CACR, BMC_BILLTYPE) VALUES ('J-BMC3', 'J-BM3', '2026-03-04 09:05:00', 'J-IP000003', 'J-PH3', 'CR', 'J-IP BILL')")
         app.Sql("INSERT INTO PHARMACY_BILL_ITEM (BMC_SLNO, IT_CODE, ITC_BATCHNO, ITD_EXPDATE, ITN_QTY) VALUES ('J-BMC3', 'J-IT3', 'J-BT3', '2027-05-31', 2)")
         Using client = app.SignedInClient()
             Dim answer As String = app.Ask(client, "NS_GetMedItemwiseBill", "ip_no=J-IP000003&itcode=J-IT3&PharmOuCode=&PharmDefaultOuCode=")
             Assert.Contains("<tr><td style='white-space:initial'>1</td><td style='white-space:initial'>J-BM3</td><td style='white-space:initial'>04/03/2026 09:05:00 AM</td><td style='white-space:initial'>J-IP BILL</td><td style='white-space:initial'>J-BT3</td><td style='white-space:initial'>31/05/2027</td><td style='white-space:initial'>J WARD PHARMACY</td>", answer)
-            Assert.Contains("<input type='hidden' id='hdnIbmcslno' value=J-BMC3 />", answer)
-            Assert.Contains("<input type='hidden' id='hdnitdesc' value=J-CETIRIZINE />", answer)
+            Assert.Contains("<input type='hidden' id='hdnIbmcslno' value=""J-BMC3"" />", answer)
+            Assert.Contains("<input type='hidden' id='hdnitdesc' value=""J CETIRIZINE 10MG"" />", answer)
         End Using
     End Sub
 
