@@ -56,8 +56,8 @@ Partial Class AjaxRequest
                     sbInfertility.AppendLine("<div class='SubText'>INFERTILITY</div>")
                 End If
                 Dim cnt As Integer = 0
+                sbInfertility.AppendLine("<table style='width:100%;margin-top:5px;'>")
                 For cnt = 0 To dtInfertility.Rows.Count - 1
-                    sbInfertility.AppendLine("<table style='width:100%;margin-top:5px;'>")
                     If Request.Item("EntryFrom") = "DSEARCH" Or Request.Item("EntryFrom") = "VIEWALL" Then
                         sbInfertility.AppendLine("<tr><td><div class='SubText'>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("VSD_DATE")), "", CDate(dtInfertility.Rows(cnt).Item("VSD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "</div></td></tr>")
                         VisitNo = CStr(dtInfertility.Rows(cnt).Item("VSC_SLNO"))
@@ -88,19 +88,24 @@ Partial Class AjaxRequest
                         For Each dr As DataRow In dtObst.Rows
                             sbInfertility.AppendLine("<tr style='height:25px;'>")
                             sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("OBST_SLNO")), "", "P" & dr("OBST_SLNO")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("OBST_SPONTANIOUS")), "", dr("OBST_SPONTANIOUS")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("OBST_TREATED")), "", dr("OBST_TREATED")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("OBST_UPT")), "", dr("OBST_UPT")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("OBST_SCAN")), "", dr("OBST_SCAN")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("OBST_DC")), "", dr("OBST_DC")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("OBST_LBIRTH")), "", dr("OBST_LBIRTH")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("OBST_SEX")), "", dr("OBST_SEX")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("OBST_AGE")), "", dr("OBST_AGE")) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("OBST_SPONTANIOUS").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("OBST_TREATED").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("OBST_UPT").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("OBST_SCAN").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("OBST_DC").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("OBST_LBIRTH").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("OBST_SEX").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("OBST_AGE").ToString()) & " </td>")
                             sbInfertility.AppendLine("</tr>")
                         Next
                         sbInfertility.AppendLine("</table></div></div></td></tr>")
                     End If
 
+                    If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_PAIN")) Or Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_CLOT")) Then
+                        sbInfertility.AppendLine("<tr><td><div class='TSDashBoard ThirtyPerW LGBorder LGShadow W98'>")
+                        sbInfertility.AppendLine("<h4><img src='../img/maximize16.png' border='0' class='DocMaximize FLR' title='Maximize View'></h4>")
+                        sbInfertility.AppendLine("<div class='DashContent' style='margin-bottom: 0px;'>")
+                    End If
                     If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_PAIN")) Then
                         If dtInfertility.Rows(cnt).Item("IN_PAIN").ToString = "L" Then
                             strPain = "+"
@@ -113,9 +118,6 @@ Partial Class AjaxRequest
                         ElseIf dtInfertility.Rows(cnt).Item("IN_PAIN").ToString = "C" Then
                             strPain = "Congestive"
                         End If
-                        sbInfertility.AppendLine("<tr><td><div class='TSDashBoard ThirtyPerW LGBorder LGShadow W98'>")
-                        sbInfertility.AppendLine("<h4><img src='../img/maximize16.png' border='0' class='DocMaximize FLR' title='Maximize View'></h4>")
-                        sbInfertility.AppendLine("<div class='DashContent' style='margin-bottom: 0px;'>")
                         sbInfertility.AppendLine("<div class='PrintSubTitle'>Pain</div>" & strPain & "")
                     End If
                     If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_CLOT")) Then
@@ -129,6 +131,8 @@ Partial Class AjaxRequest
                             strClot = "+++"
                         End If
                         sbInfertility.AppendLine("<br/><div class='PrintSubTitle'>Clot</div>" & strClot & "")
+                    End If
+                    If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_PAIN")) Or Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_CLOT")) Then
                         sbInfertility.AppendLine("</div></div></td></tr>")
                     End If
 
@@ -163,20 +167,20 @@ Partial Class AjaxRequest
                                 sbInfertility.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Medical History</div></td></tr>")
                             End If
                             If dtInfertility.Rows(cnt).Item("IN_PRESS").ToString = "Y" Then
-                                sbInfertility.AppendLine("<tr><td>Pressure</td><td>:</td><td>" & IIf(dtInfertility.Rows(cnt).Item("IN_PRESS").ToString = "Y", "Yes", "No") & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_PRESSDATA")), "", " - " & dtInfertility.Rows(cnt).Item("IN_PRESSDATA")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>Pressure</td><td>:</td><td>" & IIf(dtInfertility.Rows(cnt).Item("IN_PRESS").ToString = "Y", "Yes", "No") & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_PRESSDATA")), "", " - " & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_PRESSDATA").ToString())) & "</td></tr>")
                             End If
                             If dtInfertility.Rows(cnt).Item("IN_DM").ToString = "Y" Then
-                                sbInfertility.AppendLine("<tr><td>DM</td><td>:</td><td>" & IIf(dtInfertility.Rows(cnt).Item("IN_DM").ToString = "Y", "Yes", "No") & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_DMDATA")), "", " - " & dtInfertility.Rows(cnt).Item("IN_DMDATA")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>DM</td><td>:</td><td>" & IIf(dtInfertility.Rows(cnt).Item("IN_DM").ToString = "Y", "Yes", "No") & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_DMDATA")), "", " - " & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_DMDATA").ToString())) & "</td></tr>")
                             End If
                             If dtInfertility.Rows(cnt).Item("IN_DB").ToString = "Y" Then
-                                sbInfertility.AppendLine("<tr><td>T B</td><td>:</td><td>" & IIf(dtInfertility.Rows(cnt).Item("IN_DB").ToString = "Y", "Yes", "No") & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_DBDATA")), "", " - " & dtInfertility.Rows(cnt).Item("IN_DBDATA")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>T B</td><td>:</td><td>" & IIf(dtInfertility.Rows(cnt).Item("IN_DB").ToString = "Y", "Yes", "No") & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_DBDATA")), "", " - " & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_DBDATA").ToString())) & "</td></tr>")
                             End If
                             If dtInfertility.Rows(cnt).Item("IN_THYROID").ToString = "Y" Then
-                                sbInfertility.AppendLine("<tr><td>Thyroid</td><td>:</td><td>" & IIf(dtInfertility.Rows(cnt).Item("IN_THYROID").ToString = "Y", "Yes", "No") & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_THYROIDDATA")), "", " - " & dtInfertility.Rows(cnt).Item("IN_THYROIDDATA")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>Thyroid</td><td>:</td><td>" & IIf(dtInfertility.Rows(cnt).Item("IN_THYROID").ToString = "Y", "Yes", "No") & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_THYROIDDATA")), "", " - " & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_THYROIDDATA").ToString())) & "</td></tr>")
                             End If
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_ILLNESS")) Then
                                 If dtInfertility.Rows(cnt).Item("IN_ILLNESS") = "Y" Then
-                                    sbInfertility.AppendLine("<tr><td style='vertical-align:top;'>Other medical Illness</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & IIf(dtInfertility.Rows(cnt).Item("IN_ILLNESS").ToString = "Y", "Yes", "No") & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_ILLNESSDATA")), "", " - " & dtInfertility.Rows(cnt).Item("IN_ILLNESSDATA")) & "</td></tr>")
+                                    sbInfertility.AppendLine("<tr><td style='vertical-align:top;'>Other medical Illness</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & IIf(dtInfertility.Rows(cnt).Item("IN_ILLNESS").ToString = "Y", "Yes", "No") & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_ILLNESSDATA")), "", " - " & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_ILLNESSDATA").ToString())) & "</td></tr>")
                                 End If
                             End If
 
@@ -187,71 +191,71 @@ Partial Class AjaxRequest
                             sbInfertility.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Laparoscopy</div></td></tr>")
                             sbInfertility.AppendLine("<tr><td>Date</td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_DATE")), "", CDate(dtInfertility.Rows(cnt).Item("IN_LAP_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "</td></tr>")
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_UTRUS")) Then
-                                sbInfertility.AppendLine("<tr><td>Uterus</td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_UTRUS")), "", dtInfertility.Rows(cnt).Item("IN_LAP_UTRUS")) & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_UTRUSDATA")), "", " - " & dtInfertility.Rows(cnt).Item("IN_LAP_UTRUSDATA")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>Uterus</td><td>:</td><td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_LAP_UTRUS").ToString()) & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_UTRUSDATA")), "", " - " & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_LAP_UTRUSDATA").ToString())) & "</td></tr>")
                             End If
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_ROVARY")) Then
-                                sbInfertility.AppendLine("<tr><td>Right Overy</td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_ROVARY")), "", dtInfertility.Rows(cnt).Item("IN_LAP_ROVARY")) & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_ROVARYDATA")), "", " - " & dtInfertility.Rows(cnt).Item("IN_LAP_ROVARYDATA")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>Right Overy</td><td>:</td><td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_LAP_ROVARY").ToString()) & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_ROVARYDATA")), "", " - " & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_LAP_ROVARYDATA").ToString())) & "</td></tr>")
                             End If
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_LOVARY")) Then
-                                sbInfertility.AppendLine("<tr><td>Left Overy</td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_LOVARY")), "", dtInfertility.Rows(cnt).Item("IN_LAP_LOVARY")) & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_LOVARYDATA")), "", " - " & dtInfertility.Rows(cnt).Item("IN_LAP_LOVARYDATA")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>Left Overy</td><td>:</td><td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_LAP_LOVARY").ToString()) & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_LOVARYDATA")), "", " - " & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_LAP_LOVARYDATA").ToString())) & "</td></tr>")
                             End If
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_CYSTECTOMY")) Then
-                                sbInfertility.AppendLine("<tr><td>Cystectomy</td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_CYSTECTOMY")), "", dtInfertility.Rows(cnt).Item("IN_LAP_CYSTECTOMY")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>Cystectomy</td><td>:</td><td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_LAP_CYSTECTOMY").ToString()) & "</td></tr>")
                             End If
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_LOD")) Then
                                 sbInfertility.AppendLine("<tr><td>L O D</td><td>:</td><td>" & IIf(dtInfertility.Rows(cnt).Item("IN_LAP_LOD").ToString = "Y", "Yes", "No") & "</td></tr>")
                             End If
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_RTUBE")) Then
-                                sbInfertility.AppendLine("<tr><td>Right Tube </td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_RTUBE")), "", dtInfertility.Rows(cnt).Item("IN_LAP_RTUBE")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>Right Tube </td><td>:</td><td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_LAP_RTUBE").ToString()) & "</td></tr>")
                             End If
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_LTUBE")) Then
-                                sbInfertility.AppendLine("<tr><td>Left Tube </td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_LTUBE")), "", dtInfertility.Rows(cnt).Item("IN_LAP_LTUBE")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>Left Tube </td><td>:</td><td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_LAP_LTUBE").ToString()) & "</td></tr>")
                             End If
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_ADHESION")) Then
-                                sbInfertility.AppendLine("<tr><td>Adhesion</td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_ADHESION")), "", dtInfertility.Rows(cnt).Item("IN_LAP_ADHESION")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>Adhesion</td><td>:</td><td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_LAP_ADHESION").ToString()) & "</td></tr>")
                             End If
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_ENDOMETRIOSIS")) Then
-                                sbInfertility.AppendLine("<tr><td>Endometriosis</td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_LAP_ENDOMETRIOSIS")), "", dtInfertility.Rows(cnt).Item("IN_LAP_ENDOMETRIOSIS")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>Endometriosis</td><td>:</td><td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_LAP_ENDOMETRIOSIS").ToString()) & "</td></tr>")
                             End If
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IFC_SURLSOTHER")) Then
-                                sbInfertility.AppendLine("<tr><td style='vertical-align:top;'>Other</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IFC_SURLSOTHER")), "", dtInfertility.Rows(cnt).Item("IFC_SURLSOTHER")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td style='vertical-align:top;'>Other</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IFC_SURLSOTHER").ToString()) & "</td></tr>")
                             End If
                         End If
 
                         If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_HYS_CAVITY")) Then
                             'HYSTROSCOPY
                             sbInfertility.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Hysteroscopy</div></td></tr>")
-                            sbInfertility.AppendLine("<tr><td colspan='3'>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_HYS_CAVITY")), "", dtInfertility.Rows(cnt).Item("IN_HYS_CAVITY")) & " - " & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_HYS_CAVITYDATA")), "", dtInfertility.Rows(cnt).Item("IN_HYS_CAVITYDATA")) & "</td></tr>")
+                            sbInfertility.AppendLine("<tr><td colspan='3'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_HYS_CAVITY").ToString()) & " - " & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_HYS_CAVITYDATA").ToString()) & "</td></tr>")
 
                         End If
                         If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_GALACTORHEA")) Then
                             'GALACTORHEA
                             sbInfertility.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Galactorrhea</div></td></tr>")
-                            sbInfertility.AppendLine("<tr><td colspan='3'>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_GALACTORHEA")), "", dtInfertility.Rows(cnt).Item("IN_GALACTORHEA")) & "</td></tr>")
+                            sbInfertility.AppendLine("<tr><td colspan='3'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_GALACTORHEA").ToString()) & "</td></tr>")
                         End If
                         If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_HIRSUITISM")) Then
                             'HIRSUITISM
                             sbInfertility.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Hirsutism</div></td></tr>")
-                            sbInfertility.AppendLine("<tr><td colspan='3'>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_HIRSUITISM")), "", dtInfertility.Rows(cnt).Item("IN_HIRSUITISM")) & "</td></tr>")
+                            sbInfertility.AppendLine("<tr><td colspan='3'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_HIRSUITISM").ToString()) & "</td></tr>")
                         End If
                         If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_SCAN")) Then
                             'BASELINE SCAN
                             sbInfertility.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Baseline Scan</div></td></tr>")
 
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_SCAN")) Then
-                                sbInfertility.AppendLine("<tr><td>Base Line </td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_SCAN")), "", dtInfertility.Rows(cnt).Item("IN_BAS_SCAN")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>Base Line </td><td>:</td><td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_BAS_SCAN").ToString()) & "</td></tr>")
                             End If
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_UTRUS")) Then
-                                sbInfertility.AppendLine("<tr><td>Uterus</td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_UTRUS")), "", dtInfertility.Rows(cnt).Item("IN_BAS_UTRUS")) & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_UTRYSDATA")), "", " - " & dtInfertility.Rows(cnt).Item("IN_BAS_UTRYSDATA")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>Uterus</td><td>:</td><td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_BAS_UTRUS").ToString()) & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_UTRYSDATA")), "", " - " & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_BAS_UTRYSDATA").ToString())) & "</td></tr>")
                             End If
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_ROVARY")) Then
-                                sbInfertility.AppendLine("<tr><td>Right Overy</td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_ROVARY")), "", dtInfertility.Rows(cnt).Item("IN_BAS_ROVARY")) & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_ROVARYDATA")), "", " - " & dtInfertility.Rows(cnt).Item("IN_BAS_ROVARYDATA")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>Right Overy</td><td>:</td><td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_BAS_ROVARY").ToString()) & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_ROVARYDATA")), "", " - " & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_BAS_ROVARYDATA").ToString())) & "</td></tr>")
                             End If
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_LOVARY")) Then
-                                sbInfertility.AppendLine("<tr><td>Left Overy</td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_LOVARY")), "", dtInfertility.Rows(cnt).Item("IN_BAS_LOVARY")) & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_LOVARYDATA")), "", " - " & dtInfertility.Rows(cnt).Item("IN_BAS_LOVARYDATA")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td>Left Overy</td><td>:</td><td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_BAS_LOVARY").ToString()) & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_BAS_LOVARYDATA")), "", " - " & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_BAS_LOVARYDATA").ToString())) & "</td></tr>")
                             End If
                             If Not IsDBNull(dtInfertility.Rows(cnt).Item("IFC_SURBSOTHER")) Then
-                                sbInfertility.AppendLine("<tr><td style='vertical-align:top;'>Others</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IFC_SURBSOTHER")), "", dtInfertility.Rows(cnt).Item("IFC_SURBSOTHER")) & "</td></tr>")
+                                sbInfertility.AppendLine("<tr><td style='vertical-align:top;'>Others</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IFC_SURBSOTHER").ToString()) & "</td></tr>")
                             End If
                         End If
                         sbInfertility.AppendLine("</table></div></div></td></tr>")
@@ -279,18 +283,18 @@ Partial Class AjaxRequest
                         sbInfertility.AppendLine("</tr>")
                         For Each dr As DataRow In dtSem.Rows
                             sbInfertility.AppendLine("<tr style='height:25px;'>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("ISN_SLNO")), "", dr("ISN_SLNO")) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("ISN_SLNO").ToString()) & " </td>")
                             sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("ISD_DATE")), "", CDate(dr("ISD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("ISC_VOLUME")), "", dr("ISC_VOLUME")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("ISC_VISCOSITY")), "", dr("ISC_VISCOSITY")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("ISC_TOTSPERMCNT")), "", dr("ISC_TOTSPERMCNT")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("ISN_ACTIVEMOT")), "", dr("ISN_ACTIVEMOT")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("ISN_SLUGGMOT")), "", dr("ISN_SLUGGMOT")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("ISN_DEAD")), "", dr("ISN_DEAD")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("ISC_PUS")), "", dr("ISC_PUS")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("ISC_RBC")), "", dr("ISC_RBC")) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("ISN_NORMAL").ToString), "", Val(dr("ISN_NORMAL").ToString())) & " </td>")
-                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("ISN_ABNORMAL").ToString), "", Val(dr("ISN_ABNORMAL").ToString())) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("ISC_VOLUME").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("ISC_VISCOSITY").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("ISC_TOTSPERMCNT").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("ISN_ACTIVEMOT").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("ISN_SLUGGMOT").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("ISN_DEAD").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("ISC_PUS").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & HttpUtility.HtmlEncode(dr("ISC_RBC").ToString()) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("ISN_NORMAL")), "", Val(dr("ISN_NORMAL").ToString())) & " </td>")
+                            sbInfertility.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(dr("ISN_ABNORMAL")), "", Val(dr("ISN_ABNORMAL").ToString())) & " </td>")
                             sbInfertility.AppendLine("</tr>")
                         Next
                         sbInfertility.AppendLine("</table></div></div></td></tr>")
@@ -302,10 +306,10 @@ Partial Class AjaxRequest
                         sbInfertility.AppendLine("<h4><img src='../img/maximize16.png' border='0' class='DocMaximize FLR' title='Maximize View'></h4>")
                         sbInfertility.AppendLine("<div class='DashContent' style='margin-bottom: 0px;'>")
                         If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_SEMREMARKS")) Then
-                            sbInfertility.AppendLine("<div class='PrintSubTitle'>Remarks</div>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_SEMREMARKS")), "", dtInfertility.Rows(cnt).Item("IN_SEMREMARKS")) & "")
+                            sbInfertility.AppendLine("<div class='PrintSubTitle'>Remarks</div>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_SEMREMARKS").ToString()) & "")
                         End If
                         If Not IsDBNull(dtInfertility.Rows(cnt).Item("IN_MORPHOLOGY")) Then
-                            sbInfertility.AppendLine("<div class='PrintSubTitle'>Morphology</div>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_MORPHOLOGY")), "", dtInfertility.Rows(cnt).Item("IN_MORPHOLOGY")) & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_MORPHOLOGYDATA")), "", " - " & dtInfertility.Rows(cnt).Item("IN_MORPHOLOGYDATA")) & "")
+                            sbInfertility.AppendLine("<div class='PrintSubTitle'>Morphology</div>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_MORPHOLOGY").ToString()) & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IN_MORPHOLOGYDATA")), "", " - " & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IN_MORPHOLOGYDATA").ToString())) & "")
 
                         End If
                         sbInfertility.AppendLine("</div></div></tr></td>")
@@ -320,22 +324,22 @@ Partial Class AjaxRequest
                         sbInfertility.AppendLine("<table class='TableData  TableDataHover' style='width:100%;'>")
                         sbInfertility.AppendLine("<tr><td style='width:25%;'>Date</td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IFD_FSDATE")), "", CDate(dtInfertility.Rows(cnt).Item("IFD_FSDATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "</td></tr>")
                         If Not IsDBNull(dtInfertility.Rows(cnt).Item("IFN_FSDAY")) Then
-                            sbInfertility.AppendLine("<tr><td>Day</td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IFN_FSDAY")), "", dtInfertility.Rows(cnt).Item("IFN_FSDAY")) & "</td></tr>")
+                            sbInfertility.AppendLine("<tr><td>Day</td><td>:</td><td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IFN_FSDAY").ToString()) & "</td></tr>")
                         End If
                         If Not IsDBNull(dtInfertility.Rows(cnt).Item("IFN_FSENDOM")) Then
-                            sbInfertility.AppendLine("<tr><td>Endometrium</td><td>:</td><td>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IFN_FSENDOM")), "", dtInfertility.Rows(cnt).Item("IFN_FSENDOM")) & " " & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IFC_FSUNIT")), "", dtInfertility.Rows(cnt).Item("IFC_FSUNIT")) & "</td></tr>")
+                            sbInfertility.AppendLine("<tr><td>Endometrium</td><td>:</td><td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IFN_FSENDOM").ToString()) & " " & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IFC_FSUNIT").ToString()) & "</td></tr>")
                         End If
                         If Not IsDBNull(dtInfertility.Rows(cnt).Item("IFC_FSROV")) Then
-                            sbInfertility.AppendLine("<tr><td style='vertical-align:top;'>Right Overy</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IFC_FSROV")), "", dtInfertility.Rows(cnt).Item("IFC_FSROV")) & "</td></tr>")
+                            sbInfertility.AppendLine("<tr><td style='vertical-align:top;'>Right Overy</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IFC_FSROV").ToString()) & "</td></tr>")
                         End If
                         If Not IsDBNull(dtInfertility.Rows(cnt).Item("IFC_FSLOV")) Then
-                            sbInfertility.AppendLine("<tr><td style='vertical-align:top;'>Left Overy</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IFC_FSLOV")), "", dtInfertility.Rows(cnt).Item("IFC_FSLOV")) & "</td></tr>")
+                            sbInfertility.AppendLine("<tr><td style='vertical-align:top;'>Left Overy</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IFC_FSLOV").ToString()) & "</td></tr>")
                         End If
                         If Not IsDBNull(dtInfertility.Rows(cnt).Item("IFC_FSPOM")) Then
-                            sbInfertility.AppendLine("<tr><td style='vertical-align:top;'>Plan of management</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IFC_FSPOM")), "", dtInfertility.Rows(cnt).Item("IFC_FSPOM")) & "</td></tr>")
+                            sbInfertility.AppendLine("<tr><td style='vertical-align:top;'>Plan of management</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IFC_FSPOM").ToString()) & "</td></tr>")
                         End If
                         If Not IsDBNull(dtInfertility.Rows(cnt).Item("IFC_FSREMARKS")) Then
-                            sbInfertility.AppendLine("<tr><td style='vertical-align:top;'>Remarks</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & IIf(IsDBNull(dtInfertility.Rows(cnt).Item("IFC_FSREMARKS")), "", dtInfertility.Rows(cnt).Item("IFC_FSREMARKS")) & "</td></tr>")
+                            sbInfertility.AppendLine("<tr><td style='vertical-align:top;'>Remarks</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt).Item("IFC_FSREMARKS").ToString()) & "</td></tr>")
                         End If
                         sbInfertility.AppendLine("</table></div></div>")
                     End If
@@ -352,31 +356,31 @@ Partial Class AjaxRequest
                     sbTemp = sbTemp & "                               <td style='width: 20%;'>"
                     sbTemp = sbTemp & "                                   Chief Complaints"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td style='width: 80%;'>" & dtInfertility.Rows(cnt)("IFC_CHIEFCOMPLAINT").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td style='width: 80%;'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_CHIEFCOMPLAINT").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Married Life"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_MARRIEDLIFR").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_MARRIEDLIFR").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Medical History"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_MEDICALHISTORY").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_MEDICALHISTORY").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Surgical History"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_SURGICALHISTORY").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_SURGICALHISTORY").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Previous Infertility Treatment"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_PREVTREATMENT").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_PREVTREATMENT").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                       </table>"
                     sbTemp = sbTemp & "                       <div class='SubText'>"
@@ -413,7 +417,7 @@ Partial Class AjaxRequest
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Remarks"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_CYCLEREMARKS").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_CYCLEREMARKS").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                       </table>"
                     sbTemp = sbTemp & "                       <div class='SubText'>"
@@ -449,19 +453,19 @@ Partial Class AjaxRequest
                     sbTemp = sbTemp & "                               <td style='width: 20%;'>"
                     sbTemp = sbTemp & "                                   LCB"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_LCB").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_LCB").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Family History"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_FAMILYHISTORY").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_FAMILYHISTORY").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Drug History"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_DRUGHISTORY").ToString() & " </td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_DRUGHISTORY").ToString()) & " </td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                       </table>"
                     sbTemp = sbTemp & "                       <div class='SubText'>"
@@ -471,7 +475,7 @@ Partial Class AjaxRequest
                     sbTemp = sbTemp & "                               <td style='width: 20%;'>"
                     sbTemp = sbTemp & "                                   Age"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IN_HUSAGE").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IN_HUSAGE").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
@@ -483,7 +487,7 @@ Partial Class AjaxRequest
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Remarks"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_INFERTREMARKS").ToString() & " </td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_INFERTREMARKS").ToString()) & " </td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
@@ -495,13 +499,13 @@ Partial Class AjaxRequest
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Past Medical History"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_PASTMEDHISTORY").ToString() & " </td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_PASTMEDHISTORY").ToString()) & " </td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Past Surgical History"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_PASTSURGHISTORY").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_PASTSURGHISTORY").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                       </table>"
                     sbTemp = sbTemp & "                       <div class='SubText'>"
@@ -539,6 +543,7 @@ Partial Class AjaxRequest
                     sbTemp = sbTemp & "                                   " & dtInfertility.Rows(cnt)("IFN_HEIGHT").ToString() & " cm"
                     sbTemp = sbTemp & "                               </td>"
                     'BMI Calculation
+                    BMI = 0
                     If Val(dtInfertility.Rows(cnt)("IFN_WEIGHT").ToString()) > 0 And Val(dtInfertility.Rows(cnt)("IFN_HEIGHT").ToString()) > 0 Then BMI_Height = Val(dtInfertility.Rows(cnt)("IFN_HEIGHT").ToString()) / 100 * (Val(dtInfertility.Rows(cnt)("IFN_HEIGHT").ToString()) / 100) : BMI = Val(dtInfertility.Rows(cnt)("IFN_WEIGHT").ToString()) / (BMI_Height)
                     sbTemp = sbTemp & "                               <td style='width: 55%;'>"
                     sbTemp = sbTemp & "                                   BMI"
@@ -551,19 +556,19 @@ Partial Class AjaxRequest
                     sbTemp = sbTemp & "                               <td style='width: 20%;'>"
                     sbTemp = sbTemp & "                                   General Examination"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_GENERALEXAM").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_GENERALEXAM").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td style='width: 20%;'>"
                     sbTemp = sbTemp & "                                   Breast Examination"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_BREASTEXAM").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_BREASTEXAM").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td style='width: 20%;'>"
                     sbTemp = sbTemp & "                                   Abdominal Examination"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_ABDOMINALEXAM").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_ABDOMINALEXAM").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                       </table>"
                     sbTemp = sbTemp & "                       <div class='SubText'>"
@@ -579,31 +584,31 @@ Partial Class AjaxRequest
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Remarks"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_LOCALREMARKS").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_LOCALREMARKS").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Vulva"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_VULVA").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_VULVA").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Vagina"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_VAGINA").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_VAGINA").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Per Speculum"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_PERSPECULUM").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_PERSPECULUM").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Per Vaginal Examination"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_PERVIGINALEXAM").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_PERVIGINALEXAM").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                       </table>"
                     sbTemp = sbTemp & "                       <div class='SubText'>"
@@ -613,25 +618,25 @@ Partial Class AjaxRequest
                     sbTemp = sbTemp & "                               <td style='width: 20%;'>"
                     sbTemp = sbTemp & "                                   Blood"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td style='width: 20%;'>" & dtInfertility.Rows(cnt)("IFC_BLOOD").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td style='width: 20%;'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_BLOOD").ToString()) & "</td>"
                     sbTemp = sbTemp & "                               <td style='width: 10%; text-align: right;'>"
                     sbTemp = sbTemp & "                                   Urine"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td style='width: 20%;'>" & dtInfertility.Rows(cnt)("IFC_URINE").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td style='width: 20%;'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_URINE").ToString()) & "</td>"
                     sbTemp = sbTemp & "                               <td style='width: 10%; text-align: right;'>"
                     sbTemp = sbTemp & "                                   USG"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td style='width: 20%;'>" & dtInfertility.Rows(cnt)("IFC_USG").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td style='width: 20%;'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_USG").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td style='width: 20%;'>"
                     sbTemp = sbTemp & "                                   Semen Analysis"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td style='width: 20%;'>" & dtInfertility.Rows(cnt)("IFC_SEMEN").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td style='width: 20%;'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_SEMEN").ToString()) & "</td>"
                     sbTemp = sbTemp & "                               <td style='width: 10%; text-align: right;'>"
                     sbTemp = sbTemp & "                                   HSG"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td style='width: 20%;'>" & dtInfertility.Rows(cnt)("IFC_HSG").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td style='width: 20%;'>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_HSG").ToString()) & "</td>"
                     sbTemp = sbTemp & "                               <td style='width: 10%;'>"
                     sbTemp = sbTemp & "                               </td>"
                     sbTemp = sbTemp & "                               <td>"
@@ -643,7 +648,7 @@ Partial Class AjaxRequest
                     sbTemp = sbTemp & "                               <td style='width: 20%;'>"
                     sbTemp = sbTemp & "                                   Diagnsosis"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_DISGNOSIS").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_DISGNOSIS").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
@@ -704,13 +709,13 @@ Partial Class AjaxRequest
                     sbTemp = sbTemp & "                               <td style='width: 20%;'>"
                     sbTemp = sbTemp & "                                   Advice"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_ADVICE").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_ADVICE").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                           <tr>"
                     sbTemp = sbTemp & "                               <td>"
                     sbTemp = sbTemp & "                                   Follow up"
                     sbTemp = sbTemp & "                               </td>"
-                    sbTemp = sbTemp & "                               <td>" & dtInfertility.Rows(cnt)("IFC_FOLLOWUP").ToString() & "</td>"
+                    sbTemp = sbTemp & "                               <td>" & HttpUtility.HtmlEncode(dtInfertility.Rows(cnt)("IFC_FOLLOWUP").ToString()) & "</td>"
                     sbTemp = sbTemp & "                           </tr>"
                     sbTemp = sbTemp & "                       </table>"
                     sbTemp = sbTemp & "                   </div>"
