@@ -153,7 +153,7 @@ Partial Class AjaxRequest
             End If
             If Request("ctrlId") <> "" Then
                 For Each r As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & r("HSC_DESC").ToString.Replace("'", "\'") & "','" & Request("ctrlId") & "','" & r("HS_CODE") & "');"">" & GenFunction.HighlightWord(r("HSC_DESC").ToString(), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & r("HSC_DESC").ToString.Replace("'", "\'") & "','" & JsArg(Request("ctrlId")) & "','" & r("HS_CODE") & "');"">" & GenFunction.HighlightWord(r("HSC_DESC").ToString(), sWord, "") & "</a></li>")
                 Next
             Else
                 For Each r As DataRow In dt.Rows
@@ -181,7 +181,7 @@ Partial Class AjaxRequest
             End If
             If Request("ctrlId") <> "" Then
                 For Each r As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & r("EMC_NAME").ToString.Replace("'", "\'") & "','" & Request("ctrlId") & "','" & r("EM_CODE") & "');"">" & GenFunction.HighlightWord(r("EMC_NAME").ToString(), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & r("EMC_NAME").ToString.Replace("'", "\'") & "','" & JsArg(Request("ctrlId")) & "','" & r("EM_CODE") & "');"">" & GenFunction.HighlightWord(r("EMC_NAME").ToString(), sWord, "") & "</a></li>")
                 Next
             Else
                 For Each r As DataRow In dt.Rows
@@ -227,7 +227,7 @@ Partial Class AjaxRequest
                 Next
                 FinalString = FinalString.Replace("<<", "<span style='color:red'>")
                 FinalString = FinalString.Replace(">>", "</span>")
-                sb.AppendLine("<li><a href=""javascript:InsertReasonList('" & r("RS_CODE").ToString.Trim & "','" & r("RSC_DESC").ToString.Trim & "','" & RefID & "','" & RsCodeID & "','" & sCtrlId & "');"">" & FinalString & "</a></li>")
+                sb.AppendLine("<li><a href=""javascript:InsertReasonList('" & r("RS_CODE").ToString.Trim & "','" & JsArg(r("RSC_DESC").ToString.Trim) & "','" & JsArg(RefID) & "','" & JsArg(RsCodeID) & "','" & JsArg(sCtrlId) & "');"">" & FinalString & "</a></li>")
             Next
 
 
@@ -236,7 +236,7 @@ Partial Class AjaxRequest
             End If
             Response.Write(sb.ToString)
         Catch ex As Exception
-
+            FLoad.AddToLogFile(("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl), ex, "", "")
         Finally
             dt.Dispose()
 
@@ -273,6 +273,7 @@ Partial Class AjaxRequest
 
             For Each r As DataRow In dt.Select()
                 i += 1
+                sb.AppendLine("<tr>")
                 sb.AppendLine("<td>" & i & "</td>")
                 sb.AppendLine("<td>" & r("DOCNAME") & "</td>")
                 sb.AppendLine("<td style='white-space:normal'>" & r("DIAGNOSIS") & "</td>")
@@ -327,7 +328,7 @@ Partial Class AjaxRequest
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("<Ul>")
                 For Each row As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDietGroupList('" & row("DGC_DESC") & "','" & row("DG_CODE") & "');"">" & GenFunction.HighlightWord(row("DGC_DESC").ToString(), Searchval, "") & "<span style='color:gray;margin-left: 7px;'>(" & GenFunction.HighlightWord(row("DGC_ALIAS").ToString(), Searchval, "") & ")</span></a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDietGroupList('" & JsArg(row("DGC_DESC")) & "','" & row("DG_CODE") & "');"">" & GenFunction.HighlightWord(row("DGC_DESC").ToString(), Searchval, "") & "<span style='color:gray;margin-left: 7px;'>(" & GenFunction.HighlightWord(row("DGC_ALIAS").ToString(), Searchval, "") & ")</span></a></li>")
                 Next
                 sb.AppendLine("</Ul>")
             Else
