@@ -86,7 +86,7 @@ Partial Class AjaxRequest
                             End If
                             InitialDiag &= " " & vbCrLf
                         Next
-                        InitialDiag = Regex.Replace(InitialDiag, "[^A-Za-z0-9\-/#()]", "")
+                        InitialDiag = HttpUtility.JavaScriptStringEncode(Regex.Replace(InitialDiag, "[^A-Za-z0-9\-/#() \r\n]", ""))
                         sb.AppendLine(" $('#txtDiagnosis').text('" & InitialDiag & "');")
                     Else
                         sb.AppendLine(" $('#txtDiagnosis').text('');")
@@ -193,6 +193,7 @@ Partial Class AjaxRequest
             End If
             Response.Write(sb.ToString)
         Catch ex As Exception
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             dt.Dispose()
         End Try
@@ -242,6 +243,7 @@ Partial Class AjaxRequest
             End If
             Response.Write(sb.ToString)
         Catch ex As Exception
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             dt.Dispose()
         End Try
@@ -296,6 +298,7 @@ Partial Class AjaxRequest
             End If
             Response.Write(sb.ToString)
         Catch ex As Exception
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             dt.Dispose()
         End Try

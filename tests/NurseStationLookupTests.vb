@@ -125,7 +125,7 @@ Public Class NurseStationLookupTests
     Public Sub PhysioResultShowsTheRequestOfTheDay()
         app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME) VALUES ('J-D7', 'J REQUESTER')")
         app.Sql("INSERT INTO PHYSIOTHERAPY VALUES ('J-PHY2', 'J-P7', 'J-D7', 'J-VS77', '2026-02-01', '2026-02-10', 'J heat therapy')")
-        app.Sql("INSERT INTO PHYSIO_DIAGNOSIS VALUES ('J-PHY2', 'J-LowBackPain', 'acute')")
+        app.Sql("INSERT INTO PHYSIO_DIAGNOSIS VALUES ('J-PHY2', 'J-Low back pain', 'acute')")
         app.Sql("INSERT INTO PROCEDURES (PD_CODE, PDC_DESC) VALUES ('J-PR7', 'J-IFT')")
         app.Sql("INSERT INTO PHYSIO_PROCEDURE (PHYSIOCODE, PD_CODE, PSN_NO, PPD_DATE, PHY_REMARKS) VALUES ('J-PHY2', 'J-PR7', 1, '2026-02-05', '10min')")
         Using client = app.SignedInClient()
@@ -133,7 +133,7 @@ Public Class NurseStationLookupTests
             Assert.Contains("Requested Doctor:</td><td><b>Dr.J REQUESTER</b>", answer)
             Assert.Contains("Start Date:</td><td><b>01/02/2026</b>", answer)
             Assert.Contains("$('#txtTreatment').html('J heat therapy');", answer)
-            Assert.Contains("$('#txtDiagnosis').text('J-LowBackPain(acute)');", answer)
+            Assert.Contains("$('#txtDiagnosis').text('J-Low back pain(acute) \r\n');", answer)
             Assert.Contains("$('#txtProcedures').html('J-IFT(10min),');", answer)
             Assert.Contains("$('#hidphysiocnt').val('1');", answer)
             ' A day outside the request's period finds nothing.
