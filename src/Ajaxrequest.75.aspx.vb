@@ -211,8 +211,8 @@ Partial Public Class AjaxRequest
     End Sub
 
     ''' <summary>
-    ''' Writes the pending requisition card for the hospital in the session when today's pending
-    ''' procedures exist.
+    ''' Writes the pending requisition card for the hospital in the session when pending
+    ''' procedures exist for the appointment date.
     ''' </summary>
     Private Sub CAS_GetNotifications(ByVal AppDate As String)
         Dim ObjGeneral As New GenFunction
@@ -227,9 +227,9 @@ Partial Public Class AjaxRequest
             End If
 
             Dim ObjBlReg As New Cylaza.Mediware.CAS.Domain.AppointmentBLL
-            ' The query always uses today's date, whatever AppDate holds. AppDate is only passed
-            ' on in the link.
-            DtNotification = ObjBlReg.GetPendingProcedures(DateTime.Now.Date, Web.HttpContext.Current.Session("HoCode").ToString())
+            ' The query uses the appointment date (today when AppDate is empty). AppDate is also
+            ' passed on in the link.
+            DtNotification = ObjBlReg.GetPendingProcedures(CurrAppDate, Web.HttpContext.Current.Session("HoCode").ToString())
             If DtNotification.Rows.Count > 0 Then
                 SBHtml.AppendLine(MakeNotificationCard("DivPendingRequest", "Pending Requisition", 0, DtNotification.Rows.Count, "PendingList.aspx?AppDt=" & AppDate, True))
             End If
