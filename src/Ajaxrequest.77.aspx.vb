@@ -77,8 +77,6 @@ Partial Class AjaxRequest
             strHtml.AppendLine("        <th style='display:none;'>&nbsp;</th>")
             strHtml.AppendLine("      </tr>")
             strHtml.AppendLine("     </thead>")
-            strHtml.AppendLine("    </div>")
-            strHtml.AppendLine(" </div>")
             strHtml.AppendLine("     <tbody>")
             lstrPatTVNo = 0
             For Each drPat As DataRow In dt.Rows
@@ -160,7 +158,7 @@ Partial Class AjaxRequest
                 End If
                 strHtml.AppendLine("<td>" & lstrDob & " / " & GetGender(drPat("PTC_SEX")) & "</td>")
                 If ObjHosp.ShowNSIplist = "Y" Then
-                    strHtml.AppendLine("<td>" & Server.HtmlEncode(StrConv(drPat("Nurstation"), VbStrConv.ProperCase)) & "</td>")
+                    strHtml.AppendLine("<td>" & Server.HtmlEncode(StrConv(drPat("Nurstation").ToString, VbStrConv.ProperCase)) & "</td>")
                 End If
                 strHtml.AppendLine("<td>" & Server.HtmlEncode(drPat("BDC_NO").ToString) & "</td>")
 
@@ -276,6 +274,7 @@ Partial Class AjaxRequest
                 strHtml.AppendLine("</tr>")
             End If
             strHtml.AppendLine("</table>")
+            strHtml.AppendLine("    </div>")
             strHtml.AppendLine(" </div> ")
             ' The whole fragment is written in one call at the end, so if any row throws, the
             ' client gets no partial table.
