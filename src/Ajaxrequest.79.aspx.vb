@@ -242,7 +242,7 @@ Partial Public Class AjaxRequest
                         menuOption.Append(("<td>" & IIf(IsDBNull(dr("DOC_NAME")), "", ("" & dr("DOC_NAME") & "")) & ""))
                         menuOption.Append(("</td>"))
                         menuOption.Append("<td style='white-space: initial;'>")
-                        menuOption.Append(StrConv(IIf(IsDBNull(dr("DRC_REMARKS")), "", ("" & dr("DRC_REMARKS") & "")), VbStrConv.ProperCase))
+                        menuOption.Append(HttpUtility.HtmlEncode(StrConv(IIf(IsDBNull(dr("DRC_REMARKS")), "", ("" & dr("DRC_REMARKS") & "")), VbStrConv.ProperCase)))
                         menuOption.Append(("</td></tr>"))
                     Next
                     menuOption.Append(("</table>"))
@@ -274,7 +274,7 @@ Partial Public Class AjaxRequest
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("<Ul>")
                 For Each drow As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href=""javascript:InsertTreatment('" & StrConv(drow("LT_DESC").ToString(), VbStrConv.ProperCase) & "','" & drow("LT_CODE") & "');"">" & GenFunction.HighlightWord(StrConv(drow("LT_DESC").ToString(), VbStrConv.ProperCase), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href=""javascript:InsertTreatment('" & JsArg(StrConv(drow("LT_DESC").ToString(), VbStrConv.ProperCase)) & "','" & drow("LT_CODE") & "');"">" & GenFunction.HighlightWord(StrConv(drow("LT_DESC").ToString(), VbStrConv.ProperCase), sWord, "") & "</a></li>")
                 Next
                 sb.AppendLine("</Ul>")
             Else
@@ -308,7 +308,7 @@ Partial Public Class AjaxRequest
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("<Ul>")
                 For Each drow As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href=""javascript:InsertSideEffects('" & StrConv(drow("LS_DESC"), VbStrConv.ProperCase) & "','" & drow("LS_CODE") & "');"">" & GenFunction.HighlightWord(StrConv(drow("LS_DESC").ToString(), VbStrConv.ProperCase), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href=""javascript:InsertSideEffects('" & JsArg(StrConv(drow("LS_DESC"), VbStrConv.ProperCase)) & "','" & drow("LS_CODE") & "');"">" & GenFunction.HighlightWord(StrConv(drow("LS_DESC").ToString(), VbStrConv.ProperCase), sWord, "") & "</a></li>")
                 Next
                 sb.AppendLine("</Ul>")
             Else
