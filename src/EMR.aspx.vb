@@ -100,8 +100,6 @@ Partial Public Class AjaxRequest
             Ipstr.AppendLine("        <th style='display:none;'>&nbsp;</th>")
             Ipstr.AppendLine("      </tr>")
             Ipstr.AppendLine("     </thead>")
-            Ipstr.AppendLine("    </div>")
-            Ipstr.AppendLine(" </div>")
             Ipstr.AppendLine("     <tbody>")
             i = 0
             For Each drInpat In dtInpatPending.Rows
@@ -343,6 +341,7 @@ Partial Public Class AjaxRequest
             End If
 
             Ipstr.AppendLine("</table>")
+            Ipstr.AppendLine("    </div>")
 
             Dim CareNote As String = ""
 
