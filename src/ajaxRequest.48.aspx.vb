@@ -92,9 +92,9 @@ Partial Public Class AjaxRequest
                     ' approval "Y" is purple, SC_STATUS "Y" without approval is orange, and any
                     ' other status gets no colour. All three branches pass the same fifteen
                     ' arguments to InsertMedicineName.
-                    If dr("SC_STATUS") = "Y" Then
+                    If dr("SC_STATUS").ToString = "Y" Then
 
-                        If dr("INS_APPROVALREQ") = "Y" Then
+                        If dr("INS_APPROVALREQ").ToString = "Y" Then
 
                             ' The item code is URL-encoded before JavaScript-escaping, so
                             ' InsertMedicineName receives it in encoded form.
