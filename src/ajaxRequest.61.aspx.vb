@@ -88,7 +88,7 @@ Partial Public Class AjaxRequest
                         ' The invariant culture keeps dd/MM/yyyy with slash separators whatever
                         ' the server culture is. This value is not HTML-encoded because its text
                         ' comes only from the date format.
-                        _StringBuilder.AppendLine("<tr><td><div class='SubText'>" & IIf(IsDBNull(_pGynecologyDt.Rows(i)("VSD_DATE")), "", CDate(_pGynecologyDt.Rows(i)("VSD_DATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)) & "</div></td></tr>")
+                        _StringBuilder.AppendLine("<tr><td><div class='SubText'>" & If(IsDBNull(_pGynecologyDt.Rows(i)("VSD_DATE")), "", CDate(_pGynecologyDt.Rows(i)("VSD_DATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)) & "</div></td></tr>")
                     End If
 
                     _StringBuilder.AppendLine("<tr><td><div class='TSDashBoard ThirtyPerW LGBorder LGShadow W98'>")
@@ -245,8 +245,8 @@ Partial Public Class AjaxRequest
                         End If
                     End If
                     _StringBuilder.AppendLine("</table></div></div></td></tr>")
+                    _StringBuilder.AppendLine("</table>")
                 Next
-                _StringBuilder.AppendLine("</table>")
             Else
                 _StringBuilder.AppendLine("<div id='divNoData'>There is no Gynecology Summary available.</div>")
                 ' Write before Exit Sub; otherwise the no-data message would never reach the
