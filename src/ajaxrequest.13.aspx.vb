@@ -123,7 +123,7 @@ Partial Class AjaxRequest
 
                     sDocToken.AppendLine("    <div class='DocDiv' style='text-align: center;background-color: rgba(235, 235, 235, 0.62); width:87%;' id='Doc01Div'>")
                     sDocToken.AppendLine(" <div style='background-color: #CA0505;color: #FFF;padding: 12px;border-radius: 6px;margin-top: 10px;margin-left: 10px;font-size: 1.4em;padding-left: 7px;'> Hospital Holiday </div>")
-                    sDocToken.AppendLine(" <div style='background-color: #F8AC00; color:white;padding: 3px;border-radius: 6px;margin-top: 10px;margin-left: 10px;font-size: 1.4em;'> " & DoccolorTitle & " </div>")
+                    sDocToken.AppendLine(" <div style='background-color: #F8AC00; color:white;padding: 3px;border-radius: 6px;margin-top: 10px;margin-left: 10px;font-size: 1.4em;'> " & HttpUtility.HtmlEncode(DoccolorTitle) & " </div>")
                     sDocToken.AppendLine("    </div>")
 
                     sDocToken.AppendLine("    </div>")
@@ -138,7 +138,7 @@ Partial Class AjaxRequest
                             t = 0
 
 
-                            sDocToken.AppendLine("<div class='WCPer green' style='float:left;' title='" & dr("CSC_DESC") & "'>" & dr("CSC_DESC") & "</div>")
+                            sDocToken.AppendLine("<div class='WCPer green' style='float:left;' title='" & HttpUtility.HtmlEncode(dr("CSC_DESC") & "") & "'>" & HttpUtility.HtmlEncode(dr("CSC_DESC") & "") & "</div>")
 
                             ListAdded = 1
 
@@ -177,11 +177,11 @@ Partial Class AjaxRequest
                                         If t = Val(Appt(0)("APN_TOTOKEN") & "") Then
                                             Dim totaltokens As Int32 = Val(Appt(0)("APN_TOTOKEN") & "") - Val(Appt(0)("APN_FROMTOKEN") & "")
                                             BlockSlots = totaltokens + 1
-                                            sBgndCls = " data-date='" & dDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'"
+                                            sBgndCls = " data-date='" & dDate.AddDays(i).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'"
                                             sBgndCls = sBgndCls & " data-slot='" & t & "'"
                                             sBgndCls = sBgndCls & " data-mode='B'"
                                             sBgndCls = sBgndCls & " data-app='" & Appt(0)("APBLK_NO") & "'"
-                                            sBgndCls = sBgndCls & " id='divSlot" & dDate.ToString("yyyyMMdd", CultureInfo.InvariantCulture) & t & "'"
+                                            sBgndCls = sBgndCls & " id='divSlot" & dDate.AddDays(i).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & t & "'"
                                             sBgndCls = sBgndCls & " data-token='" & Val(Appt(0)("APN_FROMTOKEN") & "") & "'"
                                             sBgndCls = sBgndCls & " data-totoken='" & Val(Appt(0)("APN_TOTOKEN") & "") & "'"
                                             sBgndCls = sBgndCls & " data-session='" & dr("cs_code") & "'"
@@ -331,7 +331,7 @@ Partial Class AjaxRequest
                                             End If
 
                                             sImg = sImg & "<span class='AppTime'>" & t & "</span> - "
-                                            sImg = sImg & HttpUtility.HtmlEncode(StrConv(Appts(0)("ApBk_PtName"), VbStrConv.ProperCase))
+                                            sImg = sImg & HttpUtility.HtmlEncode(StrConv(Appts(0)("ApBk_PtName") & "", VbStrConv.ProperCase))
                                             If ShowApproxDuration = 1 Then
                                                 Dim ApboDuration As Integer = 0
                                                 Dim Dod_Con_startdtString As String = ""
