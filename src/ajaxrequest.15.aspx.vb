@@ -88,7 +88,7 @@ Partial Public Class AjaxRequest
                 Else
                     sbHTML.AppendLine("<td></td>")
                 End If
-                sbHTML.AppendLine("<td>" & dr("PT_NO") & "</td>")
+                sbHTML.AppendLine("<td>" & System.Web.HttpUtility.HtmlEncode(dr("PT_NO").ToString()) & "</td>")
 
                 sbHTML.AppendLine("<td style='font-weight:bold;vertical-align:middle;' class='PInfoTd' valign='middle'>")
                 If IsDBNull(dr("PATIENTPHOTO")) Then
@@ -96,7 +96,7 @@ Partial Public Class AjaxRequest
                 Else
                     sbHTML.AppendLine("<img src='" + oHSettingsDto.WebImagePath + "/PatientPhoto/" & dr("PATIENTPHOTO") & "' style='width:20px;vertical-align: middle;' id='imgPatient'/>")
                 End If
-                sbHTML.AppendLine("<span class='spnPatientName'>" & dr("sac_alias").ToString().Replace(".", "") & ". " & dr("PATIENTNAME") & "</span></td>")
+                sbHTML.AppendLine("<span class='spnPatientName'>" & System.Web.HttpUtility.HtmlEncode(dr("sac_alias").ToString().Replace(".", "")) & ". " & System.Web.HttpUtility.HtmlEncode(dr("PATIENTNAME").ToString()) & "</span></td>")
 
                 sPatAge = ""
                 If Not IsDBNull(dr("PTN_YEARAGE")) AndAlso dr("PTN_YEARAGE") > 0 Then
@@ -112,11 +112,11 @@ Partial Public Class AjaxRequest
                 sbHTML.AppendLine("<td>" + sPatAge + " / " + GetGender(dr("PTC_SEX")) + "</td>")
 
 
-                sbHTML.AppendLine("<td>" & dr("EAC_BED") & "</td>")
+                sbHTML.AppendLine("<td>" & System.Web.HttpUtility.HtmlEncode(dr("EAC_BED").ToString()) & "</td>")
 
 
-                sbHTML.AppendLine("<td>" & dr("Nationality") & "</td>")
-                sbHTML.AppendLine("<td>" & dr("DOC_NAME") & "</td>")
+                sbHTML.AppendLine("<td>" & System.Web.HttpUtility.HtmlEncode(dr("Nationality").ToString()) & "</td>")
+                sbHTML.AppendLine("<td>" & System.Web.HttpUtility.HtmlEncode(dr("DOC_NAME").ToString()) & "</td>")
                 If IsDBNull(dr("EAD_DISC")) Then
                     sbHTML.AppendLine("<td>Admitted</td>")
                 Else
