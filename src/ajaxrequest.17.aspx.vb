@@ -135,10 +135,12 @@ Partial Class AjaxRequest
                     strBuild.AppendLine("</tbody>")
                 End If
             End If
-            ' An exception before this point is caught with no logging, so the response stays
+            ' An exception before this point is caught and logged, so the response stays
             ' empty.
             Response.Write(strBuild.ToString)
         Catch ex As Exception
+            Dim GenFunctions As New GenFunction
+            GenFunctions.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             ' Runs on success and after a caught exception.
             DataT.Dispose()
