@@ -210,10 +210,11 @@ Partial Public Class AjaxRequest
             If dt.Rows.Count > 0 Then sbItems.AppendLine("</Ul>")
 
             ' The response is written only after every row has been built. Any exception before
-            ' this point means nothing is written, because the Catch is empty.
+            ' this point means nothing is written, and the Catch logs the exception.
             Response.Write(sbItems.ToString())
 
         Catch ex As Exception
+            oGF.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             dt.Dispose()
         End Try
@@ -234,7 +235,7 @@ Partial Public Class AjaxRequest
 
         Try
             bFavourite = Not (bFavourite)
-            ' sFilter must not be Nothing here. Otherwise the exception is swallowed and nothing
+            ' sFilter must not be Nothing here. Otherwise the exception is logged and nothing
             ' is written.
             sFilter = sFilter.ToUpper()
             ' Request("Pt_no") must be present, or ToString throws and the list is empty.
@@ -264,6 +265,7 @@ Partial Public Class AjaxRequest
             Response.Write(sbItems.ToString())
 
         Catch ex As Exception
+            oGF.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             dt.Dispose()
         End Try
