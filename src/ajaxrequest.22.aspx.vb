@@ -266,9 +266,9 @@ Partial Public Class AjaxRequest
                 sCtrlId = Request("ctrlId")
 
                 If sCtrlId <> "" Then
-                    str.AppendLine("<li><a href=""javascript:InsertUName('" & dr("UserName") & "','" & JsAttrArg(sCtrlId) & "','" & dr("Usercode") & "');"">" & GenFunction.HighlightWord(dr("Username").ToString(), sWord, "") & "</a></li>")
+                    str.AppendLine("<li><a href=""javascript:InsertUName('" & JsAttrArg(dr("UserName").ToString()) & "','" & JsAttrArg(sCtrlId) & "','" & dr("Usercode") & "');"">" & GenFunction.HighlightWord(dr("Username").ToString(), sWord, "") & "</a></li>")
                 Else
-                    str.AppendLine("<li><a href=""javascript:InsertUName('" & dr("UserName") & "','" & dr("Usercode") & "');"">" & GenFunction.HighlightWord(dr("Username").ToString(), sWord, "") & "</a></li>")
+                    str.AppendLine("<li><a href=""javascript:InsertUName('" & JsAttrArg(dr("UserName").ToString()) & "','" & dr("Usercode") & "');"">" & GenFunction.HighlightWord(dr("Username").ToString(), sWord, "") & "</a></li>")
                 End If
             Next
 
