@@ -80,7 +80,7 @@ Partial Public Class AjaxRequest
                 Next
                 sLNKText = sLNKText.Replace("<<", "<span style='color:red'>")
                 sLNKText = sLNKText.Replace(">>", "</span>")
-                svHTML.AppendLine("<li><a title=""" + dr("PAC_DESC").ToString.Replace("'", "") + """ href=""javascript:InsertPOA('" + dr("PA_CODE").ToString.Trim + "','" + dr("PAC_DESC").ToString.Trim + "','" + JsArg(txtID).Replace("%", "%25") + "','" + JsArg(hdnID).Replace("%", "%25") + "','" + sPOAcode + "','" + JsArg(hdnTXT).Replace("%", "%25") + "');"">" + sLNKText + "</a></li>")
+                svHTML.AppendLine("<li><a title=""" + HttpUtility.HtmlAttributeEncode(dr("PAC_DESC").ToString.Replace("'", "")) + """ href=""javascript:InsertPOA('" + dr("PA_CODE").ToString.Trim + "','" + JsArg(dr("PAC_DESC").ToString.Trim).Replace("%", "%25") + "','" + JsArg(txtID).Replace("%", "%25") + "','" + JsArg(hdnID).Replace("%", "%25") + "','" + sPOAcode + "','" + JsArg(hdnTXT).Replace("%", "%25") + "');"">" + sLNKText + "</a></li>")
             Next
 
             If DtPoaList.Rows.Count > 0 Then
@@ -88,6 +88,7 @@ Partial Public Class AjaxRequest
             End If
             Response.Write(svHTML.ToString)
         Catch ex As Exception
+            GenFun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
         Finally
             DtPoaList.Dispose()
         End Try
