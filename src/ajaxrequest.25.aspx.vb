@@ -66,8 +66,8 @@ Partial Class AjaxRequest
                 sb_html.AppendLine("src='../Img/nophoto.png'")
             End If
             sb_html.AppendLine("style='padding: 4px;border-color: rgb(168, 168, 168);margin-bottom: 5px;height:88px;float:left; margin-right:10px' align='middle'>")
-            sb_html.AppendLine("<div id='lblPatId' style='color: rgb(255, 0, 41);'>" & ds.Rows(0)("PT_NO") & "</div>")
-            sb_html.AppendLine("  <div id='lblPatName' style='font-weight: bold;white-space: initial;width:100%;'>" & StrConv(ds.Rows(0)("PTC_TITLE").ToString.Replace(".", "") & ". " & ds.Rows(0)("PTC_PTNAME"), vbProperCase) & " </div>")
+            sb_html.AppendLine("<div id='lblPatId' style='color: rgb(255, 0, 41);'>" & HttpUtility.HtmlEncode(ds.Rows(0)("PT_NO").ToString()) & "</div>")
+            sb_html.AppendLine("  <div id='lblPatName' style='font-weight: bold;white-space: initial;width:100%;'>" & HttpUtility.HtmlEncode(StrConv(ds.Rows(0)("PTC_TITLE").ToString.Replace(".", "") & ". " & ds.Rows(0)("PTC_PTNAME"), vbProperCase)) & " </div>")
             'patdob
             If IsDBNull(ds.Rows(0)("PTD_DOB")) = False Then
                 sb_html.AppendLine(" <div id='lblPatDOB'>" & GetGender(ds.Rows(0)("PTC_SEX")) & ", " & objgenfunc.GetDateString(ds.Rows(0)("PTD_DOB"), "dd/MM/yyyy") & "</div>")
@@ -76,7 +76,7 @@ Partial Class AjaxRequest
             End If
             'Patage
             sb_html.AppendLine(" <div id='lblPatAge'>" & patientage & "</div>")
-            sb_html.AppendLine("<div id='lblPatContact' style=''>" & ds.Rows(0)("PTC_MOBILE").ToString() & "</div>   ")
+            sb_html.AppendLine("<div id='lblPatContact' style=''>" & HttpUtility.HtmlEncode(ds.Rows(0)("PTC_MOBILE").ToString()) & "</div>   ")
 
             If Request("IPNO") <> "" Then
                 sb_html.AppendLine("<div id='lbladmit' style='color:Green;text-transform: uppercase;font-weight:bold;'>Admitted Patient</div>   ")
@@ -170,11 +170,11 @@ Partial Class AjaxRequest
             End If
             If Request("ctrlId") <> "" Then
                 For Each dRow As DataRow In ds.Rows
-                    sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & dRow("DocName").ToString().Replace("'", "\'") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & dRow("DoCode") & "');"">" & GenFunction.HighlightWord(dRow("DocName").ToString(), sWord) & "</a></li>")
+                    sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dRow("DocName").ToString())) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & dRow("DoCode") & "');"">" & GenFunction.HighlightWord(dRow("DocName").ToString(), sWord) & "</a></li>")
                 Next
             Else
                 For Each dRow As DataRow In ds.Rows
-                    sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & dRow("DocName").ToString().Replace("'", "\'") & "','" & dRow("DoCode") & "');"">" & GenFunction.HighlightWord(dRow("DocName").ToString(), sWord) & "</a></li>")
+                    sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dRow("DocName").ToString())) & "','" & dRow("DoCode") & "');"">" & GenFunction.HighlightWord(dRow("DocName").ToString(), sWord) & "</a></li>")
                 Next
             End If
 
@@ -204,17 +204,17 @@ Partial Class AjaxRequest
                 sql = " DOC_NAME like '%" & sWord.ToUpper.Replace("'", "''") & "%'"
             End If
             ds_doc = objBAL.GetDatatable(sql)
-            ds_doc = ds_doc.Select("Active='Yes'").CopyToDataTable
+            ds_doc = If(ds_doc.Select("Active='Yes'").Length > 0, ds_doc.Select("Active='Yes'").CopyToDataTable, ds_doc.Clone())
             If (ds_doc.Rows.Count > 0) Then
                 sb_html.AppendLine("<Ul>")
             End If
             If Request("ctrlId") <> "" Then
                 For Each drow_new In ds_doc.Rows
-                    sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow_new("DocName").ToString().Replace("'", "\'") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & drow_new("DoCode") & "');"">" & GenFunction.HighlightWord(drow_new("DocName").ToString(), sWord) & "</a></li>")
+                    sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(drow_new("DocName").ToString())) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & drow_new("DoCode") & "');"">" & GenFunction.HighlightWord(drow_new("DocName").ToString(), sWord) & "</a></li>")
                 Next
             Else
                 For Each drow_new_noeditng In ds_doc.Rows
-                    sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow_new_noeditng("DocName").ToString().Replace("'", "\'") & "','" & drow_new_noeditng("DoCode") & "');"">" & GenFunction.HighlightWord(drow_new_noeditng("DocName").ToString(), sWord) & "</a></li>")
+                    sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(drow_new_noeditng("DocName").ToString())) & "','" & drow_new_noeditng("DoCode") & "');"">" & GenFunction.HighlightWord(drow_new_noeditng("DocName").ToString(), sWord) & "</a></li>")
                 Next
             End If
 
@@ -248,12 +248,12 @@ Partial Class AjaxRequest
                 If Request("ctrlId") <> "" Then
                     For Each drow_new As DataRow In ds_doc.Rows
 
-                        sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow_new("Doc_name").ToString().Replace("'", "\'") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & drow_new("Do_Code") & "');"">" & GenFunction.HighlightWord(drow_new("Doc_Name").ToString(), sWord) & "</a></li>")
+                        sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(drow_new("Doc_name").ToString())) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & drow_new("Do_Code") & "');"">" & GenFunction.HighlightWord(drow_new("Doc_Name").ToString(), sWord) & "</a></li>")
 
                     Next
                 Else
                     For Each drow_new_noeditng As DataRow In ds_doc.Rows
-                        sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow_new_noeditng("Doc_name").ToString().Replace("'", "\'") & "','" & drow_new_noeditng("Do_Code") & "');"">" & GenFunction.HighlightWord(drow_new_noeditng("Doc_Name").ToString(), sWord) & "</a></li>")
+                        sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(drow_new_noeditng("Doc_name").ToString())) & "','" & drow_new_noeditng("Do_Code") & "');"">" & GenFunction.HighlightWord(drow_new_noeditng("Doc_Name").ToString(), sWord) & "</a></li>")
                     Next
                 End If
 
@@ -306,12 +306,12 @@ Partial Class AjaxRequest
                 If Request("ctrlId") <> "" Then
                     For Each drow_new As DataRow In ds_doc.Rows
 
-                        sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow_new("DocName").ToString().Replace("'", "\'") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & drow_new("DoCode") & "');"">" & GenFunction.HighlightWord(drow_new("DocName").ToString(), sWord) & "</a></li>")
+                        sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(drow_new("DocName").ToString())) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & drow_new("DoCode") & "');"">" & GenFunction.HighlightWord(drow_new("DocName").ToString(), sWord) & "</a></li>")
 
                     Next
                 Else
                     For Each drow_new_noeditng As DataRow In ds_doc.Rows
-                        sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow_new_noeditng("DocName").ToString().Replace("'", "\'") & "','" & drow_new_noeditng("DoCode") & "');"">" & GenFunction.HighlightWord(drow_new_noeditng("DocName").ToString(), sWord) & "</a></li>")
+                        sb_html.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(drow_new_noeditng("DocName").ToString())) & "','" & drow_new_noeditng("DoCode") & "');"">" & GenFunction.HighlightWord(drow_new_noeditng("DocName").ToString(), sWord) & "</a></li>")
                     Next
                 End If
 
