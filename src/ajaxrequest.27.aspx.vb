@@ -237,7 +237,7 @@ Partial Public Class AjaxRequest
                 output.AppendLine("<Ul>")
             End If
             For Each drow As DataRow In dtMedDirHDR.Rows
-                output.AppendLine("<li><a href=""javascript:InsertMedCategory('" & drow("MEDCATDESC") & "','" & drow("MEDCATCODE") & "');"">" & GenFunction.HighlightWord(drow("MEDCATDESC").ToString(), sWord, "") & "</a></li>")
+                output.AppendLine("<li><a href=""javascript:InsertMedCategory('" & JsArg(drow("MEDCATDESC")) & "','" & drow("MEDCATCODE") & "');"">" & GenFunction.HighlightWord(drow("MEDCATDESC").ToString(), sWord, "") & "</a></li>")
             Next
             If dtMedDirHDR.Rows.Count > 0 Then
                 output.AppendLine("</Ul>")
