@@ -172,6 +172,7 @@ Partial Public Class AjaxRequest
                             strreturn.AppendLine("</tr>")
                             ' lastdate is updated for every row, including rows with no content.
                             lastdate = CDate(dtphyTherapy.Rows(i)("PHY_RESULTDATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
+                            bFlg = If(IsDBNull(dtphyTherapy.Rows(i)("sessioncode")), 0, CInt(dtphyTherapy.Rows(i)("sessioncode")))
                             var = 0
 
                         Next
@@ -259,10 +260,8 @@ Partial Public Class AjaxRequest
                             End If
                             strreturn.AppendLine("</tr>")
                             lastdate = CDate(dtphyTherapy.Rows(i)("PHY_RESULTDATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
-                            ' Assigning the session code to an Integer requires the column to be
-                            ' non-null here. A DBNull value would throw and send the failure text
-                            ' instead of the fragment.
-                            lastsession = dtphyTherapy.Rows(i)("sessioncode")
+                            ' A null session code is tracked as 0, meaning no session.
+                            lastsession = If(IsDBNull(dtphyTherapy.Rows(i)("sessioncode")), 0, CInt(dtphyTherapy.Rows(i)("sessioncode")))
                             var = 0
                         Next
                         If flag = 1 Then
