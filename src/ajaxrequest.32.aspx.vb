@@ -86,7 +86,7 @@ Partial Public Class AjaxRequest
             Else
                 sPhyTreatment = ""
             End If
-            sPhyTreatment = ScriptLiteral(sPhyTreatment.Replace(vbCrLf, vbLf))
+            sPhyTreatment = ScriptLiteral(HttpUtility.HtmlEncode(sPhyTreatment.Replace(vbCrLf, vbLf)))
             sbHtml.AppendLine(" $('#txtTreatment').html('" & sPhyTreatment & "');")
 
             If dtTable.Rows.Count = 0 Then
@@ -112,7 +112,7 @@ Partial Public Class AjaxRequest
 
                 sbHtml.AppendLine(" $('#txtDiagnosis').text('');")
 
-                sDiagnosis = Regex.Replace(sDiagnosis, "[^A-Za-z0-9\-/#()]", "")
+                sDiagnosis = ScriptLiteral(sDiagnosis)
                 sbHtml.AppendLine(" $('#txtDiagnosis').text('" & sDiagnosis & "');")
 
             Else
@@ -137,7 +137,7 @@ Partial Public Class AjaxRequest
                     End If
                     sProcedure = sProcedure & ","
                 Next
-                sProcedure = Regex.Replace(sProcedure, "[^A-Za-z0-9\-/#(),]", "")
+                sProcedure = ScriptLiteral(HttpUtility.HtmlEncode(sProcedure))
                 sbHtml.AppendLine(" $('#txtProcedures').html('" & sProcedure & "');")
 
                 sbHtml.AppendLine("$('#txtProcedures').html( $('#txtProcedures').html().split(',').join('\n'));")

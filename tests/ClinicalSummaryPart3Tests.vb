@@ -133,8 +133,8 @@ Public Class ClinicalSummaryPart3Tests
             Assert.Contains("<td>Start Date:</td><td><b>01/10/2026</b></td>", answer)
             Assert.Contains("<td> End Date:</td><td><b>20/10/2026</b></td>", answer)
             Assert.Contains("$('#txtTreatment').html('Back exercises');", answer)
-            Assert.Contains("$('#txtDiagnosis').text('Lowbackpain(chronic)');", answer)
-            Assert.Contains("$('#txtProcedures').html('TENS(20min),');", answer)
+            Assert.Contains("$('#txtDiagnosis').text('Low back pain(chronic),');", answer)
+            Assert.Contains("$('#txtProcedures').html('TENS(20 min),');", answer)
         End Using
     End Sub
 
