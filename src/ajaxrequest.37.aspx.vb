@@ -124,7 +124,6 @@ Partial Public Class AjaxRequest
                         End If
 
                         sb.AppendLine("" & strsbedpat & " </td></tr>")
-                        sb.AppendLine("</td></tr>")
                     End If
                 Else
                     sb.AppendLine("<tr class='trclass'tabindex='" & count & "'><td data-bedcode='" & HtmlText(_dr("BD_CODE")) & "' data-sharedbed='" & HtmlText(_dr("BDC_SHAREDBED")) & "' data-multioccup='" & multioccup & "' data-roomcategory='" & HtmlText(_dr("Room_Category")) & "' data-roomtype='" & HtmlText(_dr("Room_TypeCode")) & "' data-ShareZero='" & dtSharebedzero & "' data-ICU='" & HtmlText(_dr("ICU")) & "' data-CATGCHNGE='" & HtmlText(_dr("BDC_ALLOWCATGCHANGE")) & "' data-SHAREDROOMTYPE='" & HtmlText(_dr("RMC_SHAREDROOMTYPE")) & "'>" & HtmlText(_dr("Bed_Number")) & "</td><td>" & HtmlText(_dr("Ward")) & "</td><td>" & HtmlText(_dr("Room_Type")) & " " & strsbedpat & " </td>")
