@@ -301,7 +301,7 @@ Partial Public Class AjaxRequest
             Dim genFunObj As New GenFunction
             genFunObj.AddToLogFile("Method : " + MethodBase.GetCurrentMethod().Name + " , Exception: " & ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
-            dt.Dispose()
+            If dt IsNot Nothing Then dt.Dispose()
         End Try
     End Sub
     Sub Laundry_DocNumbers(ByVal type As String, ByVal DEPTnsName As String, ByVal ProcessDate As String, Optional ByVal sFilter As String = " ")
@@ -406,7 +406,7 @@ Partial Public Class AjaxRequest
             Dim genFunObj As New GenFunction
             genFunObj.AddToLogFile("Method : " + MethodBase.GetCurrentMethod().Name + " , Exception: " & ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
-            dt.Dispose()
+            If dt IsNot Nothing Then dt.Dispose()
         End Try
     End Sub
     ''' <summary>
