@@ -335,11 +335,11 @@ Partial Public Class AjaxRequest
                                             If (nAppDuration > 1) Then
                                                 ' The token moves n - 1 here on top of the increment
                                                 ' made before the block check, n in all. The serial
-                                                ' moves n. A single-slot block advances neither the
-                                                ' serial nor anything beyond that one token.
+                                                ' moves n. A single-slot block advances the serial
+                                                ' by one and the token by nothing beyond that one.
                                                 nCurTokenNo = nCurTokenNo + nAppDuration - 1
-                                                nSerialNo = nSerialNo + nAppDuration
                                             End If
+                                            nSerialNo = nSerialNo + nAppDuration
                                             dataformat = ""
                                         ElseIf ((dSelTime >= eachData("BreakStartTime")) And (dSelTime < eachData("BreakEndTime"))) Then
                                             nAppDurtn = DateAndTime.DateDiff(DateInterval.Minute, CDate(eachData("BreakStartTime")), CDate(eachData("BreakEndTime")),
@@ -504,7 +504,7 @@ Partial Public Class AjaxRequest
                                                             ' between must stay HTML-encoded.
                                                             dataformat = dataformat & " title='" & dSelTime.ToString("HH:mm", CultureInfo.InvariantCulture) & " - " & HttpUtility.HtmlEncode(drDoc("ApBk_PtNo").ToString()) & " - " &
                                                                              HttpUtility.HtmlEncode(StrConv(drDoc("ApBk_PtName") & "", vbProperCase))
-                                                            dataformat = dataformat & " " & HttpUtility.HtmlEncode(StrConv(dr(0)("APBK_PTADDRESS").ToString(), vbProperCase)) & ""
+                                                            dataformat = dataformat & " " & HttpUtility.HtmlEncode(StrConv(drDoc("APBK_PTADDRESS").ToString(), vbProperCase)) & ""
 
                                                             sTeleConsultMsg = ""
                                                             If Not IsDBNull(drDoc("NSC_Alias")) Then
@@ -543,18 +543,18 @@ Partial Public Class AjaxRequest
                                                             ElseIf drDoc("ApBk_AppConfirm") = "Y" Then
                                                                 sTeleConsultMsg = "<img src='img/confirm.png' border='0'  class='Confirmed' />"
                                                             End If
-                                                            If dr(0)("VSC_FOLLOWUP") = "Y" Then
+                                                            If drDoc("VSC_FOLLOWUP") = "Y" Then
                                                                 sTeleConsultMsg = sTeleConsultMsg & "<img src='Img/followup.png' border='0'   class='FollowUP' />"
                                                             End If
 
-                                                            If dr(0)("ADC_TELECONSULT") = "Y" Then
+                                                            If drDoc("ADC_TELECONSULT") = "Y" Then
                                                                 sTeleConsultMsg = sTeleConsultMsg & "<img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' />"
                                                             End If
-                                                            If dr(0)("ADC_APPTYPE").ToString() = "P" Then
+                                                            If drDoc("ADC_APPTYPE").ToString() = "P" Then
                                                                 sTeleConsultMsg = sTeleConsultMsg & "<img src='Img/Phone.png' title='Phone Booking' border='0'   class='PhoneBook' />"
                                                             End If
 
-                                                            If dr(0)("ADC_CONSULTFEE") = "Y" Then
+                                                            If drDoc("ADC_CONSULTFEE") = "Y" Then
                                                                 sTeleConsultMsg = sTeleConsultMsg & "<img src='Img/FullRefund.png' border='0'  style='margin-top: 5px;float:left;' class='FeeCollected' />"
 
                                                             End If
@@ -563,10 +563,10 @@ Partial Public Class AjaxRequest
                                                             If (IsDBNull(drDoc("ApBk_PtNo"))) Or drDoc("ApBk_PtNo").ToString().Trim() = "" Then
                                                                 sTeleConsultMsg = sTeleConsultMsg & "<img src='img/add_fd.png' border='0'    class='NewPatient' />"
                                                             End If
-                                                            If Not IsDBNull(dr(0)("pttype")) Then
-                                                                If dr(0)("pttype") = "VI" Then
+                                                            If Not IsDBNull(drDoc("pttype")) Then
+                                                                If drDoc("pttype") = "VI" Then
                                                                     sTeleConsultMsg = sTeleConsultMsg & "<img src='img/vip.png' border='0' style='margin-top: 0%;float:left;' class='ImgVIP' />"
-                                                                ElseIf dr(0)("pttype") = "VV" Then
+                                                                ElseIf drDoc("pttype") = "VV" Then
                                                                     sTeleConsultMsg = sTeleConsultMsg & "<img src='img/vvip.png' border='0'  style='margin-top: 0%;float:left;' class='ImgVVIP'   />"
                                                                 End If
                                                             End If
@@ -590,13 +590,13 @@ Partial Public Class AjaxRequest
                                                             If drDoc("ApBk_PtNo").ToString() <> "" Then
                                                                 sTeleConsultMsg = sTeleConsultMsg & "<span class='Apptno' style='font-weight:bold;'>" & HttpUtility.HtmlEncode(drDoc("ApBk_PtNo").ToString()) & "</span> - "
                                                             End If
-                                                            sTeleConsultMsg = sTeleConsultMsg & HttpUtility.HtmlEncode(StrConv(drDoc("ApBk_PtName"), vbProperCase))
+                                                            sTeleConsultMsg = sTeleConsultMsg & HttpUtility.HtmlEncode(StrConv(drDoc("ApBk_PtName") & "", vbProperCase))
 
                                                             ' The address goes into the cell only when fewer
                                                             ' than 4 columns share the width. It is always in
                                                             ' the tooltip.
                                                             If (nDisplayCount < 4) Then
-                                                                sTeleConsultMsg = sTeleConsultMsg & "<span class='ApAddress'>, " & HttpUtility.HtmlEncode(StrConv(dr(0)("APBK_PTADDRESS").ToString(), vbProperCase)) & "</span>"
+                                                                sTeleConsultMsg = sTeleConsultMsg & "<span class='ApAddress'>, " & HttpUtility.HtmlEncode(StrConv(drDoc("APBK_PTADDRESS").ToString(), vbProperCase)) & "</span>"
                                                             End If
                                                             If Not IsDBNull(drDoc("NSC_Alias")) Then
                                                                 sTeleConsultMsg = sTeleConsultMsg & " |[NS- " & HttpUtility.HtmlEncode(drDoc("NSC_Alias").ToString()) & "]"
@@ -813,17 +813,17 @@ Partial Public Class AjaxRequest
                                                                 ElseIf drDoc("ApBk_AppConfirm") = "Y" Then
                                                                     sTeleConsultMsg = "<img src='img/confirm.png' border='0'  class='Confirmed' />"
                                                                 End If
-                                                                If dr(0)("VSC_FOLLOWUP") = "Y" Then
+                                                                If drDoc("VSC_FOLLOWUP") = "Y" Then
                                                                     sTeleConsultMsg = sTeleConsultMsg & "<img src='Img/followup.png' border='0'   class='FollowUP'  />"
                                                                 End If
 
-                                                                If dr(0)("ADC_TELECONSULT") = "Y" Then
+                                                                If drDoc("ADC_TELECONSULT") = "Y" Then
                                                                     sTeleConsultMsg = sTeleConsultMsg & "<img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' />"
                                                                 End If
-                                                                If dr(0)("ADC_APPTYPE").ToString() = "P" Then
+                                                                If drDoc("ADC_APPTYPE").ToString() = "P" Then
                                                                     sTeleConsultMsg = sTeleConsultMsg & "<img src='Img/Phone.png' title='Phone Booking' border='0'   class='PhoneBook' />"
                                                                 End If
-                                                                If dr(0)("ADC_CONSULTFEE") = "Y" Then
+                                                                If drDoc("ADC_CONSULTFEE") = "Y" Then
                                                                     sTeleConsultMsg = sTeleConsultMsg & "<img src='Img/FullRefund.png' border='0'   style='margin-top: 5px;float:left;' class='FeeCollected' />"
                                                                 End If
 
@@ -831,10 +831,10 @@ Partial Public Class AjaxRequest
                                                                     sTeleConsultMsg = sTeleConsultMsg & "<img src='img/add_fd.png' border='0'    class='Confirmed NewPatient' />"
                                                                 End If
 
-                                                                If Not IsDBNull(dr(0)("pttype")) Then
-                                                                    If dr(0)("pttype") = "VI" Then
+                                                                If Not IsDBNull(drDoc("pttype")) Then
+                                                                    If drDoc("pttype") = "VI" Then
                                                                         sTeleConsultMsg = sTeleConsultMsg & "<img src='img/vip.png' border='0' style='margin-top: 0%;float:left;' class='ImgVip' />"
-                                                                    ElseIf dr(0)("pttype") = "VV" Then
+                                                                    ElseIf drDoc("pttype") = "VV" Then
                                                                         sTeleConsultMsg = sTeleConsultMsg & "<img src='img/vvip.png' border='0'  style='margin-top: 0%;float:left;' class='ImgVVIP'   />"
                                                                     End If
                                                                 End If
@@ -853,7 +853,7 @@ Partial Public Class AjaxRequest
                                                                 Else
                                                                     sTeleConsultMsg = sTeleConsultMsg & "<span class='AppTime'>" & dSelTime.ToString("hh:mm tt", CultureInfo.InvariantCulture) & "</span> - "
                                                                 End If
-                                                                sTeleConsultMsg = sTeleConsultMsg & HttpUtility.HtmlEncode(StrConv(drDoc("ApBk_PtName"), vbProperCase))
+                                                                sTeleConsultMsg = sTeleConsultMsg & HttpUtility.HtmlEncode(StrConv(drDoc("ApBk_PtName") & "", vbProperCase))
 
                                                                 If Not IsDBNull(drDoc("NSC_Alias")) Then
                                                                     sTeleConsultMsg = sTeleConsultMsg & " |[NS- " & HttpUtility.HtmlEncode(drDoc("NSC_Alias").ToString()) & "]"
