@@ -65,6 +65,7 @@ Partial Public Class AjaxRequest
         Dim expirylimit As Integer = 0
         Dim ExpiryDate_diff As Integer = 0
         ExpiryDate_Str = ""
+        Try
         ' An empty date leaves ProcessDate unset, and the loop then emits the short two-argument
         ' link.
         If processDateStr.Trim().Length > 0 Then
@@ -76,7 +77,6 @@ Partial Public Class AjaxRequest
             ProcessDate = System.Convert.ToDateTime(processDateStr, dtfi)
 
         End If
-        Try
             dt = objBloodBankBLL.GetBloodComponents(sWord)
             ' Fetched once per request, so every component row offers the same next bag number.
             NextBagno = objBloodBankBLL.GetNextComponentBloodBagNo(Trim(Session("HoCode")))
