@@ -42,7 +42,7 @@ Partial Public Class AjaxRequest
             If oDtExtraFoodTypeList.Rows.Count > 0 Then
                 sbExtraFoodType.AppendLine("<Ul>")
                 For Each dr As DataRow In oDtExtraFoodTypeList.Rows
-                    sbExtraFoodType.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertExtraFoodTypeList('" & dr.Item("FdDesc") & "','" & dr.Item("FdCode") & "','" & strAllow & "');"">" & GenFunction.HighlightWord(dr.Item("FdDesc").ToString(), Searchval, "") & "<span style='color:gray;margin-left: 7px;'>(" & GenFunction.HighlightWord(dr.Item("FdAlias").ToString(), Searchval, "") & ")</span></a></li>")
+                    sbExtraFoodType.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertExtraFoodTypeList('" & EncodeScriptArgument(dr.Item("FdDesc").ToString()) & "','" & EncodeScriptArgument(dr.Item("FdCode").ToString()) & "','" & strAllow & "');"">" & GenFunction.HighlightWord(dr.Item("FdDesc").ToString(), Searchval, "") & "<span style='color:gray;margin-left: 7px;'>(" & GenFunction.HighlightWord(dr.Item("FdAlias").ToString(), Searchval, "") & ")</span></a></li>")
                 Next
                 sbExtraFoodType.AppendLine("</Ul>")
             Else
@@ -113,11 +113,11 @@ Partial Public Class AjaxRequest
             If oDT.Rows.Count > 0 Then
                 sbInOut.AppendLine("<Ul>")
                 For Each dr As DataRow In oDT.Rows
-                    If Not dr.Item("IN_DOUBLEVERIFICATION") Is Nothing AndAlso dr.Item("IN_DOUBLEVERIFICATION") = "Y" Then
+                    If Not IsDBNull(dr.Item("IN_DOUBLEVERIFICATION")) AndAlso dr.Item("IN_DOUBLEVERIFICATION") = "Y" Then
                         strDoubleVerify = " <span style='color:red;font-size: 10px;'>(Verification Required)</span>"
-                        sbInOut.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertInOutList('" & dr.Item("ITEM") & "','" & dr.Item("IT_NO") & "','" & dr.Item("IN_DOUBLEVERIFICATION") & "');"">" & GenFunction.HighlightWord(dr.Item("ITEM").ToString(), Searchval, "") & " " & strDoubleVerify & "</a></li>")
+                        sbInOut.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertInOutList('" & EncodeScriptArgument(dr.Item("ITEM").ToString()) & "','" & EncodeScriptArgument(dr.Item("IT_NO").ToString()) & "','" & EncodeScriptArgument(dr.Item("IN_DOUBLEVERIFICATION").ToString()) & "');"">" & HighlightedText(dr.Item("ITEM"), Searchval) & " " & strDoubleVerify & "</a></li>")
                     Else
-                        sbInOut.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertInOutList('" & dr.Item("ITEM") & "','" & dr.Item("IT_NO") & "','" & dr.Item("IN_DOUBLEVERIFICATION") & "');"">" & GenFunction.HighlightWord(dr.Item("ITEM").ToString(), Searchval, "") & "</a></li>")
+                        sbInOut.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertInOutList('" & EncodeScriptArgument(dr.Item("ITEM").ToString()) & "','" & EncodeScriptArgument(dr.Item("IT_NO").ToString()) & "','" & EncodeScriptArgument(dr.Item("IN_DOUBLEVERIFICATION").ToString()) & "');"">" & HighlightedText(dr.Item("ITEM"), Searchval) & "</a></li>")
                     End If
                 Next
                 sbInOut.AppendLine("</Ul>")
@@ -154,7 +154,7 @@ Partial Public Class AjaxRequest
             If oDT.Rows.Count > 0 Then
                 sbInOut.AppendLine("<Ul>")
                 For Each dr As DataRow In oDT.Rows
-                    sbInOut.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertInOutList('" & dr.Item("ITEM") & "','" & dr.Item("IT_NO") & "','" & strFillField.Trim.ToUpper & "');"">" & GenFunction.HighlightWord(dr.Item("ITEM").ToString(), Searchval, "") & "</a></li>")
+                    sbInOut.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertInOutList('" & EncodeScriptArgument(dr.Item("ITEM").ToString()) & "','" & dr.Item("IT_NO") & "','" & strFillField.Trim.ToUpper & "');"">" & HighlightedText(dr.Item("ITEM"), Searchval) & "</a></li>")
                 Next
                 sbInOut.AppendLine("</Ul>")
             Else
