@@ -45,7 +45,8 @@ Partial Class AjaxRequest
 
         'get user name
         dtUserName = objUserBLL.GetDatatable("")
-        Dim LockedBy As Object = dtUserName.Select("[UserCode]='" & objradio.UserCode & "'")(0)("UserName")
+        Dim drUser() As DataRow = dtUserName.Select("[UserCode]='" & objradio.UserCode & "'")
+        Dim LockedBy As Object = If(drUser.Length > 0, drUser(0)("UserName"), "")
 
         If (dtpatient IsNot Nothing) AndAlso (dtpatient.Rows.Count > 0) Then
             dobDate = If(IsDBNull(dtpatient.Rows(0)("PTD_DOB")), Date.Today, dtpatient.Rows(0)("PTD_DOB"))
@@ -61,6 +62,14 @@ Partial Class AjaxRequest
             End If
 
             diffDays = DateDiff(Microsoft.VisualBasic.DateInterval.Day, (dobDate.AddYears(diffyear)).AddMonths(diffMonth), Date.Today)
+            If (diffDays < 0) Then
+                diffMonth = diffMonth - 1
+                If (diffMonth < 0) Then
+                    diffyear = diffyear - 1
+                    diffMonth = diffMonth + 12
+                End If
+                diffDays = DateDiff(Microsoft.VisualBasic.DateInterval.Day, (dobDate.AddYears(diffyear)).AddMonths(diffMonth), Date.Today)
+            End If
 
             strDob = ""
             If (dtpatient IsNot Nothing) AndAlso (dtpatient.Rows.Count > 0) Then
@@ -172,7 +181,8 @@ Partial Class AjaxRequest
 
         'get user name
         dtUserName = objUserBLL.GetDatatable("")
-        Dim LockedBy As Object = dtUserName.Select("[UserCode]='" & objAyrevdaDTO.UserCode & "'")(0)("UserName")
+        Dim drUser() As DataRow = dtUserName.Select("[UserCode]='" & objAyrevdaDTO.UserCode & "'")
+        Dim LockedBy As Object = If(drUser.Length > 0, drUser(0)("UserName"), "")
         If (dtpatient IsNot Nothing) AndAlso (dtpatient.Rows.Count > 0) Then
             dobDate = If(IsDBNull(dtpatient.Rows(0)("PTD_DOB")), Date.Today, dtpatient.Rows(0)("PTD_DOB"))
         Else
@@ -186,6 +196,14 @@ Partial Class AjaxRequest
                 diffMonth = 12 + (diffMonth)
             End If
             diffDays = DateDiff(Microsoft.VisualBasic.DateInterval.Day, (dobDate.AddYears(diffyear)).AddMonths(diffMonth), Date.Today)
+            If (diffDays < 0) Then
+                diffMonth = diffMonth - 1
+                If (diffMonth < 0) Then
+                    diffyear = diffyear - 1
+                    diffMonth = diffMonth + 12
+                End If
+                diffDays = DateDiff(Microsoft.VisualBasic.DateInterval.Day, (dobDate.AddYears(diffyear)).AddMonths(diffMonth), Date.Today)
+            End If
 
             strDob = ""
             If (dtpatient IsNot Nothing) AndAlso (dtpatient.Rows.Count > 0) Then
