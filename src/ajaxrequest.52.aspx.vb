@@ -205,6 +205,8 @@ Partial Class AjaxRequest
             End If
             Response.Write(DiseList.ToString())
         Catch ex As Exception
+            Dim objGen As New GenFunction
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
             Response.Write("No data found")
         End Try
 
