@@ -178,7 +178,7 @@ Partial Class AjaxRequest
             End If
             Response.Write((txtBuilder.ToString()))
         Catch ex As Exception
-
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             ds.Dispose()
         End Try
@@ -236,6 +236,7 @@ Partial Class AjaxRequest
             ' The visit date is sent as dd/MM/yyyy with InvariantCulture, whatever the server
             ' culture.
             sThisDate = Date.Today
+            dto = objSet.GetDoctorSettings(DoCode)
             objSb.AppendLine("<div id='divPendTask'>")
             TotCount = ObjRef.CheckMedicineApprovalPendingCount(DoCode)
             ' Medicine approval shows only when something is pending, while the results entry
@@ -277,6 +278,7 @@ Partial Class AjaxRequest
             ' response empty.
             Response.Write(objSb.ToString())
         Catch ex As Exception
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             objDT.Dispose()
         End Try
