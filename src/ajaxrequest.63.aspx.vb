@@ -68,12 +68,12 @@ Partial Public Class AjaxRequest
                     End If
                     sb.AppendLine("</td>")
                     sb.AppendLine("<td colspan='6' style='width:70%;'>")
-                    sb.AppendLine("<div class='divCardPtName'>" & System.Text.RegularExpressions.Regex.Replace(dr("PtFullName").ToString, Regex.Escape(sFilter), sHighlight, RegexOptions.IgnoreCase) & "</div>")
+                    sb.AppendLine("<div class='divCardPtName'>" & System.Text.RegularExpressions.Regex.Replace(HttpUtility.HtmlEncode(dr("PtFullName").ToString), Regex.Escape(HttpUtility.HtmlEncode(sFilter)), sHighlight, RegexOptions.IgnoreCase) & "</div>")
                     sb.AppendLine("</td>")
                     sb.AppendLine("</tr>")
 
                     sb.AppendLine("<tr>")
-                    sb.AppendLine("<td class='subInfoTd'><span class='spanLabel'>ID:</span>" & System.Text.RegularExpressions.Regex.Replace(dr("PtNo").ToString, Regex.Escape(sFilter), sHighlight, RegexOptions.IgnoreCase) & "</td>")
+                    sb.AppendLine("<td class='subInfoTd'><span class='spanLabel'>ID:</span>" & System.Text.RegularExpressions.Regex.Replace(HttpUtility.HtmlEncode(dr("PtNo").ToString), Regex.Escape(HttpUtility.HtmlEncode(sFilter)), sHighlight, RegexOptions.IgnoreCase) & "</td>")
                     sb.AppendLine("<td class='subInfoTd'><span class='spanLabel'>DOB: </span>" & dr("ptdob").ToString() & "</td>")
                     sb.AppendLine("</tr>")
 
@@ -85,7 +85,7 @@ Partial Public Class AjaxRequest
 
                     sb.AppendLine("<tr>")
                     If Not IsDBNull(dr("PtMobile")) Then
-                        sb.AppendLine("<td colspan='6' class='subInfoTd'><span class='spanLabel'>Mobile#: </span>" & System.Text.RegularExpressions.Regex.Replace(dr("PtMobile").ToString, Regex.Escape(sFilter), sHighlight, RegexOptions.IgnoreCase) & "</td>")
+                        sb.AppendLine("<td colspan='6' class='subInfoTd'><span class='spanLabel'>Mobile#: </span>" & System.Text.RegularExpressions.Regex.Replace(HttpUtility.HtmlEncode(dr("PtMobile").ToString), Regex.Escape(HttpUtility.HtmlEncode(sFilter)), sHighlight, RegexOptions.IgnoreCase) & "</td>")
                     Else
                         sb.AppendLine("<td colspan='6' class='subInfoTd'><span class='spanLabel'>Mobile#: </span></td>")
                     End If
@@ -94,7 +94,7 @@ Partial Public Class AjaxRequest
 
                     sb.AppendLine("<tr>")
                     If Not IsDBNull(dr("PtEmail")) Then
-                        sb.AppendLine("<td colspan='6' class='subInfoTd'><span class='spanLabel'>E-mail: </span>" & System.Text.RegularExpressions.Regex.Replace(dr("PtEmail").ToString, Regex.Escape(sFilter), sHighlight, RegexOptions.IgnoreCase) & "</td>")
+                        sb.AppendLine("<td colspan='6' class='subInfoTd'><span class='spanLabel'>E-mail: </span>" & System.Text.RegularExpressions.Regex.Replace(HttpUtility.HtmlEncode(dr("PtEmail").ToString), Regex.Escape(HttpUtility.HtmlEncode(sFilter)), sHighlight, RegexOptions.IgnoreCase) & "</td>")
                     Else
                         sb.AppendLine("<td colspan='6' class='subInfoTd'><span class='spanLabel'>E-mail: </span></td>")
                     End If
@@ -120,7 +120,7 @@ Partial Public Class AjaxRequest
                     If Not IsDBNull(dr("PtAddress4")) Then
                         PatAdrs = PatAdrs & " " & dr("PtAddress4")
                     End If
-                    sb.AppendLine("<p class='divCardPtAdrs'>" & PatAdrs & "</p>")
+                    sb.AppendLine("<p class='divCardPtAdrs'>" & HttpUtility.HtmlEncode(PatAdrs) & "</p>")
 
                     sb.AppendLine("</div>")
                     sb.AppendLine("</div>")
@@ -158,11 +158,11 @@ Partial Public Class AjaxRequest
 
             If Request("ctrlId") <> "" Then
                 For Each dr As DataRow In dt.Rows
-                    sb.AppendLine("<li>" & "<a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & dr("DocName").ToString().Replace("'", "\'") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & dr("DoCode") & "');"">" & GenFunction.HighlightWord(dr("DocName").ToString(), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li>" & "<a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("DocName").ToString())) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & dr("DoCode") & "');"">" & GenFunction.HighlightWord(dr("DocName").ToString(), sWord, "") & "</a></li>")
                 Next
             Else
                 For Each dr As DataRow In dt.Rows
-                    sb.AppendLine("<li>" & "<a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & dr("DocName").ToString().Replace("'", "\'") & "','" & dr("DoCode") & "');"">" & GenFunction.HighlightWord(dr("DocName").ToString(), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li>" & "<a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("DocName").ToString())) & "','" & dr("DoCode") & "');"">" & GenFunction.HighlightWord(dr("DocName").ToString(), sWord, "") & "</a></li>")
                 Next
             End If
 
