@@ -92,7 +92,7 @@ Partial Public Class AjaxRequest
                 sbHTMLString.AppendLine("<tr>")
                 sbHTMLString.AppendLine("<td  style ='font-weight: bold;  cursor:default;'>Patient Name</td>")
                 If IsDBNull(drow("PTC_PTNAME")) = False Then
-                    sbHTMLString.AppendLine("  <td style='cursor:text' >" & drow("PTC_PTNAME") & " </td>")
+                    sbHTMLString.AppendLine("  <td style='cursor:text' >" & HttpUtility.HtmlEncode(drow("PTC_PTNAME").ToString()) & " </td>")
                 Else
                     sbHTMLString.AppendLine("  <td style='cursor:text' > </td>")
                 End If
@@ -100,7 +100,7 @@ Partial Public Class AjaxRequest
                 sbHTMLString.AppendLine("<tr>")
                 sbHTMLString.AppendLine("<td  style ='font-weight: bold;  cursor:default;'>Patient ID</td>")
                 If IsDBNull(drow("PT_NO")) = False Then
-                    sbHTMLString.AppendLine("  <td style='cursor:text' >" & drow("PT_NO") & " </td>")
+                    sbHTMLString.AppendLine("  <td style='cursor:text' >" & HttpUtility.HtmlEncode(drow("PT_NO").ToString()) & " </td>")
                 Else
                     sbHTMLString.AppendLine("  <td style='cursor:text' > </td>")
                 End If
@@ -108,7 +108,7 @@ Partial Public Class AjaxRequest
                 sbHTMLString.AppendLine("<tr>")
                 sbHTMLString.AppendLine("<td  style ='font-weight: bold;  cursor:default;'>Ip No</td>")
                 If IsDBNull(drow("IP_NO")) = False Then
-                    sbHTMLString.AppendLine("  <td style='cursor:text' >" & drow("IP_NO") & " </td>")
+                    sbHTMLString.AppendLine("  <td style='cursor:text' >" & HttpUtility.HtmlEncode(drow("IP_NO").ToString()) & " </td>")
                 Else
                     sbHTMLString.AppendLine("  <td style='cursor:text' > </td>")
                 End If
@@ -126,7 +126,7 @@ Partial Public Class AjaxRequest
                 sbHTMLString.AppendLine("<tr>")
                 sbHTMLString.AppendLine("<td  style ='font-weight: bold;  cursor:default;'>Scheme</td>")
                 If IsDBNull(drow("SCC_DESC")) = False Then
-                    sbHTMLString.AppendLine("  <td style='cursor:text' >" & drow("SCC_DESC") & " </td>")
+                    sbHTMLString.AppendLine("  <td style='cursor:text' >" & HttpUtility.HtmlEncode(drow("SCC_DESC").ToString()) & " </td>")
                 Else
                     sbHTMLString.AppendLine("  <td style='cursor:text' > </td>")
                 End If
@@ -135,7 +135,7 @@ Partial Public Class AjaxRequest
                 sbHTMLString.AppendLine("<tr>")
                 sbHTMLString.AppendLine("<td  style ='font-weight: bold;  cursor:default;'>Gender/Age</td>")
                 If IsDBNull(drow("PTC_SEX")) = False And IsDBNull(drow("AGE")) = False Then
-                    sbHTMLString.AppendLine("  <td style='cursor:text' >" & drow("PTC_SEX") & " / " & drow("AGE") & " </td>")
+                    sbHTMLString.AppendLine("  <td style='cursor:text' >" & HttpUtility.HtmlEncode(drow("PTC_SEX").ToString()) & " / " & HttpUtility.HtmlEncode(drow("AGE").ToString()) & " </td>")
                 Else
                     sbHTMLString.AppendLine("  <td style='cursor:text' > </td>")
                 End If
