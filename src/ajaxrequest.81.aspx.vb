@@ -79,7 +79,7 @@ Partial Public Class AjaxRequest
                     sb.AppendLine("</h3>")
                 End If
 
-                sb.AppendLine("<div class='clear'/>")
+                sb.AppendLine("<div class='clear'></div>")
                 sb.AppendLine("<div class='FLM10 LGBorder LGShadow' style='    width: 97.5%;'>")
 
                 sb.AppendLine("<table style='width:100%;border:none;' cellspacing='0' cellpadding='0'>")
@@ -184,17 +184,17 @@ Partial Public Class AjaxRequest
                             sData = sData & "<td>" & "&nbsp;" & "</td>"
                         End If
                         If Not IsDBNull(drInfusion.Item("FluidName")) Then
-                            sData = sData & "<td style='text-align: left;'>" & drInfusion("FluidName").ToString & "</td>"
+                            sData = sData & "<td style='text-align: left;'>" & Server.HtmlEncode(drInfusion("FluidName").ToString) & "</td>"
                         Else
                             sData = sData & "<td>" & "&nbsp;" & "</td>"
                         End If
                         If Not IsDBNull(drInfusion.Item("InfTime")) Then
-                            sData = sData & "<td style='text-align: left;'>" & drInfusion("InfTime").ToString & "</td>"
+                            sData = sData & "<td style='text-align: left;'>" & Server.HtmlEncode(drInfusion("InfTime").ToString) & "</td>"
                         Else
                             sData = sData & "<td>" & "&nbsp;" & "</td>"
                         End If
                         If Not IsDBNull(drInfusion.Item("Additives")) Then
-                            sData = sData & "<td style='text-align: left;'>" & drInfusion("Additives").ToString & "</td>"
+                            sData = sData & "<td style='text-align: left;'>" & Server.HtmlEncode(drInfusion("Additives").ToString) & "</td>"
                         Else
                             sData = sData & "<td>" & "&nbsp;" & "</td>"
                         End If
@@ -425,6 +425,8 @@ Partial Public Class AjaxRequest
                     sb.AppendLine("<tr><td style='text-transform: capitalize !important;'><span class='SubText'>Other Instructions</span></td></tr>")
                     sb.AppendLine(sData)
                 End If
+                sb.AppendLine("</table>")
+                sb.AppendLine("</div>")
 
             Else
                 sb.Append("<div class='cssNoContent'>There is no ER Discharge Summary available.</div>")
