@@ -155,7 +155,6 @@ Partial Public Class AjaxRequest
             If eDt.Rows.Count > 0 Or dtAllergiesOther.Rows.Count > 0 Or dtMasterAllergies.Rows.Count > 0 Then
                 eSb.AppendLine("</div>")
                 eSb.AppendLine("</div>")
-                eSb.AppendLine("</div>")
             End If
 
             ' eDt is reused for the visit's ER record. Only row 0 is read below, even if more rows
