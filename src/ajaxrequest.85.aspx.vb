@@ -91,10 +91,10 @@ Partial Public Class AjaxRequest
                 ' Either flag is enough to run the combined check, and blood pressure is a single
                 ' row for both readings.
                 If bHasSBPValidRange Or bHasDBPValidRange Then
-                    ' The row is red when any of the four comparisons fails, so one reading out of
-                    ' range colours both values. All four bounds are compared even when only one
+                    ' The row is red when any comparison fails, so one reading out of range
+                    ' colours both values. A reading's bounds are compared only when its own
                     ' flag is set.
-                    If Val(dtRow.Item("SBP")) < Val(dtRow.Item("SBP_PANIC_MIN")) Or Val(dtRow.Item("SBP")) > Val(dtRow.Item("SBP_PANIC_MAX")) Or Val(dtRow.Item("DBP")) < Val(dtRow.Item("DBP_PANIC_MIN")) Or Val(dtRow.Item("DBP")) > Val(dtRow.Item("DBP_PANIC_MAX")) Then
+                    If (bHasSBPValidRange = 1 AndAlso (Val(dtRow.Item("SBP")) < Val(dtRow.Item("SBP_PANIC_MIN")) Or Val(dtRow.Item("SBP")) > Val(dtRow.Item("SBP_PANIC_MAX")))) Or (bHasDBPValidRange = 1 AndAlso (Val(dtRow.Item("DBP")) < Val(dtRow.Item("DBP_PANIC_MIN")) Or Val(dtRow.Item("DBP")) > Val(dtRow.Item("DBP_PANIC_MAX")))) Then
                         ' The row appears only when SBP is non-zero, and DBP is printed as stored
                         ' next to it.
                         strVitalSigns.AppendLine(If(Val(dtRow.Item("SBP")) <> 0, "<tr><td style='background-color: #E7E4E4;'>Blood Pressure</td><td style='color:red;'>  <b> " & dtRow.Item("SBP") & " / " & dtRow.Item("DBP") & " mm Hg </b></td></tr>", ""))

@@ -186,8 +186,9 @@ Public Class ClinicalSummaryTests
         AddConsultation(7602, "D-TS2", "D-TS2-D")
         app.Sql("INSERT INTO IPADMISS (IP_NO, PT_NO, DO_CODE, IPD_DATE) VALUES ('D-TS2-IP', 'D-TS2', 'D-TS2-D', '2026-09-02 08:15:00')")
         app.Sql("INSERT INTO PATIENT_DIAGNOSIS (PT_NO, IP_NO, DO_CODE, PDC_DIAGNOSIS, ICD_CODE, PDN_STATUS, ICD_TYPE) VALUES ('D-TS2', 'D-TS2-IP', 'D-TS2-D', 'Dengue fever', 'A90', 2, 1)")
-        ' Only temperature and pulse were taken.
-        app.Sql("INSERT INTO VITALS (PT_NO, VISIT_NO, OPIP, VSD_DATE, TEMPERATURE, PULSE) VALUES ('D-TS2', 'D-TS2-IP', 'I', '2026-09-02 09:00:00', 99.5, 88)")
+        ' Temperature, pulse and blood pressure were taken; only systolic pressure has panic limits.
+        app.Sql("INSERT INTO VITALS (PT_NO, VISIT_NO, OPIP, MH_CODE, VSD_DATE, TEMPERATURE, PULSE, SBP, DBP) VALUES ('D-TS2', 'D-TS2-IP', 'I', 'D-TS2-H', '2026-09-02 09:00:00', 99.5, 88, 120, 80)")
+        app.Sql("INSERT INTO VITALS_PANIC (MH_CODE, SBP_PANIC_MIN, SBP_PANIC_MAX) VALUES ('D-TS2-H', 90, 160)")
         Using client = app.SignedInClient("D-U1", "D-H1", "D-TS2-D")
             Dim answer As String = app.Ask(client, "Treatment_Summary", "pt_no=D-TS2&DoCode=D-TS2-D&opn_key=7602&IpDate=02/09/2026&Ipno=D-TS2-IP")
             Assert.Contains("<h4>Admission D-TS2-IP - 02/09/2026 08:15 AM<label style='float:right;'> By: Dr D-TS2-D</label></h4>", answer)
@@ -195,6 +196,7 @@ Public Class ClinicalSummaryTests
             Assert.Contains("<div class='SubText'>Vital Signs - 02/09/2026 09:00 AM</div>", answer)
             Assert.Contains("<td style='background-color: #E7E4E4;'>Temperature</td><td> <b> 99.50<sup> O</sup> F</b></td></tr>", answer)
             Assert.Contains("<tr><td style='background-color: #E7E4E4;'>Pulse</td><td>  <b> 88.00/min </b></td></tr>", answer)
+            Assert.Contains("<tr><td style='background-color: #E7E4E4;'>Blood Pressure</td><td>  <b> 120.00 / 80.00 mm Hg </b></td></tr>", answer)
             Assert.DoesNotContain("<td style='background-color: #E7E4E4;'>Respiration", answer)
             Assert.Contains("Fever for 3 days", answer)
         End Using
