@@ -66,12 +66,12 @@ Partial Public Class AjaxRequest
             End If
             If Request("controlId") <> "" Then
                 For Each dr As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href=""javascript:InsertTemplate('" & dr("dtc_name") & "','" & dr("DTn_NO") & "','" & dr("DTC_STATUS") & "','" & Request("controlId") & "');"">" & Regex.Replace(dr("dtc_name").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" & sWord & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    sb.AppendLine("<li><a href=""javascript:InsertTemplate('" & dr("dtc_name") & "','" & dr("DTn_NO") & "','" & dr("DTC_STATUS") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("controlId"))) & "');"">" & Regex.Replace(dr("dtc_name").ToString(), Regex.Escape(sWord), "<span style='color:red'>" & HttpUtility.HtmlEncode(sWord) & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
                 Next
             Else
 
                 For Each dr As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href=""javascript:InsertTemplate('" & dr("dtc_name") & "','" & dr("DTn_NO") & "','" & dr("DTC_STATUS") & "');"">" & Regex.Replace(dr("dtc_name").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" & sWord & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    sb.AppendLine("<li><a href=""javascript:InsertTemplate('" & dr("dtc_name") & "','" & dr("DTn_NO") & "','" & dr("DTC_STATUS") & "');"">" & Regex.Replace(dr("dtc_name").ToString(), Regex.Escape(sWord), "<span style='color:red'>" & HttpUtility.HtmlEncode(sWord) & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
                 Next
             End If
 
@@ -102,7 +102,7 @@ Partial Public Class AjaxRequest
             dt = oDept.GetDischargeSummaryDept(sFilter, MhCode)
 
             If Not IsNothing(Request("ctrlId")) Then
-                ctrID = Request("ctrlId")
+                ctrID = HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId")))
             End If
 
             If dt.Rows.Count > 0 Then
@@ -136,7 +136,7 @@ Partial Public Class AjaxRequest
             Response.Write(sb.ToString())
 
         Catch ex As Exception
-
+            Obj.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex)
 
         Finally
             dt.Dispose()
@@ -193,7 +193,7 @@ Partial Public Class AjaxRequest
                 For i As Integer = 0 To drArr.Length - 1
                     Dim DRFrmSessn As DataRow = drArr(i)
 
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertVitalsName('" & DRFrmSessn("Desc").ToString.Replace("'", "\'") & "','" & Request("ctrlId") & "');"">" & GenFunction.HighlightWord(DRFrmSessn("Desc").ToString(), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertVitalsName('" & DRFrmSessn("Desc").ToString.Replace("'", "\'") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "');"">" & GenFunction.HighlightWord(DRFrmSessn("Desc").ToString(), sWord, "") & "</a></li>")
                 Next
             Else
                 For Each DRFrmSessn As DataRow In dt.Select("Desc like '%" & sWord.Replace("'", "''") & "%'", "Desc")
