@@ -237,7 +237,7 @@ Partial Public Class AjaxRequest
                             sbDefault.AppendLine("<td></td>")
                         End If
                         If Not IsDBNull(Dorow("APBK_APPDATE")) Then
-                            If Not (Dorow("APBK_APPARRIVALMARK") <> "Y" And GenFn.GetDateString(CDate(Dorow("APBK_APPDATE")), "dd/MM/yyyy") = GenFn.GetDateString(Date.Today, "dd/MM/yyyy")) AndAlso Dorow("ApBk_AppCancel") = "N" Then
+                            If (Dorow("APBK_APPARRIVALMARK") <> "Y" And GenFn.GetDateString(CDate(Dorow("APBK_APPDATE")), "dd/MM/yyyy") = GenFn.GetDateString(Date.Today, "dd/MM/yyyy")) AndAlso Dorow("ApBk_AppCancel") = "N" Then
                                 CapbkslnoInfo = "data-apbkslno='" & Dorow("APBK_SLNO") & "' "
                                 If IsDBNull(Dorow("ApBk_PtNo")) Or Dorow("ApBk_PtNo").ToString.Trim = "" Then
                                     CapbkslnoInfo = CapbkslnoInfo + "data-ptno='' "
@@ -542,7 +542,7 @@ Partial Public Class AjaxRequest
                         CapbkslnoInfo = ""
                         Dim AppoinmentNotes As String = ""
 
-                        Dim dr() As DataRow = dtApp.Select("ApBk_PtNo = '" & DRow("PT_NO") & "' and ApbK_SLNO=" & DRow("BookingNo") & "")
+                        Dim dr() As DataRow = If(IsDBNull(DRow("BookingNo")), New DataRow() {}, dtApp.Select("ApBk_PtNo = '" & DRow("PT_NO") & "' and ApbK_SLNO=" & DRow("BookingNo") & ""))
                         If dr.Length > 0 Then
 
                             Dim dtAppoint As DataTable = New DataTable
@@ -731,7 +731,7 @@ Partial Public Class AjaxRequest
                             End If
                         End If
 
-                        If DRow("vsc_first") = "R[IP]" Then
+                        If DRow("vsc_first").ToString = "R[IP]" Then
                             CapbkslnoInfo = CapbkslnoInfo + "data-cvslno='" & DRow("vsc_slno") & "' "
                         Else
                             CapbkslnoInfo = CapbkslnoInfo + "data-cvslno='' "
@@ -1237,14 +1237,14 @@ Partial Public Class AjaxRequest
             End If
 
 
-            GrpCount = dtOp.Select("VSC_STATUS in ('C','O')").Length
+            GrpCount = dtOp.Select("VSC_STATUS in ('V','C','O')").Length
             sbDefault.AppendLine("     <div class='SummaryMain'>                                        ")
             sbDefault.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & GrpCount & "</div>")
             sbDefault.AppendLine("         <div class='SummaryNote'>Consulted Patients</div>              ")
             sbDefault.AppendLine("     </div>")
 
 
-            GrpCount = dtOp.Select("VSC_STATUS in ('V','A','P','B','S','R','Q')").Length
+            GrpCount = dtOp.Select("VSC_STATUS in ('A','P','B','S','R','Q')").Length
             sbDefault.AppendLine("     <div class='SummaryMain'>                                        ")
             sbDefault.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & GrpCount & "</div>")
             sbDefault.AppendLine("         <div class='SummaryNote'>Waiting Out-Patients</div>           ")
