@@ -69,6 +69,14 @@ Partial Class AjaxRequest
                     Months = 12 + Months
                 End If
                 Days = DateDiff(DateInterval.Day, DOB.AddYears(Years).AddMonths(Months), DateTime.Today)
+                If Days < 0 Then
+                    Months = Months - 1
+                    If Months < 0 Then
+                        Years = Years - 1
+                        Months = Months + 12
+                    End If
+                    Days = DateDiff(DateInterval.Day, DOB.AddYears(Years).AddMonths(Months), DateTime.Today)
+                End If
                 tAppDob = ""
                 If IsDBNull(objAppDT.Rows(0).Item("DOB")) = False Then tAppDob = CType(DOB, Date).ToString("dd MMM yyyy") + " - "
 

@@ -153,6 +153,14 @@ Partial Public Class AjaxRequest
             End If
 
             strDay = DateDiff(DateInterval.Day, dtArrivalTime.AddYears(strYear).AddMonths(strMonth), Date.Today)
+            If strDay < 0 Then
+                strMonth = strMonth - 1
+                If strMonth < 0 Then
+                    strYear = strYear - 1
+                    strMonth = strMonth + 12
+                End If
+                strDay = DateDiff(DateInterval.Day, dtArrivalTime.AddYears(strYear).AddMonths(strMonth), Date.Today)
+            End If
             dobStr = ""
             ' The date prefix is shown only when a real DOB was found, not when today was used as
             ' the fallback.
@@ -293,6 +301,14 @@ Partial Public Class AjaxRequest
             End If
 
             strDay = DateDiff(DateInterval.Day, dtArrivalTime.AddYears(strYear).AddMonths(strMonth), Date.Today)
+            If strDay < 0 Then
+                strMonth = strMonth - 1
+                If strMonth < 0 Then
+                    strYear = strYear - 1
+                    strMonth = strMonth + 12
+                End If
+                strDay = DateDiff(DateInterval.Day, dtArrivalTime.AddYears(strYear).AddMonths(strMonth), Date.Today)
+            End If
             dobStr = ""
             If (dtDTPT IsNot Nothing) AndAlso (dtDTPT.Rows.Count > 0) Then
                 If Not IsDBNull(dtDTPT.Rows(0).Item("PTD_DOB")) Then

@@ -100,6 +100,10 @@ Public Class AppointmentActionTests
             ' Slot mode: the end shown is the end of the booked slot (15 minutes of schedule B-S1).
             Assert.Contains("<h1 class='tTime'>10:30 To 10:45</h1>", answer)
             Assert.Contains("<h2 class='tDate'>15/03/2030</h2>", answer)
+            ' A patient whose birthday is tomorrow is a day short of thirty.
+            app.Sql("INSERT INTO PATIENT (PT_NO, PTC_PTNAME, PTD_DOB, PTC_SEX) VALUES ('B-P9', 'ANU DAS', @p0, 'Female')", Date.Today.AddYears(-30).AddDays(1))
+            Book(94009, "B-D1", "2030-03-15", "11:00", "B-P9", "ANU DAS")
+            Assert.Matches("<h1 class='tAge'>.* - 29 Years 11 Months \d+ Days , Female</h1>", Info(client, 94009))
             Assert.Contains("<h3 class='tAddress'>12 Lake Road</h3>", answer)
             Assert.Contains("<h3 class='tAddress'>0501234567</h3>", answer)
             Assert.Contains("Created On:01/12/2029 10:20 By Front Desk B</h3>", answer)
