@@ -162,7 +162,7 @@ Partial Class AjaxRequest
 
             dt = oDoctorBLL.GetDeptWiseAvailDoctors(sFilter)
             If dt.Rows.Count > 0 Then sbMedicineList.AppendLine("<Ul>")
-            If Request.Item("ctrlId") <> "" Then 'ticket-10939
+            If Request.Item("ctrlId") <> "" Then
                 For Each dr As DataRow In dt.Rows
                     sbMedicineList.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & dr.Item("DocName").ToString().Replace("'", "\'") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request.Item("ctrlId"))) & "','" & dr.Item("DoCode") & "');"">" & GenFunction.HighlightWord(dr.Item("DocName").ToString(), sWord) & "</a></li>")
                 Next
@@ -212,7 +212,7 @@ Partial Class AjaxRequest
 
             dt = oDoctorBLL.GetDeptWiseAvailDoctorsRefReq(sFilter, MhCode, refReqdate)
             If dt.Rows.Count > 0 Then sbMedicineList.AppendLine("<Ul>")
-            If Request.Item("ctrlId") <> "" Then 'ticket-10939
+            If Request.Item("ctrlId") <> "" Then
                 For Each dr As DataRow In dt.Rows
                     sbMedicineList.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & dr.Item("DocName").ToString().Replace("'", "\'") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request.Item("ctrlId"))) & "','" & dr.Item("DoCode") & "');"">" & GenFunction.HighlightWord(dr.Item("DocName").ToString(), sWord) & "<span style='color:gray;margin-left:5px;'>[" & dr.Item("DepartmentName").ToString() & "]</span>" & "</a></li>")
                 Next

@@ -19,7 +19,7 @@ Imports System.Security.AccessControl
 
 Partial Public Class AjaxRequest
     Inherits System.Web.UI.Page
-    ''INT-366 APPLYING LOW COLOR FOR THE PATIENTC VITALS BLOOD PRESSURE ON ALL NON EMR IP SHEETS ACCROSS OTHE SITE
+    ''APPLYING LOW COLOR FOR THE PATIENTC VITALS BLOOD PRESSURE ON ALL NON EMR IP SHEETS ACCROSS OTHE SITE
     Private Function EMRIPVitalswithPanicDataColorIndication(ByVal dtRow As DataRow, Optional ByVal callFrom As String = "") As String ''ie NON EMR
         ' Builds the vital-sign <td> cells for one row, in a fixed order that must match the
         ' caller's header columns. A Nothing row or any exception gives an empty string, so the

@@ -11,9 +11,6 @@ Partial Public Class AjaxRequest : Inherits System.Web.UI.Page
     ''' <summary>
     ''' IPWard MigratedData>> Discharge Summary
     ''' </summary>
-    ''' <remarks>
-    ''' LM-447 : Created based on UD
-    ''' </remarks>
     Private Sub IpMigratedData(ByVal pt_no As String, ByVal ip_no As String)
         Dim sbPageContent As New StringBuilder()
 
@@ -129,7 +126,7 @@ Partial Public Class AjaxRequest : Inherits System.Web.UI.Page
                     sbPageContent.AppendLine("</div></div>")
                 End If
             End If
-            'LM-672, To get the Progress Notes
+            'To get the Progress Notes
             Dim objIPNursBLL As New IPNursingNotesBLL
             dsIpMigData = objIPNursBLL.GetNursingNotes(ip_no, Nothing, "ORA")
             If (dsIpMigData IsNot Nothing AndAlso dsIpMigData.Rows.Count > 0) Then

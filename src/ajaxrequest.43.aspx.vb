@@ -20,7 +20,7 @@ Partial Public Class AjaxRequest
         Dim MaxPint As Integer = 0
         Try
             Dim strString As String = ""
-            '-------------- FW-5972 Mandatory Fields in Blood Bank Page --
+            '-------------- Mandatory Fields in Blood Bank Page --
             Dim dtMandatoryfields = New Cylaza.Mediware.CAS.Domain.SettingsBLL().GetMandatoryFieldsForModule("BB")
             If dtMandatoryfields.Rows.Count > 0 Then
                 If dtMandatoryfields.Select("[MDC_SCREEN]='ENTERBLEEDINGDETAILS' AND [MDC_FIELD]='BB_Rack'").Count > 0 Then
