@@ -1,6 +1,6 @@
 Imports System.Globalization
 
-''' <summary>Appointment actions and information (issue 4): booking details, copies and moves, look-ups.</summary>
+''' <summary>Appointment actions and information: booking details, copies and moves, look-ups.</summary>
 <Collection("App")>
 Public Class AppointmentActionTests
 

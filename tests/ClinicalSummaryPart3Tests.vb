@@ -1,5 +1,5 @@
 ''' <summary>
-''' Clinical summaries, part 3 (issue 8): laser treatment, ER discharge, ER and physiotherapy summaries, the
+''' Clinical summaries, part 3: laser treatment, ER discharge, ER and physiotherapy summaries, the
 ''' immunization remarks and the in-patient admission list.
 ''' </summary>
 <Collection("App")>

@@ -1,7 +1,7 @@
 Imports System.IO
 
 ''' <summary>
-''' Clinical summaries, part 1 (issue 6): the nurses' assessment (out-patient and ER), allergies with the
+''' Clinical summaries, part 1: the nurses' assessment (out-patient and ER), allergies with the
 ''' patient's remarks, lab results and the in-patient and out-patient treatment summaries.
 ''' </summary>
 <Collection("App")>

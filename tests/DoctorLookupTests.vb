@@ -1,4 +1,4 @@
-''' <summary>The doctor and department look-ups (issue 10), on doctors of two departments of hospital H-HO1.</summary>
+''' <summary>The doctor and department look-ups, on doctors of two departments of hospital H-HO1.</summary>
 <Collection("App")>
 Public Class DoctorLookupTests
 

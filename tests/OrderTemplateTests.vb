@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>Orders, favourites and templates (issue 9): the doctor's look-ups, favourites and templates.</summary>
+''' <summary>Orders, favourites and templates: the doctor's look-ups, favourites and templates.</summary>
 <Collection("App")>
 Public Class OrderTemplateTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The patient jobs of issue 10: patient information, files, merged records, external admission,
+''' The patient jobs: patient information, files, merged records, external admission,
 ''' progress notes, the user's hold, MRD chart requests, templates, pending investigations, nurses,
 ''' users and the medicine count.
 ''' </summary>

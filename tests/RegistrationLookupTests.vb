@@ -1,4 +1,4 @@
-''' <summary>The registration look-ups (issue 10): nationality, state, religion, insurance, occupation...</summary>
+''' <summary>The registration look-ups: nationality, state, religion, insurance, occupation...</summary>
 <Collection("App")>
 Public Class RegistrationLookupTests
 

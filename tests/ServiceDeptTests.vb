@@ -1,7 +1,7 @@
 Imports System.Globalization
 
 ''' <summary>
-''' The look-ups of the blood bank, laundry, housekeeping, CSSD, stores and diet (issue 13): each
+''' The look-ups of the blood bank, laundry, housekeeping, CSSD, stores and diet: each
 ''' request type on rows that the test inserted, signed in at the hospital KT-H1.
 ''' </summary>
 <Collection("App")>
@@ -92,7 +92,7 @@ Public Class ServiceDeptLookupTests
 
 End Class
 
-''' <summary>The rules and branches under the blood bank, laundry, diet and signature jobs (issue 13).</summary>
+''' <summary>The rules and branches under the blood bank, laundry, diet and signature jobs.</summary>
 <Collection("App")>
 Public Class ServiceDeptRuleTests
 

@@ -1,4 +1,4 @@
-''' <summary>The clinical look-ups of issue 10: OP notes masters, anaesthesia, equipment, salutations, sessions, menus.</summary>
+''' <summary>The clinical look-ups: OP notes masters, anaesthesia, equipment, salutations, sessions, menus.</summary>
 <Collection("App")>
 Public Class TheatreAndNursingLookupTests
 
