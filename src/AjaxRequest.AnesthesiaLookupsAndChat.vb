@@ -54,7 +54,7 @@ Partial Public Class AjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each dRow As DataRow In dtTemplate.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTemplate('" & dRow("ADMHIST_NAME") & "','" & dRow("ADMHIST_ISOLATION") & "','" & dRow("ADMHIST_VITALSIGNS") & "','" & dRow("ADMHIST_DIET") & "','" & dRow("ADMHIST_ACTIVITY") & "');"">" & GenFunction.HighlightWord(dRow("ADMHIST_NAME").ToString(), sWord, "") & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTemplate('" & JsArg(dRow("ADMHIST_NAME")) & "','" & JsArg(dRow("ADMHIST_ISOLATION")) & "','" & JsArg(dRow("ADMHIST_VITALSIGNS")) & "','" & JsArg(dRow("ADMHIST_DIET")) & "','" & JsArg(dRow("ADMHIST_ACTIVITY")) & "');"">" & HighlightedText(dRow("ADMHIST_NAME"), sWord) & "</a></li>")
             Next
             If dtTemplate.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -78,7 +78,7 @@ Partial Public Class AjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each rRow As DataRow In dtAnaAirway.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertAirway('" & rRow("Ai_CODE") & "','" & rRow("Ai_DESC") & "');"">" & GenFunction.HighlightWord(rRow("Ai_DESC").ToString(), sWord, "") & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertAirway('" & rRow("Ai_CODE") & "','" & JsArg(rRow("Ai_DESC")) & "');"">" & HighlightedText(rRow("Ai_DESC"), sWord) & "</a></li>")
             Next
 
             If dtAnaAirway.Rows.Count > 0 Then
@@ -104,7 +104,7 @@ Partial Public Class AjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each rRow As DataRow In dtAnaIVAccess.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertIVAccess('" & rRow("IV_CODE") & "','" & rRow("IV_DESC") & "');"">" & GenFunction.HighlightWord(rRow("IV_DESC").ToString(), sWord, "") & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertIVAccess('" & rRow("IV_CODE") & "','" & JsArg(rRow("IV_DESC")) & "');"">" & HighlightedText(rRow("IV_DESC"), sWord) & "</a></li>")
             Next
 
             If dtAnaIVAccess.Rows.Count > 0 Then
@@ -130,11 +130,11 @@ Partial Public Class AjaxRequest
             End If
             If sType = "T" Then ' Regional Technique
                 For Each rRow As DataRow In dtAnaRegional.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRegionalTechnique('" & rRow("re_CODE") & "','" & rRow("re_DESC") & "');"">" & GenFunction.HighlightWord(rRow("re_DESC").ToString(), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRegionalTechnique('" & rRow("re_CODE") & "','" & JsArg(rRow("re_DESC")) & "');"">" & HighlightedText(rRow("re_DESC"), sWord) & "</a></li>")
                 Next
             Else ' Local Anesthetic Administered
                 For Each rRow As DataRow In dtAnaRegional.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRegionalMedication('" & rRow("re_CODE") & "','" & rRow("re_DESC") & "');"">" & GenFunction.HighlightWord(rRow("re_DESC").ToString(), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRegionalMedication('" & rRow("re_CODE") & "','" & JsArg(rRow("re_DESC")) & "');"">" & HighlightedText(rRow("re_DESC"), sWord) & "</a></li>")
                 Next
             End If
             If dtAnaRegional.Rows.Count > 0 Then
@@ -173,11 +173,11 @@ Partial Public Class AjaxRequest
                         sHtml = sHtml & "</tr>"
                     End If
                     sHtml = sHtml & "<tr class='" & Val(rRow("Grp_key").ToString()) & "' >"
-                    sHtml = sHtml & "<td style='font-weight:bold;vertical-align:middle;' title='" & rRow("usname") & " [" & rRow("ulc_terminal").ToString & "]" & "' valign='middle'"
+                    sHtml = sHtml & "<td style='font-weight:bold;vertical-align:middle;' title='" & HtmlText(rRow("usname")) & " [" & rRow("ulc_terminal").ToString & "]" & "' valign='middle'"
                     sHtml = sHtml & " data-usergroup='" & Val(rRow("Grp_key").ToString()) & "' "
                     sHtml = sHtml & "data-uscode='" & rRow("us_code") & rRow("MH_CODE") & "' User-Code='" & Session("UserCode") & rRow("MH_CODE") & "' >"
-                    sHtml = sHtml & "<div class='Avatar Small " & rRow("usname").ToString.Substring(1, 1).ToUpper() & "'>" & Left(rRow("usname"), 1) & "</div>"
-                    sHtml = sHtml & "<div class='divActive " & IIf(rRow("OnlineStatus").ToString() = "Y", "ClsOnline", "ClsOffline") & "'></div><div class='divUserName'>" & rRow("usname") & "</div></td>"
+                    sHtml = sHtml & "<div class='Avatar Small " & HtmlText(rRow("usname").ToString.Substring(1, 1).ToUpper()) & "'>" & HtmlText(Left(rRow("usname"), 1)) & "</div>"
+                    sHtml = sHtml & "<div class='divActive " & IIf(rRow("OnlineStatus").ToString() = "Y", "ClsOnline", "ClsOffline") & "'></div><div class='divUserName'>" & HtmlText(rRow("usname")) & "</div></td>"
                     sHtml = sHtml & "</tr>"
 
                     UserGrp = rRow("Usergroup")
@@ -224,6 +224,8 @@ Partial Public Class AjaxRequest
 
         Dim Users As String()
         Try
+            If IsNothing(HttpContext.Current.Session("UserCode")) Then Return ""
+            _chatMsgDto.Uscode = HttpContext.Current.Session("UserCode") & HttpContext.Current.Session("HoCode")
             If _chatMsgDto.msg <> "" Or _chatMsgDto.Viewed = "Y" Then
 
                 Users = _chatMsgDto.ToUsCode.Split(New Char() {","c})
@@ -263,7 +265,7 @@ Partial Public Class AjaxRequest
         Dim dtOfflineChat As New DataTable
         Dim emr As ElliderChat
         Try
-
+            If IsNothing(HttpContext.Current.Session("UserCode")) OrElse HttpContext.Current.Session("UserCode").ToString() <> UserCode Then Return objDto
             dtOfflineChat = objBLL.LoadOfflineChat(UserCode, MhCode)
             If dtOfflineChat.Rows.Count > 0 Then
 

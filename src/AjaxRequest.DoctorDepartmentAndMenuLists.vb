@@ -167,15 +167,16 @@ Partial Class AjaxRequest
                     End If
                 Next
 
-                STR_FILTER = STR_FILTER.Replace("<<", "<span style='color:red'>")
-                STR_FILTER = STR_FILTER.Replace(">>", "</span>")
+                STR_FILTER = HttpUtility.HtmlEncode(STR_FILTER)
+                STR_FILTER = STR_FILTER.Replace("&lt;&lt;", "<span style='color:red'>")
+                STR_FILTER = STR_FILTER.Replace("&gt;&gt;", "</span>")
 
                 If Not Request("ctrlId") = "" Then
 
-                    _Output.AppendLine("<li><a href=""javascript:InsertDepartment('" & dr("DP_CODE").ToString.Trim & "','" & dr("DPC_DESC").ToString.Trim & "','" & JsArg(Request("ctrlId").ToString.Trim) & "');"">" & STR_FILTER & "</a></li>")
+                    _Output.AppendLine("<li><a href=""javascript:InsertDepartment('" & dr("DP_CODE").ToString.Trim & "','" & JsArg(dr("DPC_DESC").ToString.Trim) & "','" & JsArg(Request("ctrlId").ToString.Trim) & "');"">" & STR_FILTER & "</a></li>")
                 Else
 
-                    _Output.AppendLine("<li><a href=""javascript:InsertDepartment('" & dr("DP_CODE").ToString.Trim & "','" & dr("DPC_DESC").ToString.Trim & "');"">" & STR_FILTER & "</a></li>")
+                    _Output.AppendLine("<li><a href=""javascript:InsertDepartment('" & dr("DP_CODE").ToString.Trim & "','" & JsArg(dr("DPC_DESC").ToString.Trim) & "');"">" & STR_FILTER & "</a></li>")
 
                 End If
 

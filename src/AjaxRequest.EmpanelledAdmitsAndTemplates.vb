@@ -213,7 +213,7 @@ Partial Public Class AjaxRequest
             If dtTemplates.Rows.Count > 0 Then sbHTML.AppendLine("<Ul>")
             For Each dr As DataRow In dtTemplates.Rows
                 iCount += 1
-                sbHTML.AppendLine("<li><div id='KeyId" & iCount & "' style='display:none'>" & dr("TMC_DESC") & "</div><a href=""javascript:InsertWord('" & JsStringArg(dr("TMC_KEYWORD").ToString()) & "','" & JsStringArg(sControlId) & "'," & CurPos & "," & sWord.Length & ",'KeyId" & iCount & "');""><span style='color:red'>/</span>" & GenFunction.HighlightWord(dr("TMC_KEYWORD").ToString(), sWord, "") & "</a></li>")
+                sbHTML.AppendLine("<li><div id='KeyId" & iCount & "' style='display:none'>" & HtmlText(dr("TMC_DESC")) & "</div><a href=""javascript:InsertWord('" & JsStringArg(dr("TMC_KEYWORD").ToString()) & "','" & JsStringArg(sControlId) & "'," & CurPos & "," & sWord.Length & ",'KeyId" & iCount & "');""><span style='color:red'>/</span>" & GenFunction.HighlightWord(dr("TMC_KEYWORD").ToString(), sWord, "") & "</a></li>")
             Next
             If dtTemplates.Rows.Count > 0 Then sbHTML.AppendLine("</Ul>")
             Response.Write(sbHTML.ToString())

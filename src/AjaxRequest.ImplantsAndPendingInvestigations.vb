@@ -59,7 +59,7 @@ Partial Public Class AjaxRequest
                 output.AppendLine("<Ul>")
             End If
             For Each drow As DataRow In dtMedDirHDR.Rows
-                output.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertOPNotes('" + drow("DOC_NAME").ToString().Replace("'", "\'") + "','" & drow("OTNOTE_CODE") & "');"">" & "Jordan " & GenFunction.HighlightWord(drow("DOC_NAME").ToString(), sWord, "") & "</a></li>")
+                output.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertOPNotes('" + drow("DOC_NAME").ToString().Replace("'", "\'") + "','" & drow("OTNOTE_CODE") & "');"">" & GenFunction.GetDateString(drow("OTD_DATE"), "dd/MM/yyyy") & " " & GenFunction.HighlightWord(drow("DOC_NAME").ToString(), sWord, "") & "</a></li>")
             Next
             If dtMedDirHDR.Rows.Count > 0 Then
                 output.AppendLine("</Ul>")

@@ -149,7 +149,7 @@ Partial Public Class AjaxRequest : Inherits System.Web.UI.Page
                 End If
 
                 str = String.Empty
-                If Not (IsDBNull(dtHistory.Rows(0).Item("ABNORMAL_BLEEDING"))) AndAlso dtHistory.Rows(0).Item("ABNORMAL_BLEEDING").ToString() = "Y" Then
+                If Not (IsDBNull(dtHistory.Rows(0).Item("PSORIASIS"))) AndAlso dtHistory.Rows(0).Item("PSORIASIS").ToString() = "Y" Then
                     str = "Yes"
                 Else
                     str = "No"
@@ -355,7 +355,7 @@ Terminate:
                 End If
 
                 str = String.Empty
-                If Not (IsDBNull(dtTreatment.Rows(0).Item("ABNORMAL_BLEEDING"))) AndAlso dtTreatment.Rows(0).Item("ABNORMAL_BLEEDING").ToString() = "Y" Then
+                If Not (IsDBNull(dtTreatment.Rows(0).Item("PSORIASIS"))) AndAlso dtTreatment.Rows(0).Item("PSORIASIS").ToString() = "Y" Then
                     str = "Yes"
                 Else
                     str = "No"

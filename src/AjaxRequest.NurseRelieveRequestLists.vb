@@ -99,7 +99,7 @@ Partial Class AjaxRequest
                 sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("IPD_DATE")), "dd/MM/yyyy HH:mm:ss") & "</td>")
                 sb.AppendLine("<td>" & dr("PT_NO") & "</td>")
                 sb.AppendLine("<td style='vertical-align:middle;' class='PInfoTd' valign='middle'>")
-                sb.AppendLine("<span class='spnPatientName'>" & dr("PatientName") & "</span></td>")
+                sb.AppendLine("<span class='spnPatientName'>" & HtmlText(dr("PatientName")) & "</span></td>")
 
                 Dim strAge As String
                 strAge = ""
@@ -131,8 +131,8 @@ Partial Class AjaxRequest
                 End If
 
                 sb.AppendLine("<td>" & dr("BedNo") & "</td>")
-                sb.AppendLine("<td>" & "Dr." + dr("DOC_NAME") & "</td>")
-                sb.AppendLine("<td style='display:none'>" & dr("IRC_REMARKS") & "</td>")
+                sb.AppendLine("<td>" & "Dr." + HtmlText(dr("DOC_NAME")) & "</td>")
+                sb.AppendLine("<td style='display:none'>" & HtmlText(dr("IRC_REMARKS")) & "</td>")
                 sb.AppendLine("</tr>")
             Next
             sb.AppendLine("        </tbody></table>")
@@ -224,7 +224,7 @@ Partial Class AjaxRequest
                 End If
                 sb.AppendLine("<td>" & dr("PT_NO") & "</td>")
                 sb.AppendLine("<td style='vertical-align:middle;' class='PInfoTd' valign='middle'>")
-                sb.AppendLine("<span class='spnPatientName'>" & dr("PatientName") & "</span></td>")
+                sb.AppendLine("<span class='spnPatientName'>" & HtmlText(dr("PatientName")) & "</span></td>")
 
                 Dim strAge As String
                 strAge = ""
@@ -256,8 +256,8 @@ Partial Class AjaxRequest
                 End If
 
                 sb.AppendLine("<td>" & dr("BedNo") & "</td>")
-                sb.AppendLine("<td>" & "Dr." + dr("DOC_NAME") & "</td>")
-                sb.AppendLine("<td style='display:none'>" & dr("IRC_REMARKS") & "</td>")
+                sb.AppendLine("<td>" & "Dr." + HtmlText(dr("DOC_NAME")) & "</td>")
+                sb.AppendLine("<td style='display:none'>" & HtmlText(dr("IRC_REMARKS")) & "</td>")
                 sb.AppendLine("</tr>")
             Next
             sb.AppendLine("        </tbody></table>")

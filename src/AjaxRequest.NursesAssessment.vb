@@ -87,7 +87,7 @@ Partial Public Class AjaxRequest
                     strAllergy = strAllergy & "<tr><td class='TableData' >" & i + 1 & "." & StrConv(CStr(dt.Rows(i)("GenericName") & IIf(IsDBNull(dt.Rows(i)("MedicineItem")), "", " (" & dt.Rows(i)("MedicineItem") & ") ")), VbStrConv.ProperCase) & ""
                     'Remarks inside the notes
                     If Not IsDBNull(dt.Rows(i)("REMARKS")) Then
-                        strAllergy = strAllergy + "<br /><label style='color:Black;word-break: break-word;'> Remarks :" & dt.Rows(i)("REMARKS") & "</label>"
+                        strAllergy = strAllergy + "<br /><label style='color:Black;word-break: break-word;'> Remarks :" & HtmlText(dt.Rows(i)("REMARKS")) & "</label>"
                     End If
                     strAllergy += "</td></tr>"
                 Next
@@ -276,6 +276,7 @@ Partial Public Class AjaxRequest
                     Response.Write(StrNursesAssessment.ToString())
                     Exit Sub
                 End If
+                Dim iAnyPresent As Integer = iDatapresent
                 For j As Integer = 0 To dtGetNursesAssessment.Rows.Count - 1
                     iDatapresent = 0
                     Dim EntryAssessment As New StringBuilder()
@@ -1346,8 +1347,10 @@ Partial Public Class AjaxRequest
 
                     If iDatapresent = 1 Then
                         StrNursesAssessment.Append(Assessment.ToString() + EntryAssessment.ToString())
+                        iAnyPresent = 1
                     End If
                 Next
+                iDatapresent = iAnyPresent
                 EMRStr = String.Empty
 
                 'Medication and infusion details for the ER registration screen

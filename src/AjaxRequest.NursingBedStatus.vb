@@ -50,9 +50,9 @@ Partial Class AjaxRequest
                 ElseIf bedStatusFilter = "M" Then
                     strCondition = strCondition + " and  (select count(bd_code) from rmall where rmall.bd_code=bed.bd_code and rmall.RMD_RELESEDATE is null)>1"
                 ElseIf bedStatusFilter = "H" Then
-                    strCondition = " and REQ_STATUS='H' "
+                    strCondition = strCondition + " and REQ_STATUS='H' "
                 ElseIf bedStatusFilter = "S" Then
-                    strCondition = " and BED.BD_CODE In (Select Rmall.Bd_Code From Rmall,Ipadmiss Where Rmall.Ip_No = Ipadmiss.Ip_No And Rmall.Rmc_Occupby = 'B' "
+                    strCondition = strCondition + " and BED.BD_CODE In (Select Rmall.Bd_Code From Rmall,Ipadmiss Where Rmall.Ip_No = Ipadmiss.Ip_No And Rmall.Rmc_Occupby = 'B' "
                     strCondition = strCondition + " And Decode(Nvl(Ipadmiss.Ipc_Status,'N'),'N','N',Trim(Ipadmiss.Ipc_Status),'','N') ='N' "
                     strCondition = strCondition & " And Ipadmiss.Ipc_Mhcode = '" & HttpContext.Current.Session("hoCode") & "' "
 
@@ -180,7 +180,7 @@ Partial Class AjaxRequest
                         doCode = rowOccupied(0)("DO_CODE")
                         ipdDate = objDb.GetDateString(rowOccupied(0)("IPD_DATE"), "dd/MM/yyyy")
                         ipccurstatus = rowOccupied(0)("IPC_CURSTATUS") & ""
-                        select_string = "data-ptno='" & patNo & "' data-ptname='" & ptName & "'  data-ipno='" & ipNo & "' data-docode='" & doCode & "' data-admitdate='" & ipdDate & "' data-ipccurstatus='" & ipccurstatus & "' title='Patient ID: " & rowOccupied(0)("PT_NO") & "&#13Patient Name: " & rowOccupied(0)("PatientName") & "'"
+                        select_string = "data-ptno='" & patNo & "' data-ptname='" & HtmlText(ptName) & "'  data-ipno='" & ipNo & "' data-docode='" & doCode & "' data-admitdate='" & ipdDate & "' data-ipccurstatus='" & ipccurstatus & "' title='Patient ID: " & rowOccupied(0)("PT_NO") & "&#13Patient Name: " & HtmlText(rowOccupied(0)("PatientName")) & "'"
 
                     End If
 
@@ -220,7 +220,7 @@ Partial Class AjaxRequest
 
                     For Each detailrows As DataRow In tableHTML.Rows
 
-                        strHtml.AppendLine("<div class='PatDetails' style='display:none' >" & detailrows("pt_no") & "   " & detailrows("PatientName") & "</div>")
+                        strHtml.AppendLine("<div class='PatDetails' style='display:none' >" & detailrows("pt_no") & "   " & HtmlText(detailrows("PatientName")) & "</div>")
 
                     Next
                     strHtml.AppendLine("</div>")

@@ -160,27 +160,27 @@ Partial Public Class AjaxRequest
                         displayfile = "exec:IMGVIEWER "
                         If createDiv <> "" Then
 
-                            displayfile = "<a class='tifStyle " & sfilenterstyle & "' href='exec:IMGVIEWER " & createDiv & "/" & PatFolName & "/" & dtFile("FTPFILENAME") & "'>" & dtFile("FILENAME") & "</a>"
+                            displayfile = "<a class='tifStyle " & sfilenterstyle & "' href='exec:IMGVIEWER " & createDiv & "/" & PatFolName & "/" & dtFile("FTPFILENAME") & "'>" & HtmlText(dtFile("FILENAME")) & "</a>"
 
                         Else
-                            displayfile = "<a class='tifStyle " & sfilenterstyle & "' href='exec:IMGVIEWER " & objHospitalSettings.WebImagePath & "/" & PatFolName & "/" & dtFile("FTPFILENAME") & "'>" & dtFile("FILENAME") & "</a>"
+                            displayfile = "<a class='tifStyle " & sfilenterstyle & "' href='exec:IMGVIEWER " & objHospitalSettings.WebImagePath & "/" & PatFolName & "/" & dtFile("FTPFILENAME") & "'>" & HtmlText(dtFile("FILENAME")) & "</a>"
                         End If
 
                         sfilenterstyle = ""
                     Else
 
-                        displayfile = dtFile("FILENAME") & ""
+                        displayfile = HtmlText(dtFile("FILENAME"))
                     End If
 
                     If (createDiv <> "") Then
                         PatFolName = strFolderPath & patientNo & "/" & objPhysicianBll.GetPhyFolderName(hidphyslno, "Y")
                         sb.AppendLine("<td style='font-weight:bold;white-space:normal;word-break: break-word;'><div style='cursor:pointer' data-url='" & createDiv & "/" & PatFolName & "/" & dtFile("FTPFILENAME") & "' ")
                         sb.AppendLine(" data-file='" & DSFolName & "/" & dtFile("FTPFILENAME") & "' data-fileid='" & dtFile("PFILEID") & "' data-ptno='" & patientNo & "' data-physlno='" & hidphyslno & "' ")
-                        sb.AppendLine(" data-filename='" & IIf(displayfile = "", dtFile("FILENAME"), displayfile) & "' data-category='" & dtFile("PHY_DESC") & "' class='" & sfilenterstyle & " '>" & IIf(displayfile = "", dtFile("FILENAME"), displayfile) & "</div></td>")
+                        sb.AppendLine(" data-filename='" & IIf(displayfile = "", dtFile("FILENAME"), displayfile) & "' data-category='" & HtmlText(dtFile("PHY_DESC")) & "' class='" & sfilenterstyle & " '>" & IIf(displayfile = "", dtFile("FILENAME"), displayfile) & "</div></td>")
                     Else
                         sb.AppendLine("<td style='font-weight:bold;white-space:normal;word-break: break-word;'><div style='cursor:pointer' data-url='" & objHospitalSettings.WebImagePath & "/" & PatFolName & "/" & dtFile("FTPFILENAME") & "' ")
                         sb.AppendLine(" data-file='" & DSFolName & "/" & dtFile("FTPFILENAME") & "' data-fileid='" & dtFile("PFILEID") & "' data-ptno='" & patientNo & "' ")
-                        sb.AppendLine(" data-physlno='" & hidphyslno & "' data-filename='" & IIf(displayfile = "", dtFile("FILENAME"), displayfile) & "' data-category='" & dtFile("PHY_DESC") & "' class='" & sfilenterstyle & " '>" & IIf(displayfile = "", dtFile("FILENAME"), displayfile) & "</div></td>")
+                        sb.AppendLine(" data-physlno='" & hidphyslno & "' data-filename='" & IIf(displayfile = "", dtFile("FILENAME"), displayfile) & "' data-category='" & HtmlText(dtFile("PHY_DESC")) & "' class='" & sfilenterstyle & " '>" & IIf(displayfile = "", dtFile("FILENAME"), displayfile) & "</div></td>")
                     End If
                     sb.AppendLine("<td style='cursor:text;" & hidDisplay & "' >" & dtFile("FILESIZE") & " KB</td>")
                     sb.AppendLine("<td style='cursor:text;" & hidDisplay & "' >" & dtFile("FILETYPE") & "</td>")
@@ -189,7 +189,7 @@ Partial Public Class AjaxRequest
                     Else
                         sb.AppendLine("<td style='cursor:text'>" & objgen.GetDateString(CDate(dtFile("DOCDATE")), "dd/MM/yyyy") & "</td>")
                     End If
-                    sb.AppendLine("<td style='cursor:text;white-space:normal;word-break: break-word;" & hidDisplay & "'>" & dtFile("DESCRIPTION") & "</td>")
+                    sb.AppendLine("<td style='cursor:text;white-space:normal;word-break: break-word;" & hidDisplay & "'>" & HtmlText(dtFile("DESCRIPTION")) & "</td>")
                     If IsDBNull(dtFile("EDITDATE")) Then
 
                         sb.AppendLine("<td style='cursor:text' wrap ></td>")

@@ -213,7 +213,7 @@ Partial Class AjaxRequest
                     lCount = 0
                     sDose = 0
                     sStatus = ""
-
+                    dtOrderList = Nothing
                     If Val(DR("Von_Slno")) > 0 Then
 
                         dtOrderList = objBLL_PRESC.LoadPrescription(0, DR("ip_no"), "", "", DR("Von_Slno"), "N", "N")

@@ -26,6 +26,8 @@ Public Class ClinicalSummaryTests
         AddNurseAssessment(ptNo, ptNo & "-D", ptNo & "-H", ptNo & "-U")
         app.Sql("INSERT INTO NURSES_PAIN_CHARACTER (NCH_CODE, NCH_DESC) VALUES (@p0, 'Throbbing')", ptNo)
         app.Sql("INSERT INTO NURSES_PAIN (NA_CODE, NA_SLNO, NP_LOCATION, NCH_CODE) SELECT 'NA', NA_SLNO, 'Forehead', @p0 FROM NURSES_ASSESSMENT WHERE PT_NO = @p0", ptNo)
+        ' A later entry of the day with nothing to show leaves the earlier one shown.
+        app.Sql("INSERT INTO NURSES_ASSESSMENT (NA_CODE, PT_NO, DO_CODE, MH_CODE, ENT_DATE, US_CODE) VALUES ('NA', @p0, @p1, @p2, '2026-11-05 11:00:00', @p3)", ptNo, ptNo & "-D", ptNo & "-H", ptNo & "-U")
         Using client = app.SignedInClient("D-U1", "D-H1", "D-D1")
             Dim answer As String = app.Ask(client, reqType, "pt_no=" & ptNo & "&" & doctorKey & "=" & ptNo & "-D&" & hospitalKey & "=" & ptNo & "-H&EntryDate=05/11/2026&VisitNo=V1")
             Assert.Contains("05/11/2026 10:30:00 AM<label style='float:right;'> By :Nurse " & ptNo & "-U</label>", answer)
@@ -60,12 +62,12 @@ Public Class ClinicalSummaryTests
     <Fact>
     Public Sub NursesAssessmentShowsAllergiesNextOfKinAndImmunizations()
         app.Sql("INSERT INTO PATIENT (PT_NO, PTC_PTNAME, CONTACTPERSON, CONTACTNO) VALUES ('D-NA4', 'Ann', 'Bob Kin', '0507777')")
-        app.Sql("INSERT INTO ALLERGY (PT_NO, ALLERGYTYPE, GENERICNAME, MEDICINEITEM) VALUES ('D-NA4', 'D', 'penicillin', 'amoxil')")
+        app.Sql("INSERT INTO ALLERGY (PT_NO, ALLERGYTYPE, GENERICNAME, MEDICINEITEM, REMARKS) VALUES ('D-NA4', 'D', 'penicillin', 'amoxil', 'rash & itching')")
         app.Sql("INSERT INTO ALLERGY (PT_NO, ALLERGYTYPE, OTHERALLERGY) VALUES ('D-NA4', 'F', 'peanuts')")
         app.Sql("INSERT INTO IMMUNIZATION (PT_NO, VACCINATION, GIVEN_DATE, GIVEN_REMARKS) VALUES ('D-NA4', 'BCG', '2026-01-10', 'left arm')")
         Using client = app.SignedInClient("D-U1", "D-H1", "D-D1")
             Dim answer As String = app.Ask(client, "EMR-NursesAssessment", "pt_no=D-NA4&DoCode=D-D1&HoCode=D-H1&EntryDate=05/11/2026")
-            Assert.Contains("<tr><td class='TableData' >1.Penicillin (Amoxil) </td></tr>", answer)
+            Assert.Contains("<tr><td class='TableData' >1.Penicillin (Amoxil) <br /><label style='color:Black;word-break: break-word;'> Remarks :rash &amp; itching</label></td></tr>", answer)
             Assert.Contains("<tr><td  class='PrintSubTitle'>Food</td></tr>", answer)
             Assert.Contains("<tr><td class='TableData' >1. Peanuts</td></tr>", answer)
             Assert.Contains("<tr><td >Bob Kin</td></tr>", answer)

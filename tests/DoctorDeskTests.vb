@@ -60,7 +60,7 @@ Public Class DoctorDeskTests
             app.Sql("INSERT INTO EXT_ADMISSION (EAC_SLNO, VS_SLNO, PT_NO, DO_CODE, EAC_REFDOCODE, EAD_ENTDATE, EAD_ADMDATE, EAC_BED) VALUES (5501, 5503, 'A5-P3', @p0, 'A5-RD', CURDATE(), NOW(), 'EXT-7')", Doc)
             ' Notes screen look-ups.
             app.Sql("INSERT INTO MEDICAL_DICTIONARY (MDC_WORD) VALUES ('A5PNEUMONIA'), ('A5PNEUMOTHORAX')")
-            app.Sql("INSERT INTO TEMPLATE_MASTER (TMN_SLNO, TMC_TYPE, TMC_KEYWORD, TMC_DESC) VALUES (5501, 'A5CMP', 'FEV', 'Fever since 3 days')")
+            app.Sql("INSERT INTO TEMPLATE_MASTER (TMN_SLNO, TMC_TYPE, TMC_KEYWORD, TMC_DESC) VALUES (5501, 'A5CMP', 'FEV', 'Fever & chills since 3 days')")
             seeded = True
         End SyncLock
     End Sub
@@ -176,7 +176,7 @@ Public Class DoctorDeskTests
     <Fact>
     Public Sub TemplatesFindTheTypesKeywords()
         Dim answer As String = AskDesk("Templates", "TemplateType=A5CMP&Word=FE&TextObj=txtNotes&CurPos=2")
-        Assert.Contains("<div id='KeyId1' style='display:none'>Fever since 3 days</div>", answer)
+        Assert.Contains("<div id='KeyId1' style='display:none'>Fever &amp; chills since 3 days</div>", answer)
         Assert.Contains("InsertWord('FEV','txtNotes',2,2,'KeyId1');", answer)
         Assert.Equal("", AskDesk("Templates", "TemplateType=A5CMP&Word=ZZ&TextObj=txtNotes&CurPos=2").Trim())
     End Sub

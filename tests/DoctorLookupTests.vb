@@ -9,8 +9,8 @@ Public Class DoctorLookupTests
         app = fixture
         If seeded Then Return
         seeded = True
-        app.Sql("INSERT INTO DEPARTMENT (DP_CODE, DPC_DESC, DPC_FAVOURITE) VALUES ('H-DP1', 'HDEPTCARDIO', 'Y'), ('H-DP2', 'HDEPTNEURO', 'N'), ('H-DP3', 'HDEPTEMPTY', 'N')")
-        app.Sql("INSERT INTO SPECIALITY (SP_CODE, SPC_DESC, DP_CODE) VALUES ('H-SP1', 'HSPECCARDIO', 'H-DP1'), ('H-SP2', 'HSPECNEURO', 'H-DP2')")
+        app.Sql("INSERT INTO DEPARTMENT (DP_CODE, DPC_DESC, DPC_FAVOURITE) VALUES ('H-DP1', 'HDEPTCARDIO', 'Y'), ('H-DP2', 'HDEPTNEURO', 'N'), ('H-DP3', 'HDEPTEMPTY', 'N'), ('H-DP4', 'HQDEPT WOMEN''S & KIDS', 'N')")
+        app.Sql("INSERT INTO SPECIALITY (SP_CODE, SPC_DESC, DP_CODE) VALUES ('H-SP1', 'HSPECCARDIO', 'H-DP1'), ('H-SP2', 'HSPECNEURO', 'H-DP2'), ('H-SP4', 'HQSPEC', 'H-DP4')")
         app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, SP_CODE, DOC_PHONE, DOC_VISITTYPE, DOC_FAVOURITE) VALUES ('H-D1', 'HDRALPHA', 'H-SP1', '111', 'OP', 'Y')")
         app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, SP_CODE, DOC_BLOCKBILL) VALUES ('H-D2', 'HDRBRAVO', 'H-SP1', 'Y')")
         app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, SP_CODE, DOC_CASUALTY) VALUES ('H-D3', 'HDRCHARLIE', 'H-SP2', 'Y')")
@@ -18,7 +18,7 @@ Public Class DoctorLookupTests
         app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, SP_CODE, DOC_PHYSIO) VALUES ('H-D5', 'HDRECHO', 'H-SP2', 'Y')")
         app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, SP_CODE, DOC_RADIOLOGIST) VALUES ('H-D6', 'HDRFOXTROT', 'H-SP2', 'Y')")
         app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, SP_CODE, DOC_SURGEON) VALUES ('H-D7', 'HDRGOLF', 'H-SP1', 'N')")
-        app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, SP_CODE) VALUES ('H-D8', 'HDRHOTEL', 'H-SP1')")
+        app.Sql("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, SP_CODE) VALUES ('H-D8', 'HDRHOTEL', 'H-SP1'), ('H-D9', 'HQDOCTOR', 'H-SP4')")
         app.Sql("INSERT INTO VW_DOCTOR (DO_CODE, MH_CODE) VALUES ('H-D1', 'H-HO1'), ('H-D2', 'H-HO1'), ('H-D3', 'H-HO1'), ('H-D4', 'H-HO1'), ('H-D5', 'H-HO1'), ('H-D6', 'H-HO1'), ('H-D7', 'H-HO1')")
         app.Sql("INSERT INTO USER_DOCTOR (US_CODE, DO_CODE, MH_CODE) VALUES ('H-U1', 'H-D1', 'H-HO1'), ('H-U1', 'H-D5', 'H-HO1'), ('H-U1', 'H-D3', 'H-HO2')")
         app.Sql("INSERT INTO REF_HOSPITAL (RH_CODE, RHC_DESC) VALUES ('H-RH1', 'HREFHOSPONE')")
@@ -51,6 +51,7 @@ Public Class DoctorLookupTests
     <InlineData("EMR-GetDoctorAndDepartmentList", "Word=HDRALPHA", "InsertDoctor('HDRALPHA','H-D1','HDEPTCARDIO','H-DP1');", "H-D2")>
     <InlineData("EMR-GetDepartment", "Word=HDEPT", "InsertDepartment('H-DP2','HDEPTNEURO');", "H-DP3")>
     <InlineData("EMR-GetDepartment", "Word=HDEPT&Favourite=Y", "InsertDepartment('H-DP1','HDEPTCARDIO');", "H-DP2")>
+    <InlineData("EMR-GetDepartment", "Word=HQDEPT", "InsertDepartment('H-DP4','HQDEPT WOMEN\u0027S &amp; KIDS');""><span style='color:red'>HQDEPT</span> WOMEN&#39;S &amp; KIDS</a>", "H-DP1")>
     <InlineData("EMR-GetAllDepartment", "Word=HDEPT", "InsertDepartment('H-DP3','HDEPTEMPTY');", "H-DP9")>
     <InlineData("EMR-GetAllDepartmentListRefReq", "Word=HDEPT&MhCode=H-HO1", "InsertDepartment('H-DP1','HDEPTCARDIO');", "H-DP3")>
     Public Sub LookupListsTheDoctorsItKeeps(ByVal reqType As String, ByVal query As String, ByVal expected As String, ByVal absent As String)

@@ -43,13 +43,13 @@ Public Class NotificationChatTests
     <Fact>
     Public Sub ActiveUsersListsOthersByGroupAndOnlineState()
         app.Sql("INSERT INTO USER_GROUP (UG_CODE, UGC_NAME) VALUES (901, 'L Nurses')")
-        app.Sql("INSERT INTO USERS (US_CODE, USC_NAME, UG_CODE) VALUES ('L-U4', 'Lola Online', 901), ('L-U5', 'Leo Away', 901)")
+        app.Sql("INSERT INTO USERS (US_CODE, USC_NAME, UG_CODE) VALUES ('L-U4', 'Lola Online', 901), ('L-U5', 'Leo D''Souza', 901)")
         app.Sql("INSERT INTO USER_LOGIN (US_CODE, MH_CODE, ULC_TERMINAL, ULD_LASTPING) VALUES ('L-U4', 'LH', 'PC-4', NOW()), ('L-U5', 'LH', 'PC-5', NOW() - INTERVAL 1 HOUR)")
         Using client = app.SignedInClient("L-U4", "LH")
             Dim answer As String = Text.RegularExpressions.Regex.Unescape(app.Ask(client, "GetActiveUsers"))
             Assert.Contains("User-Group='901' >L Nurses</td>", answer)
             Assert.Contains("data-uscode='L-U5LH'", answer)
-            Assert.Contains("<div class='divActive ClsOffline'></div><div class='divUserName'>Leo Away</div>", answer)
+            Assert.Contains("<div class='divActive ClsOffline'></div><div class='divUserName'>Leo D&#39;Souza</div>", answer)
             Assert.DoesNotContain("Lola Online", answer)
         End Using
     End Sub
@@ -136,11 +136,11 @@ Public Class NotificationChatTests
 
     <Theory>
     <InlineData("INSERT INTO SALUTATION (SA_CODE, SAC_ALIAS, SAN_ORDER) VALUES ('L-S1', 'LDR.', 1)", "OP_RPSalutation", "searchval=ldr&orderby=Rank", "InsertSalutation('LDR.','L-S1');")>
-    <InlineData("INSERT INTO ADMISSION_HISTORY_TEMPLATE VALUES ('L Fever', 'None', 'QID', 'Soft', 'Bed rest')", "EMR-GetAdmissionhistTemplate", "Word=l fev", "InsertTemplate('L Fever','None','QID','Soft','Bed rest');")>
-    <InlineData("INSERT INTO ANAESTHESIA_REGIONAL VALUES ('L-R1', 'L Spinal block', 'T')", "EMR-GetRegionalAnasthesia", "Word=spinal&Type=T", "InsertRegionalTechnique('L-R1','L Spinal block');")>
-    <InlineData("INSERT INTO ANAESTHESIA_REGIONAL VALUES ('L-R2', 'L Bupivacaine', 'M')", "EMR-GetRegionalAnasthesia", "Word=bupi&Type=M", "InsertRegionalMedication('L-R2','L Bupivacaine');")>
-    <InlineData("INSERT INTO ANAESTHESIA_AIRWAY VALUES ('L-A1', 'L Laryngeal mask')", "EMR-GetAnasthesiaAirway", "Word=laryn", "InsertAirway('L-A1','L Laryngeal mask');")>
-    <InlineData("INSERT INTO ANAESTHESIA_IVACCESS VALUES ('L-V1', 'L Central line')", "EMR-GetAnasthesiaIVAccess", "Word=central", "InsertIVAccess('L-V1','L Central line');")>
+    <InlineData("INSERT INTO ADMISSION_HISTORY_TEMPLATE VALUES ('L Fever', 'None', 'QID', 'Soft', 'Bed rest, patient''s chair')", "EMR-GetAdmissionhistTemplate", "Word=l fev", "InsertTemplate('L Fever','None','QID','Soft','Bed rest, patient\u0027s chair');")>
+    <InlineData("INSERT INTO ANAESTHESIA_REGIONAL VALUES ('L-R1', 'L Spinal block, Tuohy''s needle', 'T')", "EMR-GetRegionalAnasthesia", "Word=spinal&Type=T", "InsertRegionalTechnique('L-R1','L Spinal block, Tuohy\u0027s needle');")>
+    <InlineData("INSERT INTO ANAESTHESIA_REGIONAL VALUES ('L-R2', 'L Bupivacaine 0.5% ''heavy''', 'M')", "EMR-GetRegionalAnasthesia", "Word=bupi&Type=M", "InsertRegionalMedication('L-R2','L Bupivacaine 0.5\u0025 \u0027heavy\u0027');")>
+    <InlineData("INSERT INTO ANAESTHESIA_AIRWAY VALUES ('L-A1', 'L Laryngeal mask, child''s')", "EMR-GetAnasthesiaAirway", "Word=laryn", "InsertAirway('L-A1','L Laryngeal mask, child\u0027s');"">L <span style='color:red'>Laryn</span>geal mask, child&#39;s</a>")>
+    <InlineData("INSERT INTO ANAESTHESIA_IVACCESS VALUES ('L-V1', 'L Central line, surgeon''s choice')", "EMR-GetAnasthesiaIVAccess", "Word=central", "InsertIVAccess('L-V1','L Central line, surgeon\u0027s choice');")>
     <InlineData("INSERT INTO INCIDENT_CATEGORY VALUES ('L-C1', 'L Medication error')", "Quality-IncidentCategory", "Word=medication", "InsertIncidentcategory('L-C1','L Medication error');")>
     <InlineData("INSERT INTO INCIDENT_TYPE VALUES ('L-T1', 'L Wrong dose', 'L-C2')", "Quality-IncidentType", "Code=L-C2&Word=dose", "InsertIncidentType('L-T1','L Wrong dose','L-C2','L Drug event');")>
     <InlineData("INSERT INTO HOSPITAL_LOCATION VALUES ('L-H1', 'L Ward 3')", "Quality-LoadLocation", "Word=ward 3", "InsertLocation('L Ward 3','L-H1');")>

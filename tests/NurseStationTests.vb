@@ -122,7 +122,7 @@ Public Class NurseStationTests
         Next
         Bed("J-BS", "J-BS-H", "A", "H")
         Bed("J-BS", "J-BS-Y", "O")
-        Admit("J-BS-IP1", "J-BS-P1", "J Dora", "J-BS-O")
+        Admit("J-BS-IP1", "J-BS-P1", "J Dora O'Hara", "J-BS-O")
         Admit("J-BS-IP2", "J-BS-P2", "J Eve", "J-BS-Y", by:="B")
         Using client = app.SignedInClient()
             Dim answer As String = app.Ask(client, "NS-BedStatus", "Ou_Code=J-BS-OU")
@@ -132,7 +132,8 @@ Public Class NurseStationTests
             For Each kv In classes
                 Assert.Contains("data-bedcode='J-BS-" & kv.Key & "'data-roomcode='J-BS-RT' data-statusclass='" & kv.Value & "' class='bedno_clm " & kv.Value & "' >", answer)
             Next
-            Assert.Contains("data-ptno='J-BS-P1' data-ptname='J Dora'  data-ipno='J-BS-IP1' data-docode='J-DOC' data-admitdate='04/03/2026'", answer)
+            Assert.Contains("data-ptno='J-BS-P1' data-ptname='J Dora O&#39;Hara'  data-ipno='J-BS-IP1' data-docode='J-DOC' data-admitdate='04/03/2026'", answer)
+            Assert.Contains("<div class='PatDetails' style='display:none' >J-BS-P1   J Dora O&#39;Hara</div>", answer)
             Assert.Contains("<div class='divRoomStatusHeader'>J-BS Deluxe</div>", answer)
             Assert.Contains("<div class='SummaryCount'>3</div>" & Environment.NewLine & "         <div class='SummaryNote'>Beds Occupied</div>", answer.Replace(vbTab, ""))
             Assert.Contains("<div class='SummaryCount'>1</div>" & Environment.NewLine & "         <div class='SummaryNote'>Bystander</div>", answer.Replace(vbTab, ""))
@@ -163,6 +164,10 @@ Public Class NurseStationTests
             Assert.Equal("J-BF-A,J-BF-H", beds("A"))
             ' S: bystanders of admissions not discharged (Oracle SQL: Nvl, Decode, Sysdate, To_Date).
             Assert.Equal("J-BF-S", beds("S"))
+            ' A room category narrows the held and the bystander beds too.
+            Assert.Equal("J-BF-H", beds("H&Rc_Code=J-RC"))
+            Assert.Equal("", beds("H&Rc_Code=J-RC2"))
+            Assert.Equal("", beds("S&Rc_Code=J-RC2"))
             app.Sql("UPDATE HOSPITAL_SETTINGS SET DichargeHours = 12")
             Try
                 Assert.Equal("J-BF-S", beds("S"))
@@ -180,17 +185,17 @@ Public Class NurseStationTests
         Doctor()
         Ward("J-RR")
         Bed("J-RR", "J-RR-B1", "O")
-        Admit("J-RR-IP1", "J-RR-P1", "J Jack", "J-RR-B1")
+        Admit("J-RR-IP1", "J-RR-P1", "J Jack O'Neil", "J-RR-B1")
         app.Sql("INSERT INTO DISCHARGE_BILL (DMC_SLNO, IP_NO, DMD_DATE) VALUES ('J-RR-DM1', 'J-RR-IP1', '2026-03-06 11:30:00')")
         Using client = app.SignedInClient()
             Assert.Contains("<textarea type='text' id='txtRemarks'", app.Ask(client, "NS-RelieveRequest"))
             Dim request As String = "Ip_no=J-RR-IP1&Pt_no=J-RR-P1&Pt_Name=J%20Jack&DMC_SLNO=J-RR-DM1&BD_CODE=J-RR-B1&RT_CODE=J-RR-RT&RRRemarks="
-            app.Ask(client, "NS-RelieveRequestClose", request & "relatives%20waiting")
+            app.Ask(client, "NS-RelieveRequestClose", request & "relatives%20%26%20friends%20waiting")
 
             Dim pending As String = app.Ask(client, "NS-RelieveRequestList", "Ou_Code=J-RR-OU&Filter=jack")
             Assert.Contains("<tr class='RwData' style='cursor:default' data-ipno='J-RR-IP1' data-ptno='J-RR-P1' data-admitdate='04/03/2026 10:00:00' data-bdcode='J-RR-B1' data-rtcode='J-RR-RT'  >", pending)
             Assert.Contains("<td>06/03/2026 11:30:00</td>" & Environment.NewLine & "<td>04/03/2026 10:00:00</td>" & Environment.NewLine & "<td>J-RR-P1</td>", pending)
-            Assert.Contains("<td>Dr.J Grey</td>" & Environment.NewLine & "<td style='display:none'>relatives waiting</td>", pending)
+            Assert.Contains("<td>Dr.J Grey</td>" & Environment.NewLine & "<td style='display:none'>relatives &amp; friends waiting</td>", pending)
             Assert.DoesNotContain("J-RR-IP1", app.Ask(client, "NS-RelieveRequestCompletedList", "Ou_Code=J-RR-OU&Filter="))
             Assert.Contains("data-bedcode='J-RR-B1'data-roomcode='J-RR-RT' data-statusclass='Discharged'", app.Ask(client, "NS-BedStatus", "Ou_Code=J-RR-OU"))
 
@@ -199,7 +204,7 @@ Public Class NurseStationTests
             Assert.DoesNotContain("J-RR-IP1", app.Ask(client, "NS-RelieveRequestList", "Ou_Code=J-RR-OU&Filter="))
             Dim completed As String = app.Ask(client, "NS-RelieveRequestCompletedList", "Ou_Code=J-RR-OU&Filter=J-RR-P1")
             Assert.Contains("data-ipno='J-RR-IP1' data-ptno='J-RR-P1'", completed)
-            Assert.Contains("<span class='spnPatientName'>J Jack</span>", completed)
+            Assert.Contains("<span class='spnPatientName'>J Jack O&#39;Neil</span>", completed)
             Assert.Contains("data-bedcode='J-RR-B1'data-roomcode='J-RR-RT' data-statusclass='Available'", app.Ask(client, "NS-BedStatus", "Ou_Code=J-RR-OU"))
         End Using
     End Sub
