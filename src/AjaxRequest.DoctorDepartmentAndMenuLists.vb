@@ -167,9 +167,7 @@ Partial Class AjaxRequest
                     End If
                 Next
 
-                STR_FILTER = HttpUtility.HtmlEncode(STR_FILTER)
-                STR_FILTER = STR_FILTER.Replace("&lt;&lt;", "<span style='color:red'>")
-                STR_FILTER = STR_FILTER.Replace("&gt;&gt;", "</span>")
+                STR_FILTER = HighlightMarkup(STR_FILTER)
 
                 If Not Request("ctrlId") = "" Then
 
