@@ -69,13 +69,13 @@ Partial Public Class AjaxRequest
             objCSSDbookingSaveDto.Equipment = EquipmentCode
             objCSSDbookingSaveDto.startTime = CDate(sNewAppDateTime)
             objCSSDbookingSaveDto.endTime = CDate(sEndAppDateTime)
-            ' "X" means move and any other mode means copy. A move cancels the original before the
+            ' "X" means move and any other mode means copy. A move cancels the original once the
             ' new booking is saved.
             If sMode = "X" Then
                 objCSSDbookingSaveDtoOld.Slno = nAppBlockSlno
                 objCSSDbookingSaveDtoOld.Remarks = "Cancelled Against Move"
-                objCssdBLL.CancelCSSDAppoinment(objCSSDbookingSaveDtoOld)
                 objCssdBLL.SaveCSSDbooking(objCSSDbookingSaveDto, "")
+                objCssdBLL.CancelCSSDAppoinment(objCSSDbookingSaveDtoOld)
             Else
                 objCssdBLL.SaveCSSDbooking(objCSSDbookingSaveDto, "")
             End If

@@ -88,7 +88,7 @@ Partial Class AjaxRequest
                 sb.AppendLine("<td class='tblRwIndx'>" & intIndex & "</td>")
                 sb.AppendLine("<td  style='display:none'>" & dr("IPC_SLNO") & "</td>")
                 sb.AppendLine("<td style='display:none'>" & dr("IP_NO") & "</td>")
-                sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("IRD_DATE")), "dd/MM/yyyy HH:mm:ss") & "</td>")
+                sb.AppendLine("<td>" & objGenFunction.GetDateString(dr("IRD_DATE"), "dd/MM/yyyy HH:mm:ss") & "</td>")
 
                 If IsDBNull(dr("DMD_DATE")) = False Then
                     sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("DMD_DATE")), "dd/MM/yyyy HH:mm:ss") & "</td>")
@@ -96,7 +96,7 @@ Partial Class AjaxRequest
                     sb.AppendLine("<td></td>")
                 End If
 
-                sb.AppendLine("<td>" & objGenFunction.GetDateString(CDate(dr("IPD_DATE")), "dd/MM/yyyy HH:mm:ss") & "</td>")
+                sb.AppendLine("<td>" & objGenFunction.GetDateString(dr("IPD_DATE"), "dd/MM/yyyy HH:mm:ss") & "</td>")
                 sb.AppendLine("<td>" & dr("PT_NO") & "</td>")
                 sb.AppendLine("<td style='vertical-align:middle;' class='PInfoTd' valign='middle'>")
                 sb.AppendLine("<span class='spnPatientName'>" & HtmlText(dr("PatientName")) & "</span></td>")

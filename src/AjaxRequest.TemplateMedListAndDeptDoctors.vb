@@ -84,6 +84,7 @@ Partial Class AjaxRequest
                         If (Not sFilter Is Nothing) Then aryFilter = sFilter.Split(" ")
 
                         Dim dtrMedicine As DataRow = dtMedi.Select("ITEMCODE='" & arrItemCodes(i) & "'").FirstOrDefault
+                        dStorestock = 0.0
                         If oDrSettings.ShowStoreStock AndAlso Not IsDBNull(dtrMedicine.Item("storestock")) Then
                             dStorestock = Val(dtrMedicine.Item("storestock"))
                         End If

@@ -198,6 +198,20 @@ Public Class AppointmentActionTests
     End Sub
 
     <Fact>
+    Public Sub MoveThatCannotBeSavedKeepsTheOldBooking()
+        ' The database refuses appointments on 15/05/2030 and bookings of equipment B-EQX.
+        app.Sql("ALTER TABLE APPOINTMENT ADD CONSTRAINT B_NO_DAY CHECK (APBK_APPDATE <> '2030-05-15'); ALTER TABLE RADIOLOGY_BOOKING ADD CONSTRAINT B_NO_EQX CHECK (EQ_CODE <> 'B-EQX')")
+        Book(94711, "B-D1", "2030-05-14", "09:30", "", "BIJI STAYS")
+        BookRadiology(94961, "2030-06-01 10:00", "2030-06-01 10:30", "BRIJ STAYS")
+        Using client = SignIn()
+            Assert.StartsWith("Cannot move appointment. ", Copy(client, 94711, "B-D1", "15/05/2030", "12:00", "X"))
+            Assert.StartsWith("Cannot Move Appoinment. ", app.Ask(client, "CopyAppointmentRadio", Q("AppSerial", "94961", "AppLhCode", "B-H1", "Equipment", "B-EQX", "Date", "02/06/2030", "Time", "14:00 - 45", "Token", "0", "Schedule", "", "CopyMode", "X")))
+            Assert.Equal(1, app.Sql("UPDATE APPOINTMENT SET APBK_APPCANCEL = 'N' WHERE APBK_SLNO = 94711 AND APBK_APPCANCEL = 'N'"))
+            Assert.Equal(1, app.Sql("UPDATE RADIOLOGY_BOOKING SET PTC_CANCEL = 'N' WHERE RB_SLNO = 94961 AND PTC_CANCEL = 'N'"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CopyToAnotherDoctorAfterTheFeeIsRefused()
         Book(94801, "B-D1", "2030-05-12", "09:00", "", "BABU PAID")
         app.Sql("UPDATE APPOINTMENT SET APC_COLLECTFEE = 'Y' WHERE APBK_SLNO = 94801")

@@ -197,6 +197,12 @@ Public Class NurseStationTests
             Assert.Contains("<td>06/03/2026 11:30:00</td>" & Environment.NewLine & "<td>04/03/2026 10:00:00</td>" & Environment.NewLine & "<td>J-RR-P1</td>", pending)
             Assert.Contains("<td>Dr.J Grey</td>" & Environment.NewLine & "<td style='display:none'>relatives &amp; friends waiting</td>", pending)
             Assert.DoesNotContain("J-RR-IP1", app.Ask(client, "NS-RelieveRequestCompletedList", "Ou_Code=J-RR-OU&Filter="))
+            ' An admission without its date is listed with an empty admit date.
+            Bed("J-RR", "J-RR-B2", "O")
+            Admit("J-RR-IP2", "J-RR-P2", "J Nil Date", "J-RR-B2")
+            app.Sql("UPDATE IPADMISS SET IPD_DATE = NULL WHERE IP_NO = 'J-RR-IP2'")
+            app.Ask(client, "NS-RelieveRequestClose", "Ip_no=J-RR-IP2&Pt_no=J-RR-P2&Pt_Name=J%20Nil&DMC_SLNO=&BD_CODE=J-RR-B2&RT_CODE=J-RR-RT&RRRemarks=")
+            Assert.Contains("<td></td>" & Environment.NewLine & "<td></td>" & Environment.NewLine & "<td>J-RR-P2</td>", app.Ask(client, "NS-RelieveRequestList", "Ou_Code=J-RR-OU&Filter=nil"))
             Assert.Contains("data-bedcode='J-RR-B1'data-roomcode='J-RR-RT' data-statusclass='Discharged'", app.Ask(client, "NS-BedStatus", "Ou_Code=J-RR-OU"))
 
             ' The second call finds the pending request and closes it.

@@ -179,6 +179,14 @@ Public Class OrderTemplateTests
             Assert.Contains("InsertMedicine('G-CM5','GMED PARA','G-IT5','GMED CROCIN','BRAND','500MG','97105','G1-0-1','D','5.00','12.5','1','GAFTER FOOD','G-UT5','GTAB','G-MR5','GORAL','','G-FM5','1','G-RM5','N','');", answer)
             Assert.True(answer.IndexOf("GMED CROCIN") < answer.IndexOf("GMED DOLO"))
         End Using
+        ' With the stores' stock shown, a medicine without it, after one with it, has no stock.
+        app.Sql("INSERT INTO DOCTOR_SETTINGS (DO_CODE, ShowStoreStock) VALUES ('G-D9', 1); INSERT INTO OUTLET (OU_CODE, OUC_DESC, OUC_TYPE) VALUES ('G-ST9', 'G Store', 'S'); " &
+                "INSERT INTO ITEM_BATCH_STOCK (OU_CODE, IT_CODE, ITN_QTY) VALUES ('G-ST9', 'G-IT5', 7)")
+        Using client = app.SignedInClient("G-U1", "G-H1", "G-D9")
+            Dim answer As String = app.Ask(client, "EMR-GetAlltemplateMedicine", "DoCode=G-D5&Favourite=true&Filter=gmed&Mode=BRAND&PharmacyCode=G-PH5")
+            Assert.Contains("CROCIN <span style='color:gray'>( Stock: 40.00 )</span> <span style='color:gray'>( Store Stock: 7 )</span></a>", answer)
+            Assert.Contains("DOLO <span style='color:rgba(240, 138, 9, 1);font-size: 10px;'>(No Stock)</span></a>", answer)
+        End Using
     End Sub
 
     <Fact>

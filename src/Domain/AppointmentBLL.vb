@@ -68,10 +68,10 @@ Namespace Cylaza.Mediware.CAS.Domain
         Public Sub Create(ByVal oValueAppointmentDto As AppointmentDto, ByVal bNewBooking As Boolean, ByVal bMove As Boolean, ByVal oldValueAppointmentDto As AppointmentDto, ByVal value5 As String, ByVal sCheckSlot As String)
             bMove = bMove AndAlso oldValueAppointmentDto IsNot Nothing
             If sCheckSlot = "Y" Then CheckSlotIsFree(oValueAppointmentDto, If(bMove, oldValueAppointmentDto.ApBk_SLNO, 0))
+            If bNewBooking Then InsertBooking(oValueAppointmentDto)
             If bMove Then
                 DataHelper.Execute("UPDATE APPOINTMENT SET APBK_APPCANCEL = @p0, APBK_APPCANCELREMARK = @p1, APBK_EDITUSERCODE = @p2, APBK_EDITDATE = SYSDATE WHERE APBK_SLNO = @p3 AND APBK_LOCALHOSPITALCODE = @p4", oldValueAppointmentDto.ApBk_AppCancel, oldValueAppointmentDto.ApBk_AppCancelRemark, oValueAppointmentDto.UserCode, oldValueAppointmentDto.ApBk_SLNO, oldValueAppointmentDto.ApBk_LocalHospitalCode)
             End If
-            If bNewBooking Then InsertBooking(oValueAppointmentDto)
         End Sub
 
         ''' <summary>
